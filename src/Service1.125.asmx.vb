@@ -227,7 +227,7 @@ Partial Public Class Service1
             If articulos.Length > 0 Then
                 articulos = "(" & Mid(articulos, 1, articulos.Length - 1) & ")"
             End If
-            CodAlm = ds.Tables(0).Rows(0).Item("CodigoAlmacen")
+            Dim CodAlm As String = ds.Tables(0).Rows(0).Item("CodigoAlmacen")
 
 
             If articulos.Length >= 0 Then

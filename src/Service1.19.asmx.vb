@@ -229,7 +229,7 @@ Partial Public Class Service1
         consultaSQLCon.ConnectionString = KLKPOS_ConnectionStringSAP
         comando.Connection = consultaSQLCon
 
-        Dim parametrosAlm As String = ParametrosLista(comando, "@Alm", CodAlm)
+        Dim parametrosAlm As String = ParametrosListaPorPrefijo(comando, "@Alm", CodAlm)
 
         ' There is no document filter here, so this returns every receipt line in the listed
         ' warehouses. The closing parenthesis is what separates the IN list from GROUP BY.
@@ -459,7 +459,7 @@ Where ((opch.DocEntry = @DocEntry And opch.DocSubType ='--') and (pch1.BaseType=
         Return hh
     End Function
 
-    Private Function ParametrosLista(ByVal comando As SqlCommand, ByVal prefijo As String, ByVal lista As String) As String
+    Private Function ParametrosListaPorPrefijo(ByVal comando As SqlCommand, ByVal prefijo As String, ByVal lista As String) As String
         ' An empty list still splits into one empty value, so the IN clause gets one parameter
         ' that matches only an empty warehouse code.
         Dim valores As String() = lista.Split(","c)

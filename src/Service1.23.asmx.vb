@@ -145,7 +145,7 @@ Partial Public Class Service1
         ComandoSQL.Connection = Conexion
         ' Adds the warehouse parameters to this command, so the returned names are only valid in
         ' this same command's text.
-        Dim NombresAlmacen As String = AgregarParametrosListaAlmacen(ComandoSQL, CodAlm)
+        Dim NombresAlmacen As String = AgregarParametrosListaAlm(ComandoSQL, CodAlm)
         ComandoSQL.CommandText = "SELECT OIGE.DocNum,OIGE.DocDate, OIGE.bplid,OIGE.bplname,OIGE.ObjType, IGE1.ItemCode,IGE1.Dscription,sum((IGE1.Quantity)) Quantity,IGE1.WhsCode,OITB.ItmsGrpNam,OIGE.DocTime,IGE1.UomCode,IGE1.LineNum,OIGE.Comments FROM OIGE INNER JOIN IGE1 inner join oitm on IGE1.ItemCode = OITM.ItemCode inner join OITB on oitm.ItmsGrpCod = OITB.ItmsGrpCod ON OIGE.DocEntry = IGE1.DocEntry where IGE1.Whscode in (" & NombresAlmacen & ")group by OIGE.DocNum,OIGE.DocDate, OIGE.bplid,OIGE.bplname,OIGE.ObjType,IGE1.LineNum,IGE1.UomCode, IGE1.ItemCode,IGE1.Dscription,IGE1.WhsCode,OITB.ItmsGrpNam,OIGE.DocTime,OIGE.Comments"
         ComandoSQL.CommandType = CommandType.Text
         Adapter.SelectCommand = ComandoSQL
@@ -172,7 +172,7 @@ Partial Public Class Service1
         Dim ObjJson As String = JsonConvert.SerializeObject(dsHDR)
         Return ObjJson
     End Function
-    Private Function AgregarParametrosListaAlmacen(ByVal Comando As SqlClient.SqlCommand, ByVal Lista As String) As String
+    Private Function AgregarParametrosListaAlm(ByVal Comando As SqlClient.SqlCommand, ByVal Lista As String) As String
         Dim Nombres As New List(Of String)
         If Lista Is Nothing Then Lista = ""
         For Each Parte As String In Lista.Split(","c)

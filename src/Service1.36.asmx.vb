@@ -4,7 +4,6 @@ Imports System.ComponentModel
 Imports System.Web
 Imports System.Data
 Imports System.Data.SqlClient
-Imports System.Data.SqlDbType
 Imports Newtonsoft.Json
 Imports System.Web.Script.Serialization
 Imports System.Collections.Generic

@@ -11,9 +11,7 @@ Imports System.Data.OracleClient
 Imports Newtonsoft
 Imports Newtonsoft.Json
 
-<WebService(Namespace:="http://www.norvalor.example/")>
 <WebServiceBinding(ConformsTo:=WsiProfiles.BasicProfile1_1)>
-<ToolboxItem(False)>
 Partial Public Class Service1
     Inherits System.Web.Services.WebService
 

@@ -19,10 +19,8 @@ Imports System.Web.Script.Serialization.JavaScriptSerializer
 Imports Newtonsoft.Json.Formatting
 Imports System.Xml.Serialization
 Imports System.Data.SqlClient.SqlConnection
-Imports System.Data.SqlClient.SqlDataReader
 Imports System.Data.SqlClient.SqlException
 Imports System.Data.SqlClient.SqlParameterCollection
-Imports System.Data.SqlClient.SqlParameter
 
 Partial Public Class Service1
     Inherits System.Web.Services.WebService

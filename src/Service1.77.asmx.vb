@@ -286,7 +286,7 @@ Partial Public Class Service1
                         cmd.Parameters("@CodigoListaPrecio").Value = Factura.Tables(1).Rows(i).Item("CodigoListaPrecio")
                         cmd.Parameters("@CodVendedorPOS").Value = Factura.Tables(1).Rows(i).Item("CodVendedorPOS")
                         cmd.Parameters("@NumFactFiscal").Value = Factura.Tables(0).Rows(0).Item("NumTicketFiscal")
-                        cmd.Parameters("@AplicoDescuentoEspecial").Value = Factura.Tables(1).Rows(0).Item("AplicoDescuentoEspecial")
+                        cmd.Parameters("@AplicoDescuentoEspecial").Value = Factura.Tables(1).Rows(i).Item("AplicoDescuentoEspecial")
                         cmd.Parameters("@PrecioUnt").Value = Factura.Tables(1).Rows(i).Item("PrecioUnt")
                         cmd.Parameters("@PrecioUntUSD").Value = Factura.Tables(1).Rows(i).Item("PrecioUntUSD")
                         cmd.Parameters("@CodListaArtAlt").Value = Factura.Tables(1).Rows(i).Item("CodListaArtAlt")

@@ -15,6 +15,7 @@ Imports System.Data
 <System.Web.Services.WebService(Namespace:="http://www.norvalor.com.ve/")> _
 <System.Web.Services.WebServiceBinding(ConformsTo:=WsiProfiles.BasicProfile1_1)> _
 <ToolboxItem(False)> _
+<System.Web.Script.Services.ScriptService()> _
 Partial Public Class Service1
     Inherits System.Web.Services.WebService
 

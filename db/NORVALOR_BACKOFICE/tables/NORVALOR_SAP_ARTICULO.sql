@@ -1,0 +1,4 @@
+CREATE TABLE NORVALOR_SAP_ARTICULO (
+    CodArticulo NVARCHAR(50),
+    NomArticulo NVARCHAR(100)
+)

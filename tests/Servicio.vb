@@ -1,0 +1,82 @@
+''' <summary>
+''' Starts WSPOS once for the tests with the project's start command, on a data folder of the
+''' tests' own, and calls its web methods the way the tills do: SOAP 1.1 over HTTP.
+''' </summary>
+Public Class Servicio
+    Implements IDisposable
+
+    Public Const Direccion As String = "http://127.0.0.1:8080/Service1.asmx"
+    Public Const Espacio As String = "http://www.norvalor.com.ve/"
+    Public Shared ReadOnly Raiz As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", ".."))
+
+    Public Sub New()
+        Dim Datos As String = IO.Path.Combine(Raiz, "data", "tests")
+        If IO.Directory.Exists(Datos) Then IO.Directory.Delete(Datos, True)
+        Ejecutar(IO.Path.Combine(Raiz, "start"), "--data " & Datos)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Ejecutar(IO.Path.Combine(Raiz, "start"), "--stop")
+    End Sub
+
+    Private Shared Sub Ejecutar(Programa As String, Argumentos As String)
+        Dim Proceso As Process = Process.Start(New ProcessStartInfo(Programa, Argumentos) With {.UseShellExecute = False})
+        Proceso.WaitForExit()
+        If Proceso.ExitCode <> 0 Then Throw New Exception(Programa & " " & Argumentos & " failed")
+    End Sub
+
+    ''' <summary>
+    ''' Calls a web method with its arguments in pairs of name and value; a DataSet value is sent
+    ''' as the service expects one (schema and diffgram). Returns the method's result element.
+    ''' </summary>
+    Public Shared Function Llamar(Metodo As String, ParamArray Argumentos() As Object) As XElement
+        Dim Ns As XNamespace = Espacio
+        Dim Soap As XNamespace = "http://schemas.xmlsoap.org/soap/envelope/"
+        Dim Cuerpo As New XElement(Ns + Metodo)
+        For i As Integer = 0 To Argumentos.Length - 1 Step 2
+            Dim Valor As Object = Argumentos(i + 1)
+            Dim Parametro As New XElement(Ns + CStr(Argumentos(i)))
+            If TypeOf Valor Is DataSet Then
+                Dim Esquema As New IO.StringWriter, Datos As New IO.StringWriter
+                CType(Valor, DataSet).WriteXmlSchema(Esquema)
+                CType(Valor, DataSet).WriteXml(Datos, XmlWriteMode.DiffGram)
+                Parametro.Add(XElement.Parse(Esquema.ToString()), XElement.Parse(Datos.ToString()))
+            ElseIf TypeOf Valor Is Date Then
+                Parametro.Value = CDate(Valor).ToString("yyyy-MM-ddTHH:mm:ss")
+            ElseIf TypeOf Valor Is Boolean Then
+                Parametro.Value = If(CBool(Valor), "true", "false")
+            ElseIf Valor IsNot Nothing Then
+                Parametro.Value = Convert.ToString(Valor, Globalization.CultureInfo.InvariantCulture)
+            End If
+            Cuerpo.Add(Parametro)
+        Next
+        Dim Sobre As New XElement(Soap + "Envelope", New XElement(Soap + "Body", Cuerpo))
+        Using Cliente As New Net.Http.HttpClient()
+            Dim Pedido As New Net.Http.StringContent(Sobre.ToString(), Text.Encoding.UTF8, "text/xml")
+            Pedido.Headers.Add("SOAPAction", """" & Espacio & Metodo & """")
+            Dim Respuesta As Net.Http.HttpResponseMessage = Cliente.PostAsync(Direccion, Pedido).Result
+            Dim Texto As String = Respuesta.Content.ReadAsStringAsync().Result
+            If Not Respuesta.IsSuccessStatusCode Then Throw New Exception(Metodo & ": " & Texto)
+            Return XElement.Parse(Texto).Descendants(Ns + (Metodo & "Result")).FirstOrDefault()
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Reads a DataSet that a web method returned.
+    ''' </summary>
+    Public Shared Function ComoDataSet(Resultado As XElement) As DataSet
+        Dim Datos As New DataSet
+        Using Lector As Xml.XmlReader = Resultado.CreateReader()
+            Lector.MoveToContent()
+            Lector.Read()
+            Datos.ReadXml(Lector)
+        End Using
+        Return Datos
+    End Function
+
+End Class
+
+<CollectionDefinition("Servicio")>
+Public Class ColeccionServicio
+    Implements ICollectionFixture(Of Servicio)
+End Class
