@@ -11,7 +11,6 @@ Imports System.Data.OracleClient
 Imports Newtonsoft
 Imports Newtonsoft.Json
 
-<WebServiceBinding(ConformsTo:=WsiProfiles.BasicProfile1_1)>
 Partial Public Class Service1
     Inherits System.Web.Services.WebService
 

@@ -64,8 +64,14 @@ Class Session
                         Case 16 : Login(r, o)
                         Case 1
                             r.SkipHeaders()
-                            Dim text = r.Str((r.B.Length - r.P) \ 2)
-                            o.Done(&HFD, If(Execute(Sql.Parse(text), New Dictionary(Of String, Object), o, False), 0, 2), 0, 0)
+                            Dim text = r.Str((r.B.Length - r.P) \ 2), p As Proc = Nothing
+                            ' A batch that only names a procedure runs it, as SQL Server does.
+                            Dim m = Regex.Match(text, "^\s*(?:EXEC(?:UTE)?\s+)?([\w.\[\]]+)\s*;?\s*$", RegexOptions.IgnoreCase)
+                            If m.Success AndAlso Cat.Procs.TryGetValue(Sql.ProcName(m.Groups(1).Value), p) Then
+                                o.Done(&HFD, If(Execute(p.Body, p.Params.ToDictionary(Function(d) d.Name, Function(d) d.Default, StringComparer.OrdinalIgnoreCase), o, True), 0, 2), 0, 0)
+                            Else
+                                o.Done(&HFD, If(Execute(Sql.Parse(text), New Dictionary(Of String, Object), o, False), 0, 2), 0, 0)
+                            End If
                         Case 3 : Rpc(r, o)
                         Case 14 : TranRequest(r, o)
                         Case 6 : o.Done(&HFD, &H20, 0, 0)

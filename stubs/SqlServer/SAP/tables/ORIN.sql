@@ -1,0 +1,22 @@
+-- ORIN: A/R credit note headers in SAP Business One's company database (catalog SAP).
+-- The stand-in for SAP Business One's DI API (stubs/SAPbobsCOM), used by WSPOS for tests and local runs, writes it.
+CREATE TABLE ORIN (
+    DocEntry   int NOT NULL PRIMARY KEY,
+    DocNum     int,
+    DocType    char(1),
+    DocStatus  char(1),
+    DocSubType nvarchar(2),
+    Handwrtten char(1),
+    CardCode   nvarchar(50),
+    CardName   nvarchar(100),
+    NumAtCard  nvarchar(100),
+    DocDate    datetime,
+    DocDueDate datetime,
+    TaxDate    datetime,
+    DocCur     nvarchar(3),
+    Comments   nvarchar(254),
+    BPLId      int,
+    VatSum     numeric(19,6),
+    DocTotal   numeric(19,6),
+    PaidToDate numeric(19,6)
+)
