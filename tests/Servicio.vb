@@ -66,11 +66,7 @@ Public Class Servicio
     ''' </summary>
     Public Shared Function ComoDataSet(Resultado As XElement) As DataSet
         Dim Datos As New DataSet
-        Using Lector As Xml.XmlReader = Resultado.CreateReader()
-            Lector.MoveToContent()
-            Lector.Read()
-            Datos.ReadXml(Lector)
-        End Using
+        Datos.ReadXml(Resultado.CreateReader())
         Return Datos
     End Function
 
