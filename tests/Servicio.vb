@@ -7,15 +7,19 @@ Public Class Servicio
 
     Public Const Direccion As String = "http://127.0.0.1:8080/Service1.asmx"
     Public Const Espacio As String = "http://www.norvalor.com.ve/"
+    ''' <summary>WSPOS_RUNNING=1 runs the tests on the service already started, on its data.</summary>
+    Private Shared ReadOnly Compartido As Boolean = Environment.GetEnvironmentVariable("WSPOS_RUNNING") = "1"
     Public Shared ReadOnly Raiz As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", ".."))
 
     Public Sub New()
+        If Compartido Then Return
         Dim Datos As String = IO.Path.Combine(Raiz, "data", "tests")
         If IO.Directory.Exists(Datos) Then IO.Directory.Delete(Datos, True)
         Ejecutar(IO.Path.Combine(Raiz, "start"), "--data " & Datos)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        If Compartido Then Return
         Ejecutar(IO.Path.Combine(Raiz, "start"), "--stop")
     End Sub
 

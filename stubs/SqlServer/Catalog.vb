@@ -18,14 +18,15 @@ Class Catalog
     Shared ReadOnly All As New Dictionary(Of String, Catalog)(StringComparer.OrdinalIgnoreCase)
     Public Shared Root As String, DataDir As String
 
-    Public Name As String, File As String
+    Public Name As String, File As String, Dir As String, Loaded As DateTime = DateTime.UtcNow
     Public Procs As New Dictionary(Of String, Proc)(StringComparer.OrdinalIgnoreCase)
 
-    ''' The catalog of that name, created from its scripts on first use.
+    ''' The catalog of that name, created from its scripts on first use and again when a script changes.
     Shared Function [Get](name As String) As Catalog
         SyncLock All
             Dim c As Catalog = Nothing
-            If Not All.TryGetValue(name, c) Then
+            If Not All.TryGetValue(name, c) OrElse (Directory.Exists(c.Dir) AndAlso
+                    Directory.EnumerateFiles(c.Dir, "*.sql", SearchOption.AllDirectories).Any(Function(f) IO.File.GetLastWriteTimeUtc(f) > c.Loaded)) Then
                 c = New Catalog(name)
                 All(name) = c
             End If
@@ -37,13 +38,13 @@ Class Catalog
         If Not Regex.IsMatch(name, "^\w+$") Then Throw New ArgumentException("Cannot open database """ & name & """.")
         Me.Name = name.ToUpperInvariant()
         File = Path.Combine(DataDir, Me.Name & ".db")
-        Dim dir = If(Me.Name = "NORVALOR_BACKOFICE" OrElse Me.Name = "NORVALOR_SUCURSAL",
+        Dir = If(Me.Name = "NORVALOR_BACKOFICE" OrElse Me.Name = "NORVALOR_SUCURSAL",
                          Path.Combine(Root, "db", "NORVALOR_BACKOFICE"), Path.Combine(Root, "stubs", "SqlServer", Me.Name))
         Dim isNew = Not IO.File.Exists(File)
         Directory.CreateDirectory(DataDir)
         Using cn = Open()
             If isNew Then Run(cn, "PRAGMA journal_mode=WAL")
-            For Each f In Scripts(dir, "tables")
+            For Each f In Scripts(Dir, "tables")
                 For Each s In Sql.Batches(IO.File.ReadAllText(f))
                     For Each piece In s.Masked.Split(";"c)
                         Try
@@ -61,7 +62,7 @@ Class Catalog
                 Next
             Next
         End Using
-        For Each f In Scripts(dir, "procedures")
+        For Each f In Scripts(Dir, "procedures")
             For Each s In Sql.Batches(IO.File.ReadAllText(f))
                 Try
                     Dim p = Sql.ParseProc(s.Masked, s.Lits)

@@ -58,6 +58,7 @@ Class Session
                 If msg Is Nothing Then Exit Do
                 If (status And &H8) <> 0 Then Rollback() ' reset of a pooled connection
                 Dim o As New TdsOut, r As New TdsIn(msg)
+                If Cat IsNot Nothing Then Cat = Catalog.Get(Cat.Name) ' picks up scripts changed since
                 Try
                     Select Case type
                         Case 18 : PreLogin(o)
