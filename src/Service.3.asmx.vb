@@ -106,7 +106,6 @@ Partial Public Class Service1
             Else
                 Nombre = "N/A"
             End If
-            Nombre = "N/A"
         End If
 
         Return Nombre

@@ -120,6 +120,7 @@ Partial Public Class Service1
         Dim sqlDTA As New SqlClient.SqlDataAdapter
         Dim sqlDTS As New DataSet
 
+        sqlCnn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
         sqlCmd.Connection = sqlCnn
         sqlCmd.CommandText = "sp_NORVALOR_LICENCIA_Get_Vencimiento"
         sqlCmd.CommandType = CommandType.StoredProcedure

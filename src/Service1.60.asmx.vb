@@ -88,7 +88,7 @@ Partial Public Class Service1
 
         conn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
         cmd.Connection = conn
-        cmd.CommandText = "@NORVALOR_TASACAMBIO_GET_TASAPORENVIAR_CONS"
+        cmd.CommandText = "NORVALOR_TASACAMBIO_GET_TASAPORENVIAR_CONS"
         cmd.CommandType = CommandType.StoredProcedure
         cmd.Parameters.Add("@CodSucursal", SqlDbType.NVarChar).Value = CodSucursal
 

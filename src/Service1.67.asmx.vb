@@ -292,7 +292,7 @@ Partial Public Class Service1
                     Command.Parameters.Item("@NumNotaCredito").Value = Factura.Tables(1).Rows(Item)("NumNotaCredito")
                     Command.Parameters.Item("@FechaFactura").Value = Date.Today
                     Command.Parameters.Item("@CodTecnico").Value = Factura.Tables(1).Rows(Item)("CodTecnico")
-                    Command.Parameters.Item("@NomTecnico").Value = Factura.Tables(1).Rows(Item)("CodTecnico")
+                    Command.Parameters.Item("@NomTecnico").Value = Factura.Tables(1).Rows(Item)("NomTecnico")
                     ' The billing type, fiscal ticket number and NoFiscal flag are taken from the
                     ' header, so every line carries the same values as its invoice.
                     Command.Parameters.Item("@TipoFacturacion").Value = Factura.Tables(0).Rows(0)("TipoFacturacion")

@@ -289,7 +289,7 @@ Partial Public Class Service1
                     SQLComm.Parameters("@CodigoListaPrecio").Value = Factura.Tables(1).Rows(i).Item("CodigoListaPrecio")
                     SQLComm.Parameters("@CodVendedorPOS").Value = Factura.Tables(1).Rows(i).Item("CodVendedorPOS")
                     SQLComm.Parameters("@NoFiscal").Value = Factura.Tables(0).Rows(0).Item("NoFiscal")
-                    SQLComm.Parameters("@AplicoDescuentoEspecial").Value = Factura.Tables(1).Rows(0).Item("AplicoDescuentoEspecial")
+                    SQLComm.Parameters("@AplicoDescuentoEspecial").Value = Factura.Tables(1).Rows(i).Item("AplicoDescuentoEspecial")
                     SQLComm.Parameters("@PrecioUnt").Value = Factura.Tables(1).Rows(i).Item("PrecioUnt")
                     SQLComm.Parameters("@PrecioUntUSD").Value = Factura.Tables(1).Rows(i).Item("PrecioUntUSD")
                     SQLComm.Parameters("@CodListaArtAlt").Value = Factura.Tables(1).Rows(i).Item("CodListaArtAlt")

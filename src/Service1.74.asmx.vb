@@ -237,6 +237,7 @@ Partial Public Class Service1
             For i As Integer = 0 To NotaCredito.Tables(1).Rows.Count - 1 Step +1
 
                 If NotaCredito.Tables(1).Rows(i).RowState <> DataRowState.Deleted Then
+                    Dim FacturaLinea As DataRow = Factura.Tables(1).Select("NumLineas = " & NotaCredito.Tables(1).Rows(i).Item("NumLineaFacturaAfectada"))(0)
 
                     cmd.Parameters("@NumNota").Value = NotaCredito.Tables(1).Rows(i).Item("NumNota")
                     cmd.Parameters("@NumLineas").Value = NotaCredito.Tables(1).Rows(i).Item("NumLineas")
@@ -296,15 +297,15 @@ Partial Public Class Service1
 
                     cmd.Parameters("@NoFiscal").Value = NotaCredito.Tables(0).Rows(0).Item("NoFiscal")
 
-                    cmd.Parameters("@AplicoDescuentoEspecial").Value = Factura.Tables(1).Rows(i).Item("AplicoDescuentoEspecial")
-                    cmd.Parameters("@PrecioUnt").Value = Factura.Tables(1).Rows(i).Item("PrecioUnt")
-                    cmd.Parameters("@PrecioUntUSD").Value = Factura.Tables(1).Rows(i).Item("PrecioUntUSD")
-                    cmd.Parameters("@CodListaArtAlt").Value = Factura.Tables(1).Rows(i).Item("CodListaArtAlt")
-                    cmd.Parameters("@TotalCantidadXUndMed").Value = Factura.Tables(1).Rows(i).Item("TotalCantidadXUndMed")
-                    cmd.Parameters("@Precio_UM").Value = Factura.Tables(1).Rows(i).Item("Precio_UM")
-                    cmd.Parameters("@PrecioUsd_UM").Value = Factura.Tables(1).Rows(i).Item("PrecioUsd_UM")
-                    cmd.Parameters("@PrecioUnt_UM").Value = Factura.Tables(1).Rows(i).Item("PrecioUnt_UM")
-                    cmd.Parameters("@PrecioUntUSD_UM").Value = Factura.Tables(1).Rows(i).Item("PrecioUntUSD_UM")
+                    cmd.Parameters("@AplicoDescuentoEspecial").Value = FacturaLinea.Item("AplicoDescuentoEspecial")
+                    cmd.Parameters("@PrecioUnt").Value = FacturaLinea.Item("PrecioUnt")
+                    cmd.Parameters("@PrecioUntUSD").Value = FacturaLinea.Item("PrecioUntUSD")
+                    cmd.Parameters("@CodListaArtAlt").Value = FacturaLinea.Item("CodListaArtAlt")
+                    cmd.Parameters("@TotalCantidadXUndMed").Value = FacturaLinea.Item("TotalCantidadXUndMed")
+                    cmd.Parameters("@Precio_UM").Value = FacturaLinea.Item("Precio_UM")
+                    cmd.Parameters("@PrecioUsd_UM").Value = FacturaLinea.Item("PrecioUsd_UM")
+                    cmd.Parameters("@PrecioUnt_UM").Value = FacturaLinea.Item("PrecioUnt_UM")
+                    cmd.Parameters("@PrecioUntUSD_UM").Value = FacturaLinea.Item("PrecioUntUSD_UM")
 
                     cmd.ExecuteNonQuery()
 
@@ -372,7 +373,7 @@ Partial Public Class Service1
             cmd.Parameters.Clear()
 
             cmd.Parameters.Add("@NumNota", SqlDbType.NVarChar)
-            cmd.Parameters.Add("@CodCaja", SqlDbType.Int)
+            cmd.Parameters.Add("@CodCaja", SqlDbType.NVarChar)
             cmd.Parameters.Add("@CodImpuesto", SqlDbType.NVarChar)
             cmd.Parameters.Add("@PorcImpuesto", SqlDbType.Decimal)
             cmd.Parameters.Add("@MontoImpuesto", SqlDbType.Decimal)

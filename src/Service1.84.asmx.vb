@@ -305,7 +305,7 @@ Partial Public Class Service1
             SqlCommand1.CommandType = CommandType.StoredProcedure
 
             SqlCommand1.Parameters.Add("@Departamento", SqlDbType.NVarChar).Value = Departamento
-            SqlCommand1.Parameters.Add("@Departamento", SqlDbType.NVarChar).Value = DepartamentoNew
+            SqlCommand1.Parameters.Add("@DepartamentoNew", SqlDbType.NVarChar).Value = DepartamentoNew
 
             SqlCommand1.Connection.Open()
             If SqlCommand1.ExecuteNonQuery > 0 Then

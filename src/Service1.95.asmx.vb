@@ -128,9 +128,9 @@ Partial Public Class Service1
         Dim URL As String
         Select Case Nacionalidad
             Case "E"
-                URL = "http://www.cne.gov.ve/web/registro_electoral/ce.php?nacionalidad=E&cedula= " + resultado
+                URL = ConfigurationManager.AppSettings("UrlRegistroElectoral") + "?nacionalidad=E&cedula= " + resultado
             Case "V"
-                URL = "http://www.cne.gov.ve/web/registro_electoral/ce.php?nacionalidad=V&cedula= " + resultado
+                URL = ConfigurationManager.AppSettings("UrlRegistroElectoral") + "?nacionalidad=V&cedula= " + resultado
         End Select
         Dim request As New System.Net.WebClient()
         Dim cadena As String = request.DownloadString(URL)

@@ -268,7 +268,7 @@ Partial Public Class Service1
                     cmd.Parameters("@CodigoListaPrecio").Value = Factura.Tables(1).Rows(i)("CodigoListaPrecio")
                     cmd.Parameters("@CodVendedorPOS").Value = Factura.Tables(1).Rows(i)("CodVendedorPOS")
                     cmd.Parameters("@NoFiscal").Value = Factura.Tables(0).Rows(0)("NoFiscal")
-                    cmd.Parameters("@AplicoDescuentoEspecial").Value = Factura.Tables(1).Rows(0)("AplicoDescuentoEspecial")
+                    cmd.Parameters("@AplicoDescuentoEspecial").Value = Factura.Tables(1).Rows(i)("AplicoDescuentoEspecial")
                     cmd.Parameters("@PrecioUnt").Value = Factura.Tables(1).Rows(i)("PrecioUnt")
                     cmd.Parameters("@PrecioUntUSD").Value = Factura.Tables(1).Rows(i)("PrecioUntUSD")
                     cmd.Parameters("@CodListaArtAlt").Value = Factura.Tables(1).Rows(i)("CodListaArtAlt")

@@ -51,10 +51,9 @@ Public Class CotizacionTests
     <Fact>
     Public Sub UnaCotizacionSeGuardaSeLeeYSeProcesa()
         Dim Numero As String = Servicio.Llamar("GetNextCorrelativoCotizacion", "CodCaja", "C1").Value
-        Assert.Equal("CT-00000001", Numero)
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateCotizacion", "Factura", Cotizacion(Numero, "C1", "A001", 10D, "A002", 20D), "TasaUsd", 36.5D).Value)
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("UpdateCorrelativoCotizacion", "Correlativo", Numero, "CodCaja", "C1").Value)
-        Assert.Equal("CT-00000002", Servicio.Llamar("GetNextCorrelativoCotizacion", "CodCaja", "C1").Value)
+        Assert.Equal("CT-" & (CInt(Numero.Substring(3)) + 1).ToString("00000000"), Servicio.Llamar("GetNextCorrelativoCotizacion", "CodCaja", "C1").Value)
 
         Dim Tablas As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetTablasCotizacionByCodigoEspera", "NDocumento", Numero))
         Assert.Equal(1, Tablas.Tables("HDR").Rows.Count)

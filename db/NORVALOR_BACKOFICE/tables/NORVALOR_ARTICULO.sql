@@ -1,4 +1,5 @@
 CREATE TABLE NORVALOR_ARTICULO (
     CodArticulo NVARCHAR(50),
-    NomArticulo NVARCHAR(100)
+    NomArticulo NVARCHAR(100),
+    CodGrpArt NVARCHAR(50)
 )

@@ -1,0 +1,81 @@
+CREATE PROCEDURE NORVALOR_INSERTAR_AUDITORIA_TASACAMBIO
+    @TipoTasaCambio NVARCHAR(50), @Fecha DATE, @FechaCreacion DATE, @FechaModificacion DATE, @Tasa DECIMAL(18,4),
+    @TasaAnterior DECIMAL(18,4), @ID_Usuario NVARCHAR(50), @Usuario NVARCHAR(100), @Hora TIME AS
+INSERT INTO NORVALOR_AUDITORIA_TASACAMBIO (TipoTasaCambio, Fecha, FechaCreacion, FechaModificacion, Tasa, TasaAnterior, ID_Usuario, Usuario, Hora)
+VALUES (@TipoTasaCambio, @Fecha, @FechaCreacion, @FechaModificacion, @Tasa, @TasaAnterior, @ID_Usuario, @Usuario, @Hora)
+GO
+CREATE PROCEDURE NORVALOR_AUDITORIA_TASACAMBIO_SelectRow @FechaInicio DATE, @FechaFin DATE, @TipoTasa NVARCHAR(50) AS
+SELECT * FROM NORVALOR_AUDITORIA_TASACAMBIO
+WHERE Fecha >= @FechaInicio AND Fecha <= @FechaFin AND (TipoTasaCambio = @TipoTasa OR ISNULL(@TipoTasa, '') = '')
+ORDER BY Fecha, Hora
+GO
+CREATE PROCEDURE NORVALOR_TASACAMBIO_GET_TASAPORENVIAR_CONS @CodSucursal NVARCHAR(50) AS
+SELECT TipoTasaCambio, Tasa, Hora, @CodSucursal AS BPLID, FechaCreacion FROM NORVALOR_AUDITORIA_TASACAMBIO a
+WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_AUDITORIA_TASACAMBIO b WHERE b.TipoTasaCambio = a.TipoTasaCambio
+    AND (b.Fecha > a.Fecha OR (b.Fecha = a.Fecha AND b.Hora > a.Hora)))
+ORDER BY TipoTasaCambio
+GO
+CREATE PROCEDURE NORVALOR_TASACAMBIO_TRASNSACTION_INSERTCONS
+    @TipoTasaCambio NVARCHAR(50), @Tasa DECIMAL(18,4), @Hora TIME, @BPLID NVARCHAR(50), @Enviado NVARCHAR(1),
+    @FechaCreacion DATE, @TipoAccion NVARCHAR(1) AS
+INSERT INTO NORVALOR_TASACAMBIO (TipoTasaCambio, Tasa, Hora, BPLID, Enviado, FechaCreacion, TipoAccion)
+VALUES (@TipoTasaCambio, @Tasa, @Hora, @BPLID, @Enviado, @FechaCreacion, @TipoAccion)
+GO
+CREATE PROCEDURE NORVALOR_TASACAMBIO_UPDATE_ENVIADO @Id INT AS
+UPDATE NORVALOR_TASACAMBIO SET Enviado = 'S' WHERE Id = @Id
+GO
+CREATE PROCEDURE sp_NORVALOR_Get_TasasPorRecibir_ByCodSucusalCONS @CodigoSucursal NVARCHAR(50) AS
+SELECT * FROM NORVALOR_TASACAMBIO WHERE BPLID = @CodigoSucursal AND Enviado = 'N' ORDER BY Id
+GO
+CREATE PROCEDURE NORVALOR_UpdateNCEnviadoASAP @NumFactura NVARCHAR(50), @CodCaja NVARCHAR(50) AS
+UPDATE NORVALOR_NCREDITOHDR SET EnviadoASAP = 1 WHERE NumNota = @NumFactura AND CodCaja = @CodCaja
+GO
+CREATE PROCEDURE NORVALOR_UPDATE_NotaCreditoHDR_EnviadoASAP @NumNota NVARCHAR(50), @CodCaja NVARCHAR(50), @EnviadoASAP BIT AS
+UPDATE NORVALOR_NCREDITOHDR SET EnviadoASAP = @EnviadoASAP WHERE NumNota = @NumNota AND CodCaja = @CodCaja
+GO
+CREATE PROCEDURE sp_NORVALOR_NotaCredito1_SelectRow @NumNota NVARCHAR(50), @CodCaja NVARCHAR(50) AS
+SELECT * FROM NORVALOR_NCREDITOHDR WHERE NumNota = @NumNota AND CodCaja = @CodCaja;
+SELECT * FROM NORVALOR_NCREDITOLINE WHERE NumNota = @NumNota AND CodCaja = @CodCaja ORDER BY NumLineas;
+SELECT * FROM NORVALOR_NCREDITOIMPUESTOS WHERE NumNota = @NumNota AND CodCaja = @CodCaja ORDER BY CodImpuesto
+GO
+CREATE PROCEDURE NORVALOR_GETPARAMETRIZACIONESPARAENVIAR AS
+SELECT * FROM NORVALOR_PARAMETRIZACIONES
+GO
+CREATE PROCEDURE sp_NORVALOR_COBROLINE_VentasXFormaPagoXCaja_Banco @CodCaja NVARCHAR(50), @FechaInicio DATETIME, @FechaFin DATETIME, @NombreBanco NVARCHAR(100) AS
+SELECT CodCaja, CodFPago, FormadePago, NombreBanco, SUM(Monto) AS Monto, SUM(MontoUSD) AS MontoUSD FROM NORVALOR_COBROSLINE
+WHERE CodCaja = @CodCaja AND NombreBanco = @NombreBanco AND Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFin)
+GROUP BY CodCaja, CodFPago, FormadePago, NombreBanco ORDER BY CodFPago
+GO
+CREATE PROCEDURE PA_RPT_DETALLE_FORMA_PAGO_TODAS @FechaInicio DATETIME, @FechaFin DATETIME AS
+SELECT CodCaja, NroCobro, NFactura, Fecha, CodFPago, FormadePago, NombreBanco, NTransaccion, Monto, MontoUSD FROM NORVALOR_COBROSLINE
+WHERE Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFin)
+ORDER BY CodCaja, NroCobro, NroLinea
+GO
+CREATE PROCEDURE sp_NORVALOR_COBROLINE_VentasXFormaPagoTodasCajasBancos @FechaInicio DATETIME, @FechaFin DATETIME, @NombreBanco NVARCHAR(100) AS
+SELECT CodFPago, FormadePago, NombreBanco, SUM(Monto) AS Monto, SUM(MontoUSD) AS MontoUSD FROM NORVALOR_COBROSLINE
+WHERE NombreBanco = @NombreBanco AND Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFin)
+GROUP BY CodFPago, FormadePago, NombreBanco ORDER BY CodFPago
+GO
+CREATE PROCEDURE sp_NORVALOR_COBROLINE_DetallePagoResumidoTodasCajas @FechaInicio DATETIME, @FechaFin DATETIME AS
+SELECT CodFPago, FormadePago, SUM(Monto) AS Monto, SUM(MontoUSD) AS MontoUSD FROM NORVALOR_COBROSLINE
+WHERE Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFin)
+GROUP BY CodFPago, FormadePago ORDER BY CodFPago
+GO
+CREATE PROCEDURE sp_NORVALOR_COBROLINE_DetallePagoResumidoXCaja @CodCaja NVARCHAR(50), @FechaInicio DATETIME, @FechaFin DATETIME AS
+SELECT CodCaja, CodFPago, FormadePago, SUM(Monto) AS Monto, SUM(MontoUSD) AS MontoUSD FROM NORVALOR_COBROSLINE
+WHERE CodCaja = @CodCaja AND Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFin)
+GROUP BY CodCaja, CodFPago, FormadePago ORDER BY CodFPago
+GO
+CREATE PROCEDURE NORVALOR_GRUPOARTICULOS_CARGOS_SelectRow @Id_Cargo NVARCHAR(50) AS
+SELECT * FROM NORVALOR_GRUPO_CARGOS WHERE Id_Cargo = @Id_Cargo ORDER BY CodigoGrupo
+GO
+CREATE PROCEDURE NORVALOR_GRUPOARTICULOS_USUARIOS_SelectRow @Id_Usuario NVARCHAR(50) AS
+SELECT g.* FROM NORVALOR_GRUPO_CARGOS g JOIN NORVALOR_USUARIOS u ON u.Id_Cargo = g.Id_Cargo
+WHERE u.Id_Usuario = @Id_Usuario ORDER BY g.CodigoGrupo
+GO
+CREATE PROCEDURE NORVALOR_IMPUESTOS_Select_IVA AS
+SELECT * FROM NORVALOR_SAP_IMPUESTOS WHERE NombreImpuesto LIKE '%IVA%' ORDER BY CodigoImpuesto
+GO
+CREATE PROCEDURE sp_NORVALOR_ESTATUS_FACTURA @NumFactura NVARCHAR(50) AS
+SELECT NumFactura, Cobrada FROM NORVALOR_FACTURAHDR WHERE NumFactura = @NumFactura
+GO

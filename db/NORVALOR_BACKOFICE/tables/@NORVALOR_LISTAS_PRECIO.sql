@@ -1,0 +1,6 @@
+CREATE TABLE [@NORVALOR_LISTAS_PRECIO] (
+    Codigo NVARCHAR(50),
+    Sucursal NVARCHAR(50),
+    Enviado BIT,
+    Fecha DATETIME
+)

@@ -1,0 +1,7 @@
+CREATE TABLE NORVALOR_AJUSTEINVENTARIOHDR (
+    Codigo NVARCHAR(50),
+    Fecha DATE,
+    Comentario NVARCHAR(250),
+    Tipo NVARCHAR(50),
+    CodigoAlmacen NVARCHAR(50)
+)

@@ -1,0 +1,21 @@
+CREATE TABLE NORVALOR_ANTICIPOCLIENTE (
+    NroDoc NVARCHAR(50),
+    CodCliente NVARCHAR(50),
+    NomCliente NVARCHAR(100),
+    Telefono NVARCHAR(50),
+    Direccion NVARCHAR(250),
+    CodApertura NVARCHAR(50),
+    CodCaja NVARCHAR(50),
+    NomVendedorPOS NVARCHAR(100),
+    CodigoVendedorPOS NVARCHAR(50),
+    SaldoAnterior DECIMAL(18,4),
+    SaldoAnteriorUSD DECIMAL(18,4),
+    Monto DECIMAL(18,4),
+    MontoUSD DECIMAL(18,4),
+    Comentario NVARCHAR(250),
+    Fecha DATE,
+    Hora TIME,
+    TasaUSD DECIMAL(18,4),
+    TasaEUR DECIMAL(18,4),
+    TasaCOP DECIMAL(18,4)
+)

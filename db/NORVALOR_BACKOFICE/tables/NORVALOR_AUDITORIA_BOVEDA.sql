@@ -1,0 +1,21 @@
+CREATE TABLE NORVALOR_AUDITORIA_BOVEDA (
+    CodUsuario NVARCHAR(100),
+    NomUsuario NVARCHAR(100),
+    Fecha DATE,
+    Hora TIME,
+    NumDoc NVARCHAR(100),
+    TipoDoc NVARCHAR(100),
+    CodigoTipoCaja NVARCHAR(100),
+    TipoCaja NVARCHAR(100),
+    CodigoMoneda NVARCHAR(100),
+    TipoMoneda NVARCHAR(100),
+    Monto DECIMAL(18,4),
+    SaldoAnterior DECIMAL(18,4),
+    Saldo DECIMAL(18,4),
+    TasaUSD DECIMAL(18,4),
+    TasaEUR DECIMAL(18,4),
+    TasaCOP DECIMAL(18,4),
+    FechaCreacion DATETIME,
+    FechaModificacion DATETIME,
+    Accion NVARCHAR(100)
+)

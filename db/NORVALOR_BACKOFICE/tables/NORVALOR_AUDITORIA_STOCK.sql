@@ -1,0 +1,23 @@
+CREATE TABLE NORVALOR_AUDITORIA_STOCK (
+    ObjType NVARCHAR(50),
+    DocNum NVARCHAR(50),
+    DocDate DATETIME,
+    ItemCode NVARCHAR(50),
+    Dscription NVARCHAR(250),
+    Inqty DECIMAL(18,4),
+    Ouqty DECIMAL(18,4),
+    Balance DECIMAL(18,4),
+    WhsCode NVARCHAR(50),
+    BplId NVARCHAR(50),
+    BplName NVARCHAR(100),
+    ItmsGrpNam NVARCHAR(100),
+    Hora INT,
+    CodCaja NVARCHAR(50),
+    CodApertura NVARCHAR(50),
+    TipoDoc NVARCHAR(50),
+    NumLine INT,
+    WhsCodeHome NVARCHAR(50),
+    WhsCodeDest NVARCHAR(50),
+    NumDocFiscal NVARCHAR(50),
+    Comments NVARCHAR(250)
+)

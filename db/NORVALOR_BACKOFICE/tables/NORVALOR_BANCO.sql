@@ -1,0 +1,4 @@
+CREATE TABLE NORVALOR_BANCO (
+    CodigoBanco NVARCHAR(50),
+    NombreBanco NVARCHAR(100)
+)

@@ -1,0 +1,23 @@
+CREATE TABLE NORVALOR_BOVEDAHDR (
+    NroPase NVARCHAR(100),
+    CodApertura NVARCHAR(100),
+    CodCaja NVARCHAR(100),
+    NomCaja NVARCHAR(100),
+    Fecha DATETIME,
+    Monto DECIMAL(18,4),
+    Usuario NVARCHAR(100),
+    Autorizado NVARCHAR(100),
+    Recibido NVARCHAR(100),
+    Contabilizado BIT,
+    Rechazado BIT,
+    FechaContabilizado DATETIME,
+    Comentario NVARCHAR(250),
+    Comentario1 NVARCHAR(250),
+    CodBovedaPrincipal NVARCHAR(100),
+    NombreBoveda NVARCHAR(100),
+    TasaUSD DECIMAL(18,4),
+    TasaEUR DECIMAL(18,4),
+    TasaCOP DECIMAL(18,4),
+    CodigoVendedorPOS NVARCHAR(100),
+    NombreVendedorPOS NVARCHAR(100)
+)

@@ -1,0 +1,7 @@
+CREATE TABLE NORVALOR_CATEGORIAS (
+    Codigo NVARCHAR(50),
+    Descripcion NVARCHAR(100),
+    FechaCreacion DATETIME,
+    FechaModificacion DATETIME,
+    Usuario NVARCHAR(50)
+)

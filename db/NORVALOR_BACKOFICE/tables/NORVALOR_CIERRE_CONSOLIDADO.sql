@@ -1,0 +1,6 @@
+CREATE TABLE NORVALOR_CIERRE_CONSOLIDADO (
+    NroCierre NVARCHAR(50),
+    CodCaja NVARCHAR(50),
+    CodApertura NVARCHAR(50),
+    IDSucursal NVARCHAR(50)
+)

@@ -1,0 +1,7 @@
+CREATE TABLE NORVALOR_CUENTAMERCHANT (
+    Codigo NVARCHAR(50),
+    CodBanco NVARCHAR(50),
+    NombreBanco NVARCHAR(100),
+    CodCtaContable NVARCHAR(50),
+    NombreCuenta NVARCHAR(100)
+)

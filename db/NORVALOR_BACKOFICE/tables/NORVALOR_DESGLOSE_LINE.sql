@@ -1,0 +1,20 @@
+CREATE TABLE NORVALOR_DESGLOSE_LINE (
+    NumDesglose NVARCHAR(50),
+    NumOferta NVARCHAR(50),
+    ItemCode NVARCHAR(50),
+    CodeBars NVARCHAR(250),
+    Dscription NVARCHAR(200),
+    Quantity DECIMAL(18,4),
+    WhsCode NVARCHAR(50),
+    Ncaja NVARCHAR(50),
+    EnviadoASap BIT,
+    CodTipoEmbalaje NVARCHAR(50),
+    TipoEmbalaje NVARCHAR(100),
+    StatusCaja BIT,
+    Weight1 DECIMAL(18,4),
+    NumLinea INT,
+    TipoConteo NVARCHAR(50),
+    BaseLine INT,
+    unitMsr NVARCHAR(100),
+    NumPerMsr DECIMAL(18,4)
+)

@@ -1,0 +1,22 @@
+CREATE TABLE NORVALOR_ENTRADALINE (
+    Id_Transaccion NVARCHAR(50),
+    NroLinea INT,
+    CodSucursal NVARCHAR(50),
+    Sucursal NVARCHAR(100),
+    CodArticulo NVARCHAR(50),
+    NombreArticulo NVARCHAR(250),
+    Cantidad DECIMAL(18,4),
+    Estatus BIT,
+    CantPedido DECIMAL(18,4),
+    PrecioBs DECIMAL(18,4),
+    PrecioOM DECIMAL(18,4),
+    TotalBs DECIMAL(18,4),
+    TotalOM DECIMAL(18,4),
+    AlicuotaTransporte DECIMAL(18,4),
+    AlicuotaImpuesto DECIMAL(18,4),
+    AlicuotaOtros DECIMAL(18,4),
+    CostoUnitarioTotalBs DECIMAL(18,4),
+    CostoUnitarioTotalOM DECIMAL(18,4),
+    FechaExpiracion DATE,
+    Lote NVARCHAR(50)
+)

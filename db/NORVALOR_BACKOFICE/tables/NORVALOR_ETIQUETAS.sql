@@ -1,0 +1,5 @@
+CREATE TABLE NORVALOR_ETIQUETAS (
+    Codigo NVARCHAR(50),
+    Descripcion NVARCHAR(100),
+    ContenidoFormatoZPL NVARCHAR(4000)
+)

@@ -1,0 +1,5 @@
+CREATE TABLE NORVALOR_GRUPOPROMOCIONLINE (
+    CodGrupoPromo NVARCHAR(50),
+    CodArticulo NVARCHAR(50),
+    TipoAccion NVARCHAR(50)
+)

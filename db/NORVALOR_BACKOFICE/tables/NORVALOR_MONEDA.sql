@@ -1,0 +1,4 @@
+CREATE TABLE NORVALOR_MONEDA (
+    CodigoMoneda NVARCHAR(100),
+    TipoMoneda NVARCHAR(100)
+)

@@ -1,0 +1,17 @@
+CREATE TABLE NORVALOR_ORDENHDR (
+    Id_Transaccion NVARCHAR(50),
+    Id_Proveedor NVARCHAR(50),
+    NombreProvedor NVARCHAR(100),
+    FechaModificacion DATE,
+    FechaCreacion DATE,
+    CodSucursal NVARCHAR(50),
+    Sucursal NVARCHAR(100),
+    Comentario NVARCHAR(250),
+    Referencia NVARCHAR(100),
+    Enviado BIT,
+    Id_Entrega NVARCHAR(50),
+    TotalBs DECIMAL(18,4),
+    TotalOM DECIMAL(18,4),
+    Moneda NVARCHAR(50),
+    Tasa DECIMAL(18,4)
+)

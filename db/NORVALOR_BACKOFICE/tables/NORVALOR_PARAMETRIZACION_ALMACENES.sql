@@ -1,0 +1,5 @@
+CREATE TABLE NORVALOR_PARAMETRIZACION_ALMACENES (
+    IdParametrizacion NVARCHAR(50),
+    CodigoAlmacen NVARCHAR(50),
+    NombreAlmacen NVARCHAR(100)
+)

@@ -1,0 +1,5 @@
+CREATE TABLE NORVALOR_PARAMETRIZACION_SUCURSAL (
+    CodigoSucursal NVARCHAR(50),
+    NombreSucursal NVARCHAR(100),
+    Principal BIT
+)

@@ -1,0 +1,7 @@
+CREATE TABLE NORVALOR_SAPRETENCIONES (
+    Codigo NVARCHAR(50),
+    Nombre NVARCHAR(100),
+    Tasa DECIMAL(18,4),
+    Tipo NVARCHAR(50),
+    Cuenta NVARCHAR(50)
+)

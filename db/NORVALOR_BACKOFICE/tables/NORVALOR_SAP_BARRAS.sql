@@ -1,0 +1,4 @@
+CREATE TABLE NORVALOR_SAP_BARRAS (
+    CodArticulo NVARCHAR(50),
+    CodBarra NVARCHAR(50)
+)

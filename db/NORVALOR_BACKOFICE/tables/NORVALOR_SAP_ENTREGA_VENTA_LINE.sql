@@ -1,0 +1,11 @@
+CREATE TABLE NORVALOR_SAP_ENTREGA_VENTA_LINE (
+    DocEntry INT,
+    DocBase INT,
+    CodeBars NVARCHAR(50),
+    BoxNumber INT,
+    OpenQty DECIMAL(18,4),
+    CountQty DECIMAL(18,4),
+    Quantity DECIMAL(18,4),
+    UserName NVARCHAR(50),
+    Etiqueta BIT
+)

@@ -1,0 +1,22 @@
+CREATE TABLE NORVALOR_SAP_OFERTA_VENTA_LINE (
+    DocEntry INT,
+    LineNum INT,
+    ItemCode NVARCHAR(50),
+    Dscription NVARCHAR(200),
+    Quantity DECIMAL(18,4),
+    Price DECIMAL(18,4),
+    Currency NVARCHAR(50),
+    LineTotal DECIMAL(18,4),
+    WhsCode NVARCHAR(50),
+    CodeBars NVARCHAR(250),
+    TaxCode NVARCHAR(50),
+    Weight1 DECIMAL(18,4),
+    Procesado BIT,
+    unitMsr NVARCHAR(100),
+    NumPerMsr DECIMAL(18,4),
+    ObjType NVARCHAR(50),
+    LineStatus NVARCHAR(50),
+    OpenQty DECIMAL(18,4),
+    DelivrdQty DECIMAL(18,4),
+    EnviadoASAP BIT
+)

@@ -1,0 +1,20 @@
+CREATE TABLE NORVALOR_SAP_SERIALES (
+    Codigo NVARCHAR(50),
+    CodArticulo NVARCHAR(50),
+    NombreArticulo NVARCHAR(100),
+    Serial NVARCHAR(100),
+    Imei NVARCHAR(100),
+    Almacen NVARCHAR(50),
+    Ubicacion NVARCHAR(50),
+    NombreUbicacion NVARCHAR(100),
+    Disponible BIT,
+    Serializado BIT,
+    HasImei BIT,
+    Descripcion NVARCHAR(250),
+    NroFactura NVARCHAR(50),
+    CodCaja NVARCHAR(50),
+    CodApertura NVARCHAR(50),
+    Devuelto BIT,
+    NumNota NVARCHAR(50),
+    Fecha DATETIME
+)

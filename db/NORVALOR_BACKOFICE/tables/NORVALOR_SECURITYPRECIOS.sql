@@ -1,0 +1,5 @@
+CREATE TABLE NORVALOR_SECURITYPRECIOS (
+    UserID NVARCHAR(50),
+    CodigoListaPrecio NVARCHAR(50),
+    Mark BIT
+)

@@ -1,0 +1,5 @@
+CREATE TABLE NORVALOR_SEGURIDAD (
+    UserID NVARCHAR(50),
+    WindowName NVARCHAR(100),
+    Mark BIT
+)

@@ -1,0 +1,6 @@
+CREATE TABLE NORVALOR_SEGURIDAD_BACKOFFICE (
+    UserID NVARCHAR(50),
+    WindowName NVARCHAR(100),
+    Mark BIT,
+    Assigned BIT
+)

@@ -1,0 +1,4 @@
+CREATE TABLE NORVALOR_SUBGRUPO (
+    Codigo NVARCHAR(50),
+    Descripcion NVARCHAR(100)
+)

@@ -1,0 +1,4 @@
+CREATE TABLE NORVALOR_SUCURSAL (
+    CodSucursal NVARCHAR(50),
+    NombreSucursal NVARCHAR(100)
+)

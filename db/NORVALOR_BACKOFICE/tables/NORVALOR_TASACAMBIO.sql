@@ -1,0 +1,10 @@
+CREATE TABLE NORVALOR_TASACAMBIO (
+    Id INT IDENTITY(1,1) PRIMARY KEY,
+    TipoTasaCambio NVARCHAR(50),
+    Tasa DECIMAL(18,4),
+    Hora TIME,
+    BPLID NVARCHAR(50),
+    Enviado NVARCHAR(1),
+    FechaCreacion DATE,
+    TipoAccion NVARCHAR(1)
+)

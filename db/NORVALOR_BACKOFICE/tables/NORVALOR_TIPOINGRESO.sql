@@ -1,0 +1,4 @@
+CREATE TABLE NORVALOR_TIPOINGRESO (
+    CodTipoIngreso NVARCHAR(100),
+    TipoIngreso NVARCHAR(100)
+)

@@ -1,0 +1,22 @@
+CREATE TABLE NORVALOR_VUELTOSOM (
+    NumFactura NVARCHAR(50),
+    FechaFactura DATE,
+    CodCliente NVARCHAR(50),
+    NomCliente NVARCHAR(100),
+    NCobro NVARCHAR(50),
+    CodCaja NVARCHAR(50),
+    NomCaja NVARCHAR(100),
+    CodApertura NVARCHAR(50),
+    MontoVuelto DECIMAL(18,4),
+    Tasa DECIMAL(18,4),
+    TotalUsd DECIMAL(18,4),
+    TipoMoneda NVARCHAR(50),
+    TipoCobro NVARCHAR(50),
+    CodigoVendedorPOS NVARCHAR(50),
+    NombreVendedorPOS NVARCHAR(100),
+    TasaUSD DECIMAL(18,4),
+    TasaEUR DECIMAL(18,4),
+    TasaCOP DECIMAL(18,4),
+    NumLinea INT,
+    NumFactFiscal NVARCHAR(50)
+)
