@@ -268,7 +268,7 @@ Partial Public Class Service1
             RETVAL = NC.Add
 
             'Liberar memoria del objeto factura
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(NC)
+            If System.Runtime.InteropServices.Marshal.IsComObject(NC) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(NC)
 
             If RETVAL <> 0 Then
                 ' Hubo error, enviar mensaje

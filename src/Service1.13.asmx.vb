@@ -41,7 +41,6 @@ Partial Public Class Service1
                 objFactura.Comments = "Referencia Caja POS: " & DatosFacturas.Tables(0).Rows(0).Item(4)
                 objFactura.TaxDate = DatosFacturas.Tables(0).Rows(0).Item(2)
                 objFactura.DocCurrency = DatosFacturas.Tables(0).Rows(0).Item(3)
-                CObj(objFactura).dis()
                 objFactura.NumAtCard = "Corte Z: " & DatosFacturas.Tables(0).Rows(0).Item(5)
                 objFactura.DocDate = DatosFacturas.Tables(0).Rows(0).Item(2)
                 objFactura.DocDueDate = DatosFacturas.Tables(0).Rows(0).Item(2)
@@ -63,7 +62,7 @@ Partial Public Class Service1
                 Next
 
                 RETVAL = objFactura.Add
-                Runtime.InteropServices.Marshal.ReleaseComObject(objFactura)
+                If Runtime.InteropServices.Marshal.IsComObject(objFactura) Then Runtime.InteropServices.Marshal.ReleaseComObject(objFactura)
 
                 If RETVAL <> 0 Then
                     oCompany.GetLastError(ErrCode, ErrMsg)
@@ -212,7 +211,7 @@ Partial Public Class Service1
             Next
 
             RETVAL = objFactura.Add
-            Runtime.InteropServices.Marshal.ReleaseComObject(objFactura)
+            If Runtime.InteropServices.Marshal.IsComObject(objFactura) Then Runtime.InteropServices.Marshal.ReleaseComObject(objFactura)
 
             If RETVAL <> 0 Then
                 Dim ErrCode As Long

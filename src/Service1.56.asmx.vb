@@ -136,7 +136,7 @@ Partial Public Class Service1
 
             oRecordSet = oCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
             oRecordSet.DoQuery("Select DocEntry from OINV where CardCode = '" & Cobro.Tables(0).Rows(0).Item("Cliente").ToString().Replace("'", "''") &
-                                "' and DocStatus = 'C' and NumAtCard = '" & "Corte Z:" & " " & Cobro.Tables(0).Rows(0).Item("NCorteZ").ToString().Replace("'", "''") & "'")
+                                "' and DocStatus = 'O' and NumAtCard = '" & "Corte Z:" & " " & Cobro.Tables(0).Rows(0).Item("NCorteZ").ToString().Replace("'", "''") & "'")
             oRecordSet.MoveFirst()
 
             oPayment.Invoices.DocEntry = oRecordSet.Fields.Item(0).Value

@@ -50,19 +50,19 @@ Public Class CotizacionTests
 
     <Fact>
     Public Sub UnaCotizacionSeGuardaSeLeeYSeProcesa()
-        Dim Numero As String = Servicio.Llamar("GetNextCorrelativoCotizacion", "CodCaja", "C1").Value
-        Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateCotizacion", "Factura", Cotizacion(Numero, "C1", "A001", 10D, "A002", 20D), "TasaUsd", 36.5D).Value)
-        Assert.Equal("SUCCESSFULL", Servicio.Llamar("UpdateCorrelativoCotizacion", "Correlativo", Numero, "CodCaja", "C1").Value)
-        Assert.Equal("CT-" & (CInt(Numero.Substring(3)) + 1).ToString("00000000"), Servicio.Llamar("GetNextCorrelativoCotizacion", "CodCaja", "C1").Value)
+        Dim Numero As String = Servicio.Llamar("GetNextCorrelativoCotizacion", "CodCaja", "Q1").Value
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateCotizacion", "Factura", Cotizacion(Numero, "Q1", "A001", 10D, "A002", 20D), "TasaUsd", 36.5D).Value)
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("UpdateCorrelativoCotizacion", "Correlativo", Numero, "CodCaja", "Q1").Value)
+        Assert.Equal("CT-" & (CInt(Numero.Substring(3)) + 1).ToString("00000000"), Servicio.Llamar("GetNextCorrelativoCotizacion", "CodCaja", "Q1").Value)
 
         Dim Tablas As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetTablasCotizacionByCodigoEspera", "NDocumento", Numero))
         Assert.Equal(1, Tablas.Tables("HDR").Rows.Count)
         Assert.Equal(2, Tablas.Tables("LINE").Rows.Count)
         Assert.Equal(4.8D, Math.Round(CDec(Tablas.Tables("IMPUESTO").Rows(0)("MontoImpuesto")), 2))
-        Assert.Equal(1, Servicio.ComoDataSet(Servicio.Llamar("GetCotizacionEnEspera", "CodCaja", "C1", "CodApertura", "0")).Tables(0).Rows.Count)
+        Assert.Equal(1, Servicio.ComoDataSet(Servicio.Llamar("GetCotizacionEnEspera", "CodCaja", "Q1", "CodApertura", "0")).Tables(0).Rows.Count)
 
-        Servicio.Llamar("UpdateCotizacionProcesada", "NCotizacion", Numero, "CodCaja", "C1", "Rif", "0", "CodApertura", "0")
-        Assert.Equal(0, Servicio.ComoDataSet(Servicio.Llamar("GetCotizacionEnEspera", "CodCaja", "C1", "CodApertura", "0")).Tables(0).Rows.Count)
+        Servicio.Llamar("UpdateCotizacionProcesada", "NCotizacion", Numero, "CodCaja", "Q1", "Rif", "0", "CodApertura", "0")
+        Assert.Equal(0, Servicio.ComoDataSet(Servicio.Llamar("GetCotizacionEnEspera", "CodCaja", "Q1", "CodApertura", "0")).Tables(0).Rows.Count)
     End Sub
 
     <Fact>

@@ -59,6 +59,15 @@ Public Class UsuariosConfiguracionTests
     End Sub
 
     <Fact>
+    Public Sub UnUsuarioDelPortalEntraConLosAccesosDeSuPerfil()
+        Dim Hoy As Object() = {"FechaCreacion", Date.Today, "FechaModificacion", Date.Today}
+        Servicio.Llamar("InsertOrUpdatePerfil", {"IdPerfil", 0, "PerfilUsuario", "U2Perfil", "Accesos", "U2Ventas", "Usuario", "U2"}.Concat(Hoy).ToArray())
+        Servicio.Llamar("InsertOrUpdateUsuario", {"Id_Usuario", 0, "Usuario", "U2user", "Password", "U2clave", "Perfil", "U2Perfil", "UsuarioSistema", "U2"}.Concat(Hoy).ToArray())
+        Assert.Equal("U2Ventas", Filas("Get_Login", "NombreUsuario", "U2user", "Password", "U2clave")(0)("Accesos"))
+        Assert.Equal(0, Filas("Get_Login", "NombreUsuario", "U2user", "Password", "otra").Count)
+    End Sub
+
+    <Fact>
     Public Sub UnaCajaSeGuardaConSusAlmacenesFormasDePagoYLaEmpresaConSusCorreos()
         Assert.Equal("SUCCESSFULL", Caja("U3CAJA"))
         Assert.Equal("Caja U3CAJA", Filas("GetCajaSelect", "CodCaja", "U3CAJA")(0)("NomCaja"))

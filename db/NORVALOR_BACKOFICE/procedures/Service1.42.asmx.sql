@@ -14,13 +14,12 @@ CREATE PROCEDURE PORTAL_INSERT_UPDATE_PERFIL
     @Usuario NVARCHAR(50) AS
 UPDATE NORVALOR_PORTAL_PERFIL SET
     PerfilUsuario = @PerfilUsuario, Accesos = @Accesos, FechaModificacion = @FechaModificacion, Usuario = @Usuario
-WHERE IdPerfil = @IdPerfil;
+WHERE IdPerfil = @IdPerfil OR (@IdPerfil = 0 AND PerfilUsuario = @PerfilUsuario);
 INSERT INTO NORVALOR_PORTAL_PERFIL (IdPerfil, PerfilUsuario, Accesos, FechaCreacion, FechaModificacion, Usuario)
 SELECT (SELECT ISNULL(MAX(IdPerfil), 0) + 1 FROM NORVALOR_PORTAL_PERFIL), @PerfilUsuario, @Accesos, @FechaCreacion,
     @FechaModificacion, @Usuario
-WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_PORTAL_PERFIL WHERE IdPerfil = @IdPerfil);
-SELECT * FROM NORVALOR_PORTAL_PERFIL WHERE IdPerfil = @IdPerfil
-    OR (@IdPerfil = 0 AND IdPerfil = (SELECT MAX(IdPerfil) FROM NORVALOR_PORTAL_PERFIL))
+WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_PORTAL_PERFIL WHERE IdPerfil = @IdPerfil OR PerfilUsuario = @PerfilUsuario);
+SELECT * FROM NORVALOR_PORTAL_PERFIL WHERE IdPerfil = @IdPerfil OR (@IdPerfil = 0 AND PerfilUsuario = @PerfilUsuario)
 GO
 CREATE PROCEDURE PORTAL_ELIMINAR_PERFIL @IdPerfil INT AS
 DELETE FROM NORVALOR_PORTAL_PERFIL WHERE IdPerfil = @IdPerfil
@@ -36,13 +35,12 @@ CREATE PROCEDURE PORTAL_INSERT_UPDATE_USUARIO
     @FechaModificacion DATE, @UsuarioSistema NVARCHAR(50) AS
 UPDATE NORVALOR_PORTAL_USUARIO SET
     Usuario = @Usuario, Password = @Password, Perfil = @Perfil, FechaModificacion = @FechaModificacion, UsuarioSistema = @UsuarioSistema
-WHERE Id_Usuario = @Id_Usuario;
+WHERE Id_Usuario = @Id_Usuario OR (@Id_Usuario = 0 AND Usuario = @Usuario);
 INSERT INTO NORVALOR_PORTAL_USUARIO (Id_Usuario, Usuario, Password, Perfil, FechaCreacion, FechaModificacion, UsuarioSistema)
 SELECT (SELECT ISNULL(MAX(Id_Usuario), 0) + 1 FROM NORVALOR_PORTAL_USUARIO), @Usuario, @Password, @Perfil, @FechaCreacion,
     @FechaModificacion, @UsuarioSistema
-WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_PORTAL_USUARIO WHERE Id_Usuario = @Id_Usuario);
-SELECT * FROM NORVALOR_PORTAL_USUARIO WHERE Id_Usuario = @Id_Usuario
-    OR (@Id_Usuario = 0 AND Id_Usuario = (SELECT MAX(Id_Usuario) FROM NORVALOR_PORTAL_USUARIO))
+WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_PORTAL_USUARIO WHERE Id_Usuario = @Id_Usuario OR Usuario = @Usuario);
+SELECT * FROM NORVALOR_PORTAL_USUARIO WHERE Id_Usuario = @Id_Usuario OR (@Id_Usuario = 0 AND Usuario = @Usuario)
 GO
 CREATE PROCEDURE PORTAL_USUARIOS_ALL AS
 SELECT u.*, p.Accesos FROM NORVALOR_PORTAL_USUARIO u LEFT JOIN NORVALOR_PORTAL_PERFIL p ON p.PerfilUsuario = u.Perfil

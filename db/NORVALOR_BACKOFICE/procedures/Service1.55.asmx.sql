@@ -40,7 +40,7 @@ CREATE PROCEDURE NORVALOR_CLIENTES_SelectRowCreadoModificado @CodCliente NVARCHA
 SELECT * FROM NORVALOR_CLIENTE WHERE CodCliente = @CodCliente AND CreadoModificado = 1
 GO
 CREATE PROCEDURE NORVALOR_CLIENTE_CreadoModificado @CodCliente NVARCHAR(50) AS
-SELECT CodCliente, RifCliente, NomCliente, CreadoModificado FROM NORVALOR_CLIENTE WHERE CodCliente = @CodCliente
+SELECT CodCliente, RifCliente, NomCliente, Telefono, Telefono1, Direccion, Correo, Error, CreadoModificado FROM NORVALOR_CLIENTE WHERE CodCliente = @CodCliente
 GO
 CREATE PROCEDURE sp_NORVALOR_SAP_ARTICULO_LISTADOPRECIOS @CodigoAlmacen NVARCHAR(50), @CodListaPrecio NVARCHAR(50) AS
 SELECT a.CodArticulo, a.NomArticulo, a.CodBarra, p.CodigoListaPrecio, p.PrecioBs, p.PrecioUSD, ISNULL(e.Existencia, 0) AS Existencia

@@ -23,5 +23,6 @@ CREATE TABLE NORVALOR_COBROSHDR (
     TasaUSD DECIMAL(18,4),
     TasaEUR DECIMAL(18,4),
     TasaCOP DECIMAL(18,4),
-    NumFactFiscal NVARCHAR(50)
+    NumFactFiscal NVARCHAR(50),
+    DocEntryAsiento NVARCHAR(50)
 )

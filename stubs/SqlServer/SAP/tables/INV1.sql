@@ -18,5 +18,10 @@ CREATE TABLE INV1 (
     WhsCode    nvarchar(8),
     TranType   int,
     UseBaseUn  char(1),
-    WtLiable   char(1)
+    WtLiable   char(1),
+    UomCode    nvarchar(20),
+    UomEntry   int,
+    BaseQty    numeric(19,6),
+    BaseEntry  int,
+    CodeBars   nvarchar(254)
 )

@@ -2,5 +2,6 @@
 CREATE TABLE ITM1 (
     ItemCode NVARCHAR(50),
     PriceList INT,
-    Price DECIMAL(18,4)
+    Price DECIMAL(18,4),
+    Currency NVARCHAR(3)
 )

@@ -18,5 +18,12 @@ CREATE TABLE OINV (
     BPLId      int,
     VatSum     numeric(19,6),
     DocTotal   numeric(19,6),
-    PaidToDate numeric(19,6)
+    PaidToDate numeric(19,6),
+    SlpCode    int,
+    WTSum      numeric(19,6),
+    WTApplied  numeric(19,6),
+    U_Destino  nvarchar(50),
+    U_NumFacturaPOS nvarchar(50),
+    U_NumDocConsPOS nvarchar(50),
+    U_CodCaja  nvarchar(50)
 )

@@ -1,0 +1,4 @@
+CREATE TABLE banco (
+    co_ban NVARCHAR(30),
+    des_ban NVARCHAR(100)
+)

@@ -1,0 +1,4 @@
+CREATE TABLE devolucion_proveedor (
+    fact_num INT,
+    fec_emis DATETIME
+)

@@ -1,0 +1,8 @@
+CREATE TABLE factura_compra_reng (
+    fact_num INT,
+    reng_num INT,
+    co_art NVARCHAR(30),
+    co_alma NVARCHAR(30),
+    total_art DECIMAL(18,4),
+    sincronizado BIT
+)

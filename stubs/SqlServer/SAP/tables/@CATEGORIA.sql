@@ -1,0 +1,6 @@
+-- @CATEGORIA: user table of item classification CATEGORIA in SAP Business One's company database (catalog SAP).
+-- WSPOS's SAP sync and integrator read it.
+CREATE TABLE [@CATEGORIA] (
+    Code nvarchar(50) NOT NULL PRIMARY KEY,
+    Name nvarchar(100)
+)

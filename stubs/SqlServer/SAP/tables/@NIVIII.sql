@@ -1,0 +1,6 @@
+-- @NIVIII: user table of item classification NIVIII in SAP Business One's company database (catalog SAP).
+-- WSPOS's SAP sync and integrator read it.
+CREATE TABLE [@NIVIII] (
+    Code nvarchar(50) NOT NULL PRIMARY KEY,
+    Name nvarchar(100)
+)

@@ -1,0 +1,6 @@
+-- @NIVVI: user table of item classification NIVVI in SAP Business One's company database (catalog SAP).
+-- WSPOS's SAP sync and integrator read it.
+CREATE TABLE [@NIVVI] (
+    Code nvarchar(50) NOT NULL PRIMARY KEY,
+    Name nvarchar(100)
+)

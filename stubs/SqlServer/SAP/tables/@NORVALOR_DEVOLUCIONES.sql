@@ -1,0 +1,7 @@
+-- @NORVALOR_DEVOLUCIONES: user table of pending DEVOLUCIONES documents for the branches (Code = DocEntry) in SAP Business One's company database (catalog SAP).
+-- WSPOS's SAP sync and integrator read it.
+CREATE TABLE [@NORVALOR_DEVOLUCIONES] (
+    Code nvarchar(50) NOT NULL PRIMARY KEY,
+    Name nvarchar(50),
+    U_SUCURSAL nvarchar(50)
+)

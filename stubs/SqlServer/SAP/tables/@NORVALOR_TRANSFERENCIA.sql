@@ -1,0 +1,7 @@
+-- @NORVALOR_TRANSFERENCIA: user table of pending TRANSFERENCIA documents for the branches (Code = DocEntry) in SAP Business One's company database (catalog SAP).
+-- WSPOS's SAP sync and integrator read it.
+CREATE TABLE [@NORVALOR_TRANSFERENCIA] (
+    Code nvarchar(50) NOT NULL PRIMARY KEY,
+    Name nvarchar(50),
+    U_SUCURSAL nvarchar(50)
+)

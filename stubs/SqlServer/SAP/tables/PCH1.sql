@@ -1,0 +1,15 @@
+-- PCH1: A/P invoice lines in SAP Business One's company database (catalog SAP).
+-- WSPOS's SAP sync and integrator read it.
+CREATE TABLE [PCH1] (
+    DocEntry int NOT NULL,
+    LineNum int,
+    ItemCode nvarchar(50),
+    Dscription nvarchar(200),
+    Quantity numeric(19,6),
+    WhsCode nvarchar(8),
+    UomCode nvarchar(20),
+    NumPerMsr numeric(19,6),
+    BaseType int,
+    BaseEntry int,
+    BaseLine int
+)
