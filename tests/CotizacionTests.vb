@@ -55,7 +55,7 @@ Public Class CotizacionTests
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("UpdateCorrelativoCotizacion", "Correlativo", Numero, "CodCaja", "Q1").Value)
         Assert.Equal("CT-" & (CInt(Numero.Substring(3)) + 1).ToString("00000000"), Servicio.Llamar("GetNextCorrelativoCotizacion", "CodCaja", "Q1").Value)
 
-        Dim Tablas As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetTablasCotizacionByCodigoEspera", "NDocumento", Numero))
+        Dim Tablas As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetTablasCotizacionByCodigoEsperaNew", "NDocumento", Numero, "CodCaja", "Q1", "CodApertura", "0"))
         Assert.Equal(1, Tablas.Tables("HDR").Rows.Count)
         Assert.Equal(2, Tablas.Tables("LINE").Rows.Count)
         Assert.Equal(4.8D, Math.Round(CDec(Tablas.Tables("IMPUESTO").Rows(0)("MontoImpuesto")), 2))
@@ -70,7 +70,7 @@ Public Class CotizacionTests
         Dim Datos As DataSet = Cotizacion("CT-00000009", "C9", "A001", 10D)
         Datos.Tables(1).Columns.Remove("Precio")
         Assert.Throws(Of Exception)(Function() Servicio.Llamar("CreateUpdateCotizacion", "Factura", Datos, "TasaUsd", 1D))
-        Assert.Equal(0, Servicio.ComoDataSet(Servicio.Llamar("GetTablasCotizacionByCodigoEspera", "NDocumento", "CT-00000009")).Tables("HDR").Rows.Count)
+        Assert.Equal(0, Servicio.ComoDataSet(Servicio.Llamar("GetTablasCotizacionByCodigoEsperaNew", "NDocumento", "CT-00000009", "CodCaja", "C9", "CodApertura", "0")).Tables("HDR").Rows.Count)
     End Sub
 
 End Class

@@ -15,7 +15,7 @@ SELECT COUNT(*) AS Cantidad FROM NORVALOR_SAP_ARTICULO
 WHERE UMVenta = @CodUndMed OR UMCompra = @CodUndMed OR UndMedida = @CodUndMed
 GO
 CREATE PROCEDURE NORVALOR_UNIDADMEDIDA_INSERTorUPDATE @Id_UndMd NVARCHAR(50), @NombreUndMedida NVARCHAR(100), @FactorUndMd DECIMAL(18,4),
-    @Bloquedo BIT, @FechaCreacion DATETIME, @FechaModificacion DATETIME, @Usuario NVARCHAR(50) AS
+    @Bloquedo BIT, @FechaCreacion DATETIME, @FechaModificacion DATETIME, @Usuario NVARCHAR(50), @Id_UMProfit NVARCHAR(50) = NULL AS
 UPDATE NORVALOR_UNIDADMEDIDA SET NombreUndMedida = @NombreUndMedida, FactorUndMd = @FactorUndMd, Bloquedo = @Bloquedo,
     FechaModificacion = @FechaModificacion, Usuario = @Usuario
 WHERE Id_UndMd = @Id_UndMd;

@@ -24,5 +24,6 @@ CREATE TABLE NORVALOR_COBROSHDR (
     TasaEUR DECIMAL(18,4),
     TasaCOP DECIMAL(18,4),
     NumFactFiscal NVARCHAR(50),
-    DocEntryAsiento NVARCHAR(50)
+    DocEntryAsiento NVARCHAR(50),
+    NumDocERP NVARCHAR(50)
 )

@@ -66,5 +66,6 @@ CREATE TABLE NORVALOR_FACTURAHDR (
     NCotizacion NVARCHAR(50),
     NoFiscal BIT,
     NCorteX NVARCHAR(100),
-    EsperaPermanente BIT
+    EsperaPermanente BIT,
+    NumDocERP NVARCHAR(50)
 )

@@ -63,5 +63,7 @@ CREATE TABLE NORVALOR_NCREDITOHDR (
     NoFiscal BIT,
     Retencion DECIMAL(18,4),
     PorcRetencion DECIMAL(18,4),
-    Impreso BIT
+    Impreso BIT,
+    NumDocERP NVARCHAR(50),
+    LogErrorIntegrador NVARCHAR(4000)
 )

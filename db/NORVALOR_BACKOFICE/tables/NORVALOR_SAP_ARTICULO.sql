@@ -63,5 +63,6 @@ CREATE TABLE NORVALOR_SAP_ARTICULO (
     NomFormGeom NVARCHAR(100),
     NomTextura NVARCHAR(100),
     NomColor NVARCHAR(100),
-    NomMarca NVARCHAR(100)
+    NomMarca NVARCHAR(100),
+    CodMoneda NVARCHAR(50)
 )

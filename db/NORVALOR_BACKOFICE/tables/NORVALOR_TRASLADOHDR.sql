@@ -10,5 +10,6 @@ CREATE TABLE NORVALOR_TRASLADOHDR (
     TotalCostoBs DECIMAL(18,4),
     TotalCostoOM DECIMAL(18,4),
     Enviado BIT,
-    Recibido BIT
+    Recibido BIT,
+    EnviadoASAP BIT
 )

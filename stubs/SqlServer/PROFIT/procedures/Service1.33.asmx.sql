@@ -69,15 +69,15 @@ VALUES (@co_cli, @tipo, @cli_des, @direc1, @direc2, @telefonos, @fax, @inactivo,
     @valido, @estado, @Id, @co_pais, @ciudad, @zip, @login, @password, @website, @salestax,
     @sincredito, @porc_esp, @contribu_e)
 GO
-CREATE PROCEDURE NORVALOR_GET_BANCOS  AS
+CREATE PROCEDURE NORVALOR_GET_BANCOS AS
 SELECT co_ban, des_ban FROM banco ORDER BY co_ban
 GO
-CREATE PROCEDURE NORVALOR_GET_CAJAS  AS
+CREATE PROCEDURE NORVALOR_GET_CAJAS AS
 SELECT cod_caja, descrip, moneda FROM caja ORDER BY cod_caja
 GO
-CREATE PROCEDURE NORVALOR_GET_TARJETAS  AS
+CREATE PROCEDURE NORVALOR_GET_TARJETAS AS
 SELECT co_tar, des_tar FROM tarjeta ORDER BY co_tar
 GO
-CREATE PROCEDURE NORVALOR_GET_ARTICULOS  AS
+CREATE PROCEDURE NORVALOR_GET_ARTICULOS AS
 SELECT a.*, ISNULL(i.porc_vent, 0) AS porc_vent FROM articulo a LEFT JOIN impuesto i ON i.tipo = a.tipo_imp ORDER BY a.co_art
 GO

@@ -1,0 +1,5 @@
+CREATE TABLE NORVALOR_SAP_CAJA (
+    CodCaja NVARCHAR(50),
+    NomCaja NVARCHAR(100),
+    Moneda NVARCHAR(50)
+)
