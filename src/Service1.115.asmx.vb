@@ -29,7 +29,7 @@ Partial Public Class Service1
         'Validar si el ya cierre X no fue insertado en backoffice
 
         '----------------------------------VALIDAR QUE NO EXISTA CIERRE X---------------------------
-        If GetCierreXExisteStandAlone(CType(DatosCierre.Tables(0).Rows(0).Item("NcorteX"), String), CType(DatosCierre.Tables(0).Rows(0).Item("CodApertura"), String), CType(DatosCierre.Tables(0).Rows(0).Item("CodCaja"), String)) = True Then
+        If GetCierreXExisteStandAlone(CType(DatosCierre.Tables(0).Rows(0).Item("NcorteX"), String), CType(DatosCierre.Tables(0).Rows(0).Item("CodCaja"), String), CType(DatosCierre.Tables(0).Rows(0).Item("CodApertura"), String)) = True Then
             ' An already stored closing returns the same success string as a fresh insert. A
             ' register can therefore resend a closing safely, and the caller cannot tell a resend
             ' from a new row.

@@ -123,7 +123,7 @@ Partial Public Class Service1
 
                             PrecioBS = PrecioDolar * TasaCambiaria
 
-                            If CodListaPrecio = DatosParametrizacion.Tables(1).Rows(0).Item("CodListaBs") Then
+                            If CodListaPrecio = DatosParametrizacion.Tables(0).Rows(0).Item("CodListaBs") Then
                                 .Parameters.Add("@Precio", SqlDbType.Decimal).Value = Replace(Datos.Tables(0).Rows(i).Item("Price"), ".", ",")
                                 .Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = FormatNumber(CDbl(Replace(Datos.Tables(0).Rows(i).Item("Price"), ".", ",")) / CDec(TasaCambiaria), 2)
 

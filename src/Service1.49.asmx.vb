@@ -23,7 +23,7 @@ Partial Public Class Service1
     <WebMethod(Description:="Se realiza cierre de la caja")>
     Public Function NORVALORCierreDeCajaConsolidado(DatosCierre As DataTable, IDSucursal As String, Sucursal As String) As String
 
-        If GetFacturaExisteConsolidado(DatosCierre.Rows(0).Item("NroCierre"), DatosCierre.Rows(0).Item("CodCaja"), DatosCierre.Rows(0).Item("CodApertura"), IDSucursal) = True Then
+        If GetCierreExisteConsolidado(DatosCierre.Rows(0).Item("NroCierre"), DatosCierre.Rows(0).Item("CodCaja"), DatosCierre.Rows(0).Item("CodApertura"), IDSucursal) = True Then
             Return "SUCCESSFULL"
         Else
             Dim con As New SqlConnection

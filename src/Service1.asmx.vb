@@ -45,9 +45,11 @@ Partial Public Class Service1
     Function GuardarTxt(ByVal ErrorSap As String) As Boolean
         Dim MyFileStream As Stream
         Dim ReadLogFile As StreamWriter
-        Dim Rutapos As String = "C:\NORVALOR SISTEMAS\INTEGRADOR\LogInt.txt"
-        If Not System.IO.Directory.Exists("C:\NORVALOR SISTEMAS\INTEGRADOR\") Then
-            System.IO.Directory.CreateDirectory("C:\NORVALOR SISTEMAS\INTEGRADOR\")
+        ' The Windows folder, or the same folder under the temporary one where there is no drive C:.
+        Dim Carpeta As String = If(Path.DirectorySeparatorChar = "\"c, "C:\NORVALOR SISTEMAS\INTEGRADOR\", Path.Combine(Path.GetTempPath(), "NORVALOR SISTEMAS", "INTEGRADOR"))
+        Dim Rutapos As String = Path.Combine(Carpeta, "LogInt.txt")
+        If Not System.IO.Directory.Exists(Carpeta) Then
+            System.IO.Directory.CreateDirectory(Carpeta)
         End If
 
         'Si el archivo no existe va a crearlo

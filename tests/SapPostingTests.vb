@@ -10,6 +10,8 @@ Public Class SapPostingTests
     Private Const Sap As String = "Data Source=127.0.0.1,1433;Initial Catalog=SAP;User ID=wspos;Password=wspos"
     Private Const Hdr As String = "CodCliente NomCliente FechaNota CodigoMoneda CodCaja NCorteZ CodApertura"
     Private Const Cobro As String = "Cliente Fecha NCorteZ TipoCobro CuentaSAP Monto MontoD ISLR ITF CodCaja CodApertura"
+    Private Const CobroHdr As String = "NroCobro Rif CodCliente Cliente MontoCobro NFactura NCorteZ CodCaja NomCaja EnviadoASAP CodApertura CodigoVendedorPOS Orden NumCobroConsPOS Contado Error FechaCreacion FechaModificacion Usuario TasaUSD TasaEUR TasaCOP NumFactFiscal"
+    Private Const CobroLine As String = "NroCobro NroLinea NFactura Monto FormadePago CuentaSAP CodFPago NCorteZ CodCaja NomCaja EnviadoASAP TipoCobro NTransaccion CodigoBanco NombreBanco CodApertura CodigoVendedorPOS Orden Usuario TarjetaCredito IdFPagoSAP PorcISLR MontoISLR PorcITF MontoITF Tasa MontoUSD BancotransferenciaUSD NTransaccionUSD ComentarioUSD MontoCambio TasaUSD TasaEUR TasaCOP TipoCobroIGTF FormadePagoIGTF CuentaSAPIGTF CodFPagoIGTF CodigoCuentaBancaria CodigoTarjeta CodigoBancoFPago CodigoCajaERP FormaPagoERP"
 
     ''' <summary>Runs sql with @p0, @p1... on SAP's catalog; returns the first value.</summary>
     Private Shared Function EnSap(Sql As String, ParamArray Valores() As Object) As Object
@@ -42,6 +44,16 @@ Public Class SapPostingTests
         Next
         Return Datos
     End Function
+
+    ''' <summary>A table of one row added to Datos: the named values, today in Fecha* columns, 0 in the others.</summary>
+    Private Shared Sub Registro(Datos As DataSet, Columnas As String, ParamArray Pares() As Object)
+        Dim Fila As New List(Of Object)
+        For Each Nombre As String In Columnas.Split(" "c)
+            Dim i As Integer = Array.IndexOf(Pares, Nombre)
+            Fila.Add(If(i >= 0 AndAlso i Mod 2 = 0, Pares(i + 1), If(Nombre.StartsWith("Fecha"), CObj(Date.Today), 0D)))
+        Next
+        Tabla(Datos, Columnas, Fila.ToArray())
+    End Sub
 
     ''' <summary>A back-office customer, sent to SAP by CrearActualizarClientes.</summary>
     Private Shared Function Cliente(Codigo As String) As String
@@ -81,9 +93,16 @@ Public Class SapPostingTests
         Assert.Equal({"SP1", Z, "0", "Factura Procesada", "A1"}, R.ItemArray)
         Assert.Equal(116D, CDec(EnSap("SELECT DocTotal FROM OINV WHERE NumAtCard = @p0", "Corte Z: " & Z)))
 
-        Dim Pago As DataSet = Tabla(New DataSet, Cobro, New Object() {Cli, Date.Today, Z, "Efectivo", "1.1.01", 116D, 116D, 0D, 0D, "SP1", "A1"})
-        Assert.Equal("Cobro registrado", Fila("CrearCobrosSAP", "Cobro", Pago, "CodSucursal", 1)("Descripcion"))
+        Dim Numero As String = Servicio.Llamar("GetNextNumCobro").Value, Ap As String = "AP" & Z, Pago As New DataSet
+        Registro(Pago, CobroHdr, "NroCobro", Numero, "CodCliente", Cli, "NCorteZ", Z, "CodCaja", "SPC", "CodApertura", Ap, "MontoCobro", 116D)
+        Registro(Pago, CobroLine, "NroCobro", Numero, "NroLinea", 1, "NCorteZ", Z, "CodCaja", "SPC", "CodApertura", Ap, "TipoCobro", "Efectivo", "CuentaSAP", "1.1.01", "Monto", 116D)
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateCobroTrans", "Cobro", Pago, "Efectivo2", New DataSet, "EfectivoVueltosOM", New DataSet).Value)
+        Assert.Contains(Ap, Servicio.Llamar("GetListadoCobrosPorEnviarSAP").ToString())
+        Pago = Servicio.ComoDataSet(Servicio.Llamar("GetListadoCobrosPorEnviarSAPLINE", "CodCaja", "SPC", "CodApertura", Ap, "IdSucursal", "1"))
+        Assert.Equal({"SPC", Z, "0", "Cobro registrado", Ap}, Fila("CrearCobrosSAP", "Cobro", Pago, "CodSucursal", 1).ItemArray)
         Assert.Equal("C", EnSap("SELECT DocStatus FROM OINV WHERE NumAtCard = @p0", "Corte Z: " & Z))
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("UpdateCobroEnviadoASAP", "Caja", "SPC", "Apertura", Ap, "Sucursal", "1").Value)
+        Assert.DoesNotContain(Ap, Servicio.Llamar("GetListadoCobrosPorEnviarSAP").ToString())
 
         Factura.Tables(1).Columns.RemoveAt(7)
         Factura.Tables(1).Rows(0)("Cantidad") = 1D

@@ -168,7 +168,7 @@ Namespace Global.System.Data.OracleClient
         ''' Oracle's SQL as T-SQL for the stand-in, the binds added to sc (literals left as they are).
         Private Function ToTSql(text As String, sc As SqlCommand) As String
             For Each p As OracleParameter In Parameters
-                sc.Parameters.AddWithValue("@" & p.ParameterName.TrimStart(":"c), If(p.Value, DBNull.Value))
+                sc.Parameters.AddWithValue("@" & p.ParameterName.TrimStart(":"c), Bind(p.Value))
             Next
             Dim parts = Regex.Split(text, "('(?:[^']|'')*')")
             For i = 0 To parts.Length - 1 Step 2
@@ -191,6 +191,17 @@ Namespace Global.System.Data.OracleClient
                 parts(i) = s
             Next
             Return String.Concat(parts)
+        End Function
+
+        ''' A bound value as this Oracle server reads it: '' is NULL, text numbers take a decimal comma,
+        ''' text dates are DD/MM/YYYY [HH24:MI[:SS]].
+        Private Shared Function Bind(v As Object) As Object
+            If v Is Nothing OrElse (TypeOf v Is String AndAlso CStr(v) = "") Then Return DBNull.Value
+            If Not TypeOf v Is String Then Return v
+            Dim s = CStr(v).Trim(), d As DateTime
+            If Regex.IsMatch(s, "^-?\d+,\d+$") Then Return s.Replace(",", ".")
+            If DateTime.TryParseExact(s, {"d/M/yyyy", "d/M/yyyy H:mm", "d/M/yyyy H:mm:ss"}, CultureInfo.InvariantCulture, DateTimeStyles.None, d) Then Return d
+            Return v
         End Function
 
         ''' A date written in an Oracle format (DD, MM, YYYY, HH24, MI, SS).
@@ -239,7 +250,7 @@ Namespace Global.System.Data.OracleClient
             If m.Success Then Return ToDate(Eval(m.Groups(1).Value, vars), m.Groups(2).Value)
             If Regex.IsMatch(e, "^NULL$", IC) Then Return DBNull.Value
             If e.StartsWith("'") Then Return e.Substring(1, e.Length - 2).Replace("''", "'")
-            If e.StartsWith(":") Then Return If(Parameters(e.Substring(1))?.Value, DBNull.Value)
+            If e.StartsWith(":") Then Return Bind(Parameters(e.Substring(1))?.Value)
             If vars.ContainsKey(e) Then Return vars(e)
             Dim n As Decimal
             If Decimal.TryParse(e, NumberStyles.Float, CultureInfo.InvariantCulture, n) Then Return n
@@ -251,7 +262,7 @@ Namespace Global.System.Data.OracleClient
                 sc.CommandType = CommandType.StoredProcedure
                 If m.Groups(2).Value.Trim() <> "" Then
                     For Each a In SplitArgs(m.Groups(2).Value)
-                        sc.Parameters.Add(New SqlParameter With {.Value = If(Eval(a, vars), DBNull.Value)})
+                        sc.Parameters.Add(New SqlParameter With {.Value = If(Eval(a, vars), DBNull.Value)}).ParameterName = "" ' by position, as PL/SQL passes them
                     Next
                 End If
                 Dim r = sc.ExecuteScalar()

@@ -7,8 +7,8 @@ Module Program
     ' GET: path -> query; its @parameters come from the query string ("" when absent). Answers a JSON array.
     ReadOnly Consultas As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
         {"Seriales", "SELECT serial, co_alma, co_art FROM saSerial WHERE @almacen = '' OR co_alma = @almacen"},
-        {"Articulos", "SELECT a.co_art, a.art_des, a.co_lin, l.lin_des AS nombre_linea, a.tipo, a.tipo_iva, ISNULL(i.porc_vent, 0) AS porcentaje, a.uni_venta, a.equivalencia, a.maneja_serial, a.codigoBarra_Ref, a.codigoBarra_Mod FROM saArticulo a LEFT JOIN saLineaArticulo l ON l.co_lin = a.co_lin LEFT JOIN saImpuesto i ON i.tipo_imp = a.tipo_iva"},
-        {"ListaDePrecio", "SELECT p.co_art, p.co_alma, p.monto, p.incluye_imp, ISNULL(i.porc_vent, 0) AS porcentaje FROM saArtPrecio p JOIN saArticulo a ON a.co_art = p.co_art LEFT JOIN saImpuesto i ON i.tipo_imp = a.tipo_iva WHERE p.co_precio = @tipo_precio AND (@co_alma = '' OR p.co_alma = @co_alma)"},
+        {"Articulos", "SELECT a.co_art, a.art_des, a.co_lin, l.lin_des AS nombre_linea, ISNULL(a.tipo, 'V') AS tipo, a.tipo_iva, ISNULL(i.porc_vent, 0) AS porcentaje, a.uni_venta, ISNULL(a.equivalencia, 1) AS equivalencia, ISNULL(a.maneja_serial, 0) AS maneja_serial, a.codigoBarra_Ref, a.codigoBarra_Mod FROM saArticulo a LEFT JOIN saLineaArticulo l ON l.co_lin = a.co_lin LEFT JOIN saImpuesto i ON i.tipo_imp = a.tipo_iva"},
+        {"ListaDePrecio", "SELECT p.co_art, p.co_alma, p.monto, ISNULL(p.incluye_imp, 0) AS incluye_imp, ISNULL(i.porc_vent, 0) AS porcentaje FROM saArtPrecio p JOIN saArticulo a ON a.co_art = p.co_art LEFT JOIN saImpuesto i ON i.tipo_imp = a.tipo_iva WHERE p.co_precio = @tipo_precio AND (@co_alma = '' OR p.co_alma = @co_alma)"},
         {"Existencia", "SELECT co_art, co_alma, stock FROM saStockAlmacen WHERE @almacen = '' OR co_alma = @almacen"},
         {"Vendedores", "SELECT co_ven, ven_des, inactivo, comisionv FROM saVendedor"},
         {"Almacen", "SELECT co_alma, des_alma FROM saAlmacen"},

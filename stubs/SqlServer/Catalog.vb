@@ -217,7 +217,7 @@ Module Sql
     Function Statements(masked As String, lits As List(Of String)) As List(Of Stmt)
         Dim r As New List(Of Stmt)
         masked = Regex.Replace(masked, "^\s*BEGIN\b(?!\s+TRAN)(.*)\bEND\s*;?\s*$", "$1", RegexOptions.Singleline Or IC)
-        For Each part In masked.Split(";"c)
+        For Each part In SplitSelects(masked).Split(";"c)
             Dim t = Rewrite(part).Trim()
             If t = "" OrElse Regex.IsMatch(t, "^SET\s+\w+\s+(ON|OFF)$", IC) Then Continue For
             Dim names As New List(Of String)
@@ -227,6 +227,24 @@ Module Sql
             r.Add(New Stmt With {.Text = Unmask(t, lits), .Params = names, .Verb = Regex.Match(t, "^\w+").Value.ToUpperInvariant()})
         Next
         Return r
+    End Function
+
+    ''' Ends a statement that begins with SELECT where another SELECT begins outside parentheses
+    ''' (T-SQL needs no ";" between them), unless a UNION, EXCEPT or INTERSECT joins the two.
+    Function SplitSelects(s As String) As String
+        Dim r As New Text.StringBuilder, depth = 0, first = ""
+        For Each m As Match In Regex.Matches(s, "\w+|[^\w]")
+            If m.Value = "(" Then depth += 1
+            If m.Value = ")" Then depth -= 1
+            If m.Value = ";" Then first = ""
+            If depth = 0 AndAlso Regex.IsMatch(m.Value, "^\w+$") Then
+                If first = "SELECT" AndAlso m.Value.Equals("SELECT", StringComparison.OrdinalIgnoreCase) AndAlso
+                    Not Regex.IsMatch(r.ToString(), "\b(UNION|ALL|EXCEPT|INTERSECT)\s*$", IC) Then r.Append(";")
+                If first = "" Then first = m.Value.ToUpperInvariant()
+            End If
+            r.Append(m.Value)
+        Next
+        Return r.ToString()
     End Function
 
     ''' CREATE PROCEDURE name @p type [= default] [OUTPUT], ... AS body; Nothing for other batches.
@@ -287,6 +305,9 @@ Module Sql
         s = Regex.Replace(s, "\bN(?=\x01)", "")
         s = Regex.Replace(s, "\+(?=\s*\x01)|(?<=\x01\d+\x01\s*)\+", "||")
         s = Top(s)
+        ' Nested inner joins (A JOIN B JOIN C ON c1 ON c2): B joins on nothing, c2 joins C's condition.
+        s = Regex.Replace(s, "\bJOIN\s+[\w.\x02""]+(?:\s+(?!ON\b|INNER\b|LEFT\b|JOIN\b)\w+)?\s+(?=(?:INNER\s+)?JOIN\b)", "$0ON 1=1 ", IC)
+        s = Regex.Replace(s, "(\bON\b(?:(?!\b(?:JOIN|WHERE|GROUP|ORDER|ON)\b)[^)])*?)\bON\b", "$1AND", IC Or RegexOptions.Singleline)
         s = Calls(s, "CONVERT", Function(a)
                                     Dim t = Regex.Match(a(0), "^(\w+)\s*(?:\(\s*(\w+)[^)]*\))?$")
                                     Return CastTo(a(1), t.Groups(1).Value, t.Groups(2).Value, If(a.Count > 2, a(2), ""))

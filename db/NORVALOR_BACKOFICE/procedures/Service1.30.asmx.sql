@@ -1,12 +1,3 @@
-CREATE PROCEDURE NORVALOR_POS_InsertOrUpdateAlmacen @CodigoAlmacen NVARCHAR(100), @NombreAlmacen NVARCHAR(100), @FechaCreacion DATE,
-    @FechaModificacion DATE, @Usuario NVARCHAR(100) AS
-UPDATE NORVALOR_SAP_ALMACEN SET NombreAlmacen = @NombreAlmacen, FechaCreacion = @FechaCreacion,
-    FechaModificacion = @FechaModificacion, Usuario = @Usuario
-WHERE CodigoAlmacen = @CodigoAlmacen;
-INSERT INTO NORVALOR_SAP_ALMACEN (CodigoAlmacen, NombreAlmacen, FechaCreacion, FechaModificacion, Usuario)
-SELECT @CodigoAlmacen, @NombreAlmacen, @FechaCreacion, @FechaModificacion, @Usuario
-WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_SAP_ALMACEN WHERE CodigoAlmacen = @CodigoAlmacen)
-GO
 CREATE PROCEDURE NORVALOR_POS_InsertOrUpdateMoneda @CodigoMoneda NVARCHAR(100), @DescripcionMoneda NVARCHAR(100), @FechaCreacion DATE,
     @FechaModificacion DATE, @Usuario NVARCHAR(100) AS
 UPDATE NORVALOR_SAP_MONEDA SET DescripcionMoneda = @DescripcionMoneda, FechaCreacion = @FechaCreacion,

@@ -58,23 +58,6 @@ SELECT '05', @CodArticulo, @Precio5, @PrecioUsd5, @CostoBs, @CodMoneda, @CodigoA
     @Usuario
 WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_SAP_PRECIOS WHERE CodigoListaPrecio = '05' AND CodArticulo = @CodArticulo)
 GO
-CREATE PROCEDURE NORVALOR_POS_InsertOrUpdateExistencia @CodArticulo NVARCHAR(100), @CodigoAlmacen NVARCHAR(100), @Existencia DECIMAL(18,4),
-    @FechaCreacion DATE, @FechaModificacion DATE, @Usuario NVARCHAR(100) AS
-UPDATE NORVALOR_EXISTENCIA SET Existencia = @Existencia, FechaCreacion = @FechaCreacion, FechaModificacion = @FechaModificacion,
-    Usuario = @Usuario
-WHERE CodArticulo = @CodArticulo AND CodigoAlmacen = @CodigoAlmacen;
-INSERT INTO NORVALOR_EXISTENCIA (CodArticulo, CodigoAlmacen, Existencia, FechaCreacion, FechaModificacion, Usuario)
-SELECT @CodArticulo, @CodigoAlmacen, @Existencia, @FechaCreacion, @FechaModificacion, @Usuario
-WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_EXISTENCIA WHERE CodArticulo = @CodArticulo AND CodigoAlmacen = @CodigoAlmacen)
-GO
-CREATE PROCEDURE NORVALOR_POS_InsertOrUpdateImpuesto @CodigoImpuesto NVARCHAR(100), @NombreImpuesto NVARCHAR(100), @PorcImpuesto DECIMAL(18,4),
-    @FechaCreacion DATE, @FechaModificacion DATE, @Usuario NVARCHAR(100) AS
-UPDATE NORVALOR_SAP_IMPUESTOS SET NombreImpuesto = @NombreImpuesto, PorcImpuesto = @PorcImpuesto
-WHERE CodigoImpuesto = @CodigoImpuesto;
-INSERT INTO NORVALOR_SAP_IMPUESTOS (CodigoImpuesto, NombreImpuesto, PorcImpuesto)
-SELECT @CodigoImpuesto, @NombreImpuesto, @PorcImpuesto
-WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_SAP_IMPUESTOS WHERE CodigoImpuesto = @CodigoImpuesto)
-GO
 CREATE PROCEDURE NORVALOR_POS_InsertOrUpdateVendedor @CodigoVendedor NVARCHAR(100), @NombreVendedor NVARCHAR(100), @Activo NVARCHAR(100),
     @FechaCreacion DATE, @FechaModificacion DATE, @Usuario NVARCHAR(100) AS
 UPDATE NORVALOR_SAP_VENDEDOR SET NombreVendedor = @NombreVendedor, Activo = CASE WHEN @Activo = 'True' THEN 1 ELSE 0 END,

@@ -7,7 +7,7 @@ GROUP BY h.CodCaja
 GO
 CREATE PROCEDURE PORTAL_VENTAS_DIARIAS_POR_SUCURSAL @FechaInicio DATETIME, @FechaFinal DATETIME AS
 SELECT c.IDSucursal, c.Sucursal, CAST(h.FechaFactura AS DATE) AS Fecha, COUNT(*) AS Facturas, SUM(h.Total) AS TotalBs,
-    SUM(CASE WHEN h.TasaUSD > 0 THEN h.Total / h.TasaUSD ELSE 0 END) AS TotalOM
+    SUM(CASE WHEN h.TasaUSD > 0 THEN h.Total * 1.0 / h.TasaUSD ELSE 0 END) AS TotalOM
 FROM NORVALOR_FACTURAHDR h JOIN NORVALOR_CAJA_CONSOLIDADO c ON c.CodCaja = h.CodCaja
 WHERE h.FechaFactura >= @FechaInicio AND h.FechaFactura < DATEADD(day, 1, @FechaFinal) AND ISNULL(h.EnEspera, 0) = 0 AND ISNULL(h.Anulado, 0) = 0
 GROUP BY c.IDSucursal, c.Sucursal, CAST(h.FechaFactura AS DATE)
@@ -50,7 +50,7 @@ SELECT ISNULL(SUM(Total), 0) AS TotalBs FROM NORVALOR_FACTURAHDR
 WHERE FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFinal) AND ISNULL(EnEspera, 0) = 0 AND ISNULL(Anulado, 0) = 0
 GO
 CREATE PROCEDURE PORTAL_TOTALOM_GENERAL @FechaInicio DATETIME, @FechaFinal DATETIME AS
-SELECT ISNULL(SUM(CASE WHEN TasaUSD > 0 THEN Total / TasaUSD ELSE 0 END), 0) AS TotalOM FROM NORVALOR_FACTURAHDR
+SELECT ISNULL(SUM(CASE WHEN TasaUSD > 0 THEN Total * 1.0 / TasaUSD ELSE 0 END), 0) AS TotalOM FROM NORVALOR_FACTURAHDR
 WHERE FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFinal) AND ISNULL(EnEspera, 0) = 0 AND ISNULL(Anulado, 0) = 0
 GO
 CREATE PROCEDURE PORTAL_CANTIDAD_ARTIC_VENDIDOS_GLOBAL @FechaInicio DATETIME, @FechaFinal DATETIME AS
@@ -60,7 +60,7 @@ WHERE h.FechaFactura >= @FechaInicio AND h.FechaFactura < DATEADD(day, 1, @Fecha
 GROUP BY l.CodArticulo ORDER BY SUM(l.Cantidad) DESC, l.CodArticulo
 GO
 CREATE PROCEDURE PORTAL_TOTALOM_POR_CAJA @CodigoCaja NVARCHAR(50), @FechaInicio DATETIME, @FechaFinal DATETIME AS
-SELECT ISNULL(SUM(CASE WHEN TasaUSD > 0 THEN Total / TasaUSD ELSE 0 END), 0) AS TotalOM FROM NORVALOR_FACTURAHDR
+SELECT ISNULL(SUM(CASE WHEN TasaUSD > 0 THEN Total * 1.0 / TasaUSD ELSE 0 END), 0) AS TotalOM FROM NORVALOR_FACTURAHDR
 WHERE CodCaja = @CodigoCaja AND FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFinal)
     AND ISNULL(EnEspera, 0) = 0 AND ISNULL(Anulado, 0) = 0
 GO
@@ -72,7 +72,7 @@ WHERE c.IDSucursal = @IdSucursal AND h.FechaFactura >= @FechaInicio AND h.FechaF
 GROUP BY c.CodCaja, c.NomCaja ORDER BY c.CodCaja
 GO
 CREATE PROCEDURE PORTAL_VENTAS_GLOBALES_OM_POR_CAJA @FechaInicio DATETIME, @FechaFinal DATETIME, @IdSucursal NVARCHAR(50) AS
-SELECT c.CodCaja, c.NomCaja, COUNT(*) AS Facturas, SUM(CASE WHEN h.TasaUSD > 0 THEN h.Total / h.TasaUSD ELSE 0 END) AS TotalOM
+SELECT c.CodCaja, c.NomCaja, COUNT(*) AS Facturas, SUM(CASE WHEN h.TasaUSD > 0 THEN h.Total * 1.0 / h.TasaUSD ELSE 0 END) AS TotalOM
 FROM NORVALOR_FACTURAHDR h JOIN NORVALOR_CAJA_CONSOLIDADO c ON c.CodCaja = h.CodCaja
 WHERE c.IDSucursal = @IdSucursal AND h.FechaFactura >= @FechaInicio AND h.FechaFactura < DATEADD(day, 1, @FechaFinal)
     AND ISNULL(h.EnEspera, 0) = 0 AND ISNULL(h.Anulado, 0) = 0

@@ -86,18 +86,18 @@ WHERE h.CodSucursalOrigen = @IdSucursal AND l.TipoMoneda = @DescripMoneda AND IS
     AND h.FechaTransaccion >= @FechaInicio AND h.FechaTransaccion < DATEADD(day, 1, @FechaFinal)
 GO
 CREATE PROCEDURE PORTAL_TOTALPESOS_GENERAL @FechaInicio DATETIME, @FechaFinal DATETIME AS
-SELECT ISNULL(SUM(CASE WHEN TasaCOP > 0 THEN Total / TasaCOP ELSE 0 END), 0) AS TotalPesos FROM NORVALOR_FACTURAHDR
+SELECT ISNULL(SUM(CASE WHEN TasaCOP > 0 THEN Total * 1.0 / TasaCOP ELSE 0 END), 0) AS TotalPesos FROM NORVALOR_FACTURAHDR
 WHERE FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFinal) AND ISNULL(EnEspera, 0) = 0 AND ISNULL(Anulado, 0) = 0
 GO
 CREATE PROCEDURE PORTAL_VENTAS_GLOBALES_OM2_POR_CAJA @FechaInicio DATETIME, @FechaFinal DATETIME, @IdSucursal NVARCHAR(50) AS
-SELECT c.CodCaja, c.NomCaja, COUNT(*) AS Facturas, SUM(CASE WHEN h.TasaEUR > 0 THEN h.Total / h.TasaEUR ELSE 0 END) AS TotalOM2
+SELECT c.CodCaja, c.NomCaja, COUNT(*) AS Facturas, SUM(CASE WHEN h.TasaEUR > 0 THEN h.Total * 1.0 / h.TasaEUR ELSE 0 END) AS TotalOM2
 FROM NORVALOR_FACTURAHDR h JOIN NORVALOR_CAJA_CONSOLIDADO c ON c.CodCaja = h.CodCaja
 WHERE c.IDSucursal = @IdSucursal AND h.FechaFactura >= @FechaInicio AND h.FechaFactura < DATEADD(day, 1, @FechaFinal)
     AND ISNULL(h.EnEspera, 0) = 0 AND ISNULL(h.Anulado, 0) = 0
 GROUP BY c.CodCaja, c.NomCaja ORDER BY c.CodCaja
 GO
 CREATE PROCEDURE PORTAL_TOTALOM2_POR_CAJA @CodigoCaja NVARCHAR(50), @FechaInicio DATETIME, @FechaFinal DATETIME AS
-SELECT ISNULL(SUM(CASE WHEN TasaEUR > 0 THEN Total / TasaEUR ELSE 0 END), 0) AS TotalOM2 FROM NORVALOR_FACTURAHDR
+SELECT ISNULL(SUM(CASE WHEN TasaEUR > 0 THEN Total * 1.0 / TasaEUR ELSE 0 END), 0) AS TotalOM2 FROM NORVALOR_FACTURAHDR
 WHERE CodCaja = @CodigoCaja AND FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFinal)
     AND ISNULL(EnEspera, 0) = 0 AND ISNULL(Anulado, 0) = 0
 GO

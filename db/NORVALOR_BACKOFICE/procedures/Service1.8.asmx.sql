@@ -11,7 +11,7 @@ CREATE PROCEDURE NORVALOR_Update_TRANSACCIONALHDR_RECIBIDO @NDocumento NVARCHAR(
 UPDATE NORVALOR_TRANSACCIONALHDR SET Recibido = 1 WHERE NrodocumentoSap = @NDocumento
 GO
 CREATE PROCEDURE NORVALOR_POS_InsertOrUpdateAlmacen @CodigoAlmacen NVARCHAR(50), @NombreAlmacen NVARCHAR(100),
-    @FechaCreacion DATE = NULL, @FechaModificacion DATE = NULL, @Usuario NVARCHAR(50) = NULL AS
+    @FechaCreacion DATE = NULL, @FechaModificacion DATE = NULL, @Usuario NVARCHAR(50) = NULL, @EsTienda BIT = NULL AS
 UPDATE NORVALOR_SAP_ALMACEN SET NombreAlmacen = @NombreAlmacen, FechaModificacion = @FechaModificacion, Usuario = @Usuario
 WHERE CodigoAlmacen = @CodigoAlmacen;
 INSERT INTO NORVALOR_SAP_ALMACEN (CodigoAlmacen, NombreAlmacen, FechaCreacion, FechaModificacion, Usuario)

@@ -35,8 +35,8 @@ FROM NORVALOR_PARAMETRIZACIONES p
 LEFT JOIN NORVALOR_SAP_LISTAPRECIO l ON l.CodigoListaPrecio = p.CodListaPrecio
 GO
 CREATE PROCEDURE NORVALOR_POS_InsertOrUpdateListaPrecio @CodigoListaPrecio NVARCHAR(50), @NombreListaPrecio NVARCHAR(100), @FechaCreacion DATE,
-    @FechaModificacion DATE, @Usuario NVARCHAR(50), @CodListaBase NVARCHAR(50), @Factor DECIMAL(18,4), @CodMonedaPrimaria NVARCHAR(50),
-    @Bloqueado BIT, @PermiteVenta BIT AS
+    @FechaModificacion DATE, @Usuario NVARCHAR(50), @CodListaBase NVARCHAR(50) = NULL, @Factor DECIMAL(18,4) = NULL, @CodMonedaPrimaria NVARCHAR(50) = NULL,
+    @Bloqueado BIT = NULL, @PermiteVenta BIT = NULL AS
 UPDATE NORVALOR_SAP_LISTAPRECIO SET NombreListaPrecio = @NombreListaPrecio, FechaModificacion = @FechaModificacion, Usuario = @Usuario,
     CodListaBase = @CodListaBase, Factor = @Factor, CodMonedaPrimaria = @CodMonedaPrimaria, Bloqueado = @Bloqueado,
     PermiteVenta = @PermiteVenta

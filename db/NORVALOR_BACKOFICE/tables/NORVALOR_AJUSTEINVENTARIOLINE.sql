@@ -5,5 +5,7 @@ CREATE TABLE NORVALOR_AJUSTEINVENTARIOLINE (
     NomArticulo NVARCHAR(250),
     CodigoAlmacen NVARCHAR(50),
     Existencia DECIMAL(18,4),
-    Diferencia DECIMAL(18,4)
+    Diferencia DECIMAL(18,4),
+    Serial NVARCHAR(50),
+    CodSucursal NVARCHAR(50)
 )

@@ -38,5 +38,8 @@ CREATE TABLE NORVALOR_APERTURACAJA (
     Cerrado BIT,
     FechaCreacion DATETIME,
     FechaModificacion DATETIME,
-    Usuario NVARCHAR(100)
+    Usuario NVARCHAR(100),
+    EnviadoStandAlone BIT,
+    Departamento NVARCHAR(250),
+    UsuarioConectado BIT
 )

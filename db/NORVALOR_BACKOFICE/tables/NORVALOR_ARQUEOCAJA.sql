@@ -35,5 +35,7 @@ CREATE TABLE NORVALOR_ARQUEOCAJA (
     MontoApertura DECIMAL(18,4),
     FechaCreacion DATETIME,
     FechaModificacion DATETIME,
-    Usuario NVARCHAR(100)
+    Usuario NVARCHAR(100),
+    EnviadoStandAlone BIT,
+    UsuarioConectado BIT
 )

@@ -19,5 +19,11 @@ CREATE TABLE NORVALOR_BOVEDAHDR (
     TasaEUR DECIMAL(18,4),
     TasaCOP DECIMAL(18,4),
     CodigoVendedorPOS NVARCHAR(100),
-    NombreVendedorPOS NVARCHAR(100)
+    NombreVendedorPOS NVARCHAR(100),
+    EnviadoStandAlone BIT,
+    AprobadoPor NVARCHAR(250),
+    RecibidoPor NVARCHAR(250),
+    Principal BIT,
+    NCorteX NVARCHAR(250),
+    CorteX BIT
 )

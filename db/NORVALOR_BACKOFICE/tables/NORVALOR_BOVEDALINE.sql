@@ -15,5 +15,8 @@ CREATE TABLE NORVALOR_BOVEDALINE (
     TasaEUR DECIMAL(18,4),
     TasaCOP DECIMAL(18,4),
     CodigoVendedorPOS NVARCHAR(100),
-    NombreVendedorPOS NVARCHAR(100)
+    NombreVendedorPOS NVARCHAR(100),
+    Principal BIT,
+    NCorteX NVARCHAR(250),
+    CorteX BIT
 )

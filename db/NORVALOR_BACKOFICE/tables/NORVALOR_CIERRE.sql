@@ -119,5 +119,7 @@ CREATE TABLE NORVALOR_CIERRE (
     FacturasCredito DECIMAL(18,4),
     TotalFacturaContado DECIMAL(18,4),
     VueltoMerchant DECIMAL(18,4),
-    TasaDeCambio DECIMAL(18,4)
+    TasaDeCambio DECIMAL(18,4),
+    EnviadoConsolidado BIT,
+    EnviadoStandAlone BIT
 )

@@ -118,5 +118,6 @@ CREATE TABLE NORVALOR_CIERRE_X (
     FacturasCredito DECIMAL(18,4),
     TotalFacturaContado DECIMAL(18,4),
     VueltoMerchant DECIMAL(18,4),
-    TasaDeCambio DECIMAL(18,4)
+    TasaDeCambio DECIMAL(18,4),
+    EnviadoStandAlone BIT
 )

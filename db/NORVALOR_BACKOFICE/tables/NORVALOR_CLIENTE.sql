@@ -26,5 +26,12 @@ CREATE TABLE NORVALOR_CLIENTE (
     PtosAcumulados DECIMAL(18,4),
     PtosCambiados DECIMAL(18,4),
     SaldoAcumulado DECIMAL(18,4),
-    FechaUltimaTrans DATETIME
+    FechaUltimaTrans DATETIME,
+    EnviadoConsolidado BIT,
+    Contribuyente NVARCHAR(250),
+    SaldoaFavorBs DECIMAL(18,4),
+    SaldoaFavorUSD DECIMAL(18,4),
+    FechaCreacionCliente DATETIME,
+    FechaModificacionCliente DATETIME,
+    EnviadoStandAlone BIT
 )

@@ -25,5 +25,8 @@ CREATE TABLE NORVALOR_COBROSHDR (
     TasaCOP DECIMAL(18,4),
     NumFactFiscal NVARCHAR(50),
     DocEntryAsiento NVARCHAR(50),
-    NumDocERP NVARCHAR(50)
+    NumDocERP NVARCHAR(50),
+    EnviadoConsolidado BIT,
+    EnviadoStandAlone BIT,
+    LogErrorIntegrador NVARCHAR(250)
 )

@@ -43,5 +43,8 @@ CREATE TABLE NORVALOR_COBROSLINE (
     CodigoTarjeta NVARCHAR(50),
     CodigoBancoFPago NVARCHAR(50),
     CodigoCajaERP NVARCHAR(50),
-    FormaPagoERP NVARCHAR(50)
+    FormaPagoERP NVARCHAR(50),
+    CorteX BIT,
+    NCorteX NVARCHAR(250),
+    IDpagoOM NVARCHAR(250)
 )

@@ -58,5 +58,9 @@ CREATE TABLE NORVALOR_COTIZACIONHDR (
     Procesado BIT,
     DocumentoBase NVARCHAR(50),
     NCotizacion NVARCHAR(50),
-    TipoDescuento NVARCHAR(50)
+    TipoDescuento NVARCHAR(50),
+    EnviadoStandAlone BIT,
+    Entregado BIT,
+    CorteX BIT,
+    NCorteX NVARCHAR(250)
 )

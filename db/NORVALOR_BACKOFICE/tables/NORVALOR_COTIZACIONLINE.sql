@@ -60,5 +60,9 @@ CREATE TABLE NORVALOR_COTIZACIONLINE (
     Precio_UM DECIMAL(18,4),
     PrecioUsd_UM DECIMAL(18,4),
     PrecioUnt_UM DECIMAL(18,4),
-    PrecioUntUSD_UM DECIMAL(18,4)
+    PrecioUntUSD_UM DECIMAL(18,4),
+    Despachado BIT,
+    CantidadPiezasDevueltas DECIMAL(18,4),
+    CorteX BIT,
+    NCorteX NVARCHAR(250)
 )

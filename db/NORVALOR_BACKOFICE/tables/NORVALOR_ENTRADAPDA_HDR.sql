@@ -7,5 +7,6 @@ CREATE TABLE NORVALOR_ENTRADAPDA_HDR (
     WhsCode NVARCHAR(50),
     DocStatus NVARCHAR(50),
     Enviada BIT,
-    EnviadaSAP BIT
+    EnviadaSAP BIT,
+    EnviadoConsolidado BIT
 )

@@ -20,5 +20,6 @@ CREATE TABLE NORVALOR_ENTRADAPDA_LINE (
     TaxCode NVARCHAR(50),
     BinAbs INT,
     ScanEndTime DATETIME,
-    ScanDuration INT
+    ScanDuration INT,
+    CantEnviada DECIMAL(18,4)
 )

@@ -67,5 +67,8 @@ CREATE TABLE NORVALOR_FACTURAHDR (
     NoFiscal BIT,
     NCorteX NVARCHAR(100),
     EsperaPermanente BIT,
-    NumDocERP NVARCHAR(50)
+    NumDocERP NVARCHAR(50),
+    EnviadoConsolidado BIT,
+    LogErrorIntegrador NVARCHAR(250),
+    CorteX BIT
 )

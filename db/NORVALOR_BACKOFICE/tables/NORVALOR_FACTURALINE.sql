@@ -65,5 +65,8 @@ CREATE TABLE NORVALOR_FACTURALINE (
     PrecioUsd_UM DECIMAL(18,4),
     PrecioUnt_UM DECIMAL(18,4),
     PrecioUntUSD_UM DECIMAL(18,4),
-    NoFiscal BIT
+    NoFiscal BIT,
+    CantidadPiezasDevueltas DECIMAL(18,4),
+    CorteX BIT,
+    NCorteX NVARCHAR(250)
 )

@@ -24,5 +24,6 @@ CREATE TABLE NORVALOR_MOVIMIENTOS_BOVEDAHDR (
     Anulado NVARCHAR(100),
     NReferencia NVARCHAR(100),
     HoraEmision TIME,
-    FechaAnulacion DATETIME
+    FechaAnulacion DATETIME,
+    EnviadoConsolidado BIT
 )

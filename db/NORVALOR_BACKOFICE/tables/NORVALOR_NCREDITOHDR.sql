@@ -65,5 +65,9 @@ CREATE TABLE NORVALOR_NCREDITOHDR (
     PorcRetencion DECIMAL(18,4),
     Impreso BIT,
     NumDocERP NVARCHAR(50),
-    LogErrorIntegrador NVARCHAR(4000)
+    LogErrorIntegrador NVARCHAR(4000),
+    EnviadoConsolidado BIT,
+    CorteX BIT,
+    NCorteX NVARCHAR(250),
+    EnviadoStandAlone BIT
 )

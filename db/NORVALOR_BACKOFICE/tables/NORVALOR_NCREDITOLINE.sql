@@ -59,5 +59,10 @@ CREATE TABLE NORVALOR_NCREDITOLINE (
     PrecioUntUSD_UM DECIMAL(18,4),
     Despachado BIT,
     Ubicacion NVARCHAR(50),
-    Impreso BIT
+    Impreso BIT,
+    PorcComisionVend DECIMAL(18,4),
+    ComisionVendedor DECIMAL(18,4),
+    PorcComisionEncarg DECIMAL(18,4),
+    ComisionEncarg DECIMAL(18,4),
+    CodVendedorPOS NVARCHAR(250)
 )

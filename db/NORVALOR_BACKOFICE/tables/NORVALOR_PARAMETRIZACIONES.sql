@@ -96,5 +96,7 @@ CREATE TABLE NORVALOR_PARAMETRIZACIONES (
     TeoricoVisible BIT,
     RFID BIT,
     NumDocConsPOS INT,
-    NumCobroConsPOS INT
+    NumCobroConsPOS INT,
+    CodListaBs NVARCHAR(50) DEFAULT '',
+    BotonReimpresion BIT
 )

@@ -21,5 +21,7 @@ CREATE TABLE NORVALOR_RECIBOCOBROHDR (
     TasaCOP DECIMAL(18,4),
     FechaCreacion DATE,
     FechaModificacion DATE,
-    Hora TIME
+    Hora TIME,
+    EnviadoConsolidado BIT,
+    EnviadoStandAlone BIT
 )

@@ -22,5 +22,8 @@ CREATE TABLE NORVALOR_REINTEGROHDR (
     FechaCreacion DATE,
     FechaModificacion DATE,
     Orden INT,
-    Error NVARCHAR(250)
+    Error NVARCHAR(250),
+    EnviadoConsolidado BIT,
+    CorteX BIT,
+    NCorteX NVARCHAR(250)
 )

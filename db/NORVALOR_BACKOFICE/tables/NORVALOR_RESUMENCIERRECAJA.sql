@@ -12,5 +12,6 @@ CREATE TABLE NORVALOR_RESUMENCIERRECAJA (
     TotalNCreditoHDR INT,
     TotalNCreditoLINE INT,
     EnviadoASAP BIT,
-    EnviadoStandAlone BIT
+    EnviadoStandAlone BIT,
+    EnviadoConsolidado BIT
 )

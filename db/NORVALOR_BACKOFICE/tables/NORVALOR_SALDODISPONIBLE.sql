@@ -8,5 +8,6 @@ CREATE TABLE NORVALOR_SALDODISPONIBLE (
     FechaCreacion DATE,
     FechaModificacion DATE,
     Usuario NVARCHAR(100),
-    EnviadoASAP BIT
+    EnviadoASAP BIT,
+    EnviadoConsolidado BIT
 )

@@ -4,5 +4,12 @@ CREATE TABLE NORVALOR_TRANSACCIONAL_ENTREGAHDR (
     CodigoAlmacen NVARCHAR(50),
     Recibido BIT,
     EnviadoASAP BIT,
-    Rechazado BIT
+    Rechazado BIT,
+    EnviadoConsolidado BIT,
+    TipoDocumento NVARCHAR(250),
+    StatusDocumento NVARCHAR(250),
+    FechaCreacion DATE,
+    FechaModificacion DATE,
+    SucursalDestino NVARCHAR(250),
+    Usuario NVARCHAR(250)
 )

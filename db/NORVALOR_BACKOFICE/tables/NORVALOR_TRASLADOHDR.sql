@@ -11,5 +11,10 @@ CREATE TABLE NORVALOR_TRASLADOHDR (
     TotalCostoOM DECIMAL(18,4),
     Enviado BIT,
     Recibido BIT,
-    EnviadoASAP BIT
+    EnviadoASAP BIT,
+    NoDocVista NVARCHAR(50),
+    Periodo NVARCHAR(50),
+    CorreoEnviado BIT,
+    LogError NVARCHAR(250),
+    Observacion NVARCHAR(250)
 )

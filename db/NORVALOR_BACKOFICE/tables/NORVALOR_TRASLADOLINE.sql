@@ -6,5 +6,10 @@ CREATE TABLE NORVALOR_TRASLADOLINE (
     Cantidad DECIMAL(18,4),
     Precio DECIMAL(18,4),
     Estado BIT,
-    Lote NVARCHAR(50)
+    Lote NVARCHAR(50),
+    Clase NVARCHAR(50),
+    Categoria NVARCHAR(50),
+    Serial NVARCHAR(50),
+    Imei NVARCHAR(50),
+    CodAlterArticulo NVARCHAR(50)
 )

@@ -20,5 +20,7 @@ CREATE TABLE NORVALOR_VALESHDR (
     TasaEUR DECIMAL(18,4),
     CodTenedorV NVARCHAR(100),
     NomTenedorV NVARCHAR(100),
-    ComentarioVale NVARCHAR(250)
+    ComentarioVale NVARCHAR(250),
+    EnviadoConsolidado BIT,
+    ComentarioValeFactura NVARCHAR(250)
 )

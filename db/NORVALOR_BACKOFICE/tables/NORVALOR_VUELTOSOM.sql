@@ -18,5 +18,7 @@ CREATE TABLE NORVALOR_VUELTOSOM (
     TasaEUR DECIMAL(18,4),
     TasaCOP DECIMAL(18,4),
     NumLinea INT,
-    NumFactFiscal NVARCHAR(50)
+    NumFactFiscal NVARCHAR(50),
+    CorteX BIT,
+    NCorteX NVARCHAR(250)
 )

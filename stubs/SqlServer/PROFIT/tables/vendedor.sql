@@ -1,6 +1,6 @@
 CREATE TABLE vendedor (
     co_ven NVARCHAR(30),
     ven_des NVARCHAR(100),
-    condic NVARCHAR(30),
+    condic BIT,
     comisionv DECIMAL(18,4)
 )

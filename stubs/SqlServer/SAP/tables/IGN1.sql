@@ -8,5 +8,6 @@ CREATE TABLE [IGN1] (
     Quantity numeric(19,6),
     WhsCode nvarchar(8),
     UomCode nvarchar(20),
-    NumPerMsr numeric(19,6)
+    NumPerMsr numeric(19,6),
+    DocDate datetime
 )

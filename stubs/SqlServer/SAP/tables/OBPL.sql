@@ -3,5 +3,6 @@
 CREATE TABLE [OBPL] (
     BPLId int NOT NULL PRIMARY KEY,
     BPLName nvarchar(100),
-    U_IP_POS nvarchar(254)
+    U_IP_POS nvarchar(254),
+    DflWhs nvarchar(8)
 )

@@ -25,5 +25,6 @@ CREATE TABLE OINV (
     U_Destino  nvarchar(50),
     U_NumFacturaPOS nvarchar(50),
     U_NumDocConsPOS nvarchar(50),
-    U_CodCaja  nvarchar(50)
+    U_CodCaja  nvarchar(50),
+    BPLName    nvarchar(100)
 )

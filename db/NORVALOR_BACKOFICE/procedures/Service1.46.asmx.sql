@@ -1,0 +1,10 @@
+CREATE PROCEDURE sp_NORVALOR_NOTACREDITO_SelectConsolidado @NumNota NVARCHAR(250), @CodCaja NVARCHAR(250), @CodApertura NVARCHAR(250) AS
+SELECT * FROM NORVALOR_NCREDITOHDR WHERE NumNota = @NumNota AND CodCaja = @CodCaja AND CodApertura = @CodApertura;
+SELECT * FROM NORVALOR_NCREDITOLINE WHERE NumNota = @NumNota AND CodCaja = @CodCaja ORDER BY NumLineas
+GO
+CREATE PROCEDURE sp_NORVALOR_NCHDR_Existe_Consolidado @NumNC NVARCHAR(250), @CodCaja NVARCHAR(250), @CodApertura NVARCHAR(250), @IDSucursal NVARCHAR(250) AS
+SELECT NumNota FROM NORVALOR_NCREDITOHDR_CONSOLIDADO WHERE NumNota = @NumNC AND CodCaja = @CodCaja AND CodApertura = @CodApertura AND IDSucursal = @IDSucursal
+GO
+CREATE PROCEDURE NORVALOR_UpdateNCEnviadoASAPConsolidado @NumNota NVARCHAR(250), @CodCaja NVARCHAR(250), @CodApertura NVARCHAR(250) AS
+UPDATE NORVALOR_NCREDITOHDR SET EnviadoConsolidado = 1 WHERE NumNota = @NumNota AND CodCaja = @CodCaja AND CodApertura = @CodApertura
+GO

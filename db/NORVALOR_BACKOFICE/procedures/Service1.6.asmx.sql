@@ -1,0 +1,81 @@
+-- Procedures that the web methods of src/Service1.6.asmx.vb call (NAF articles, stock, prices, accounts).
+
+-- One NAF article into the POS master, its price in the list it names.
+CREATE PROCEDURE NORVALOR_POS_InsertOrUpdateArticulosOracle @CodArticulo NVARCHAR(100),
+    @NomArticulo NVARCHAR(100),
+    @GrpArticulo NVARCHAR(100),
+    @ListaPrecio NVARCHAR(100),
+    @CodBarra NVARCHAR(100),
+    @CodigoAlmacenDefault NVARCHAR(100),
+    @Existencia DECIMAL(18,4),
+    @Estatus BIT,
+    @Impuesto NVARCHAR(100),
+    @Exento BIT,
+    @UMVenta NVARCHAR(100),
+    @FactorUM DECIMAL(18,4),
+    @Pesable NVARCHAR(100),
+    @TIPO_DIST INT,
+    @CANTVENT_AUT INT,
+    @Precio DECIMAL(18,4),
+    @PrecioUsd DECIMAL(18,4),
+    @FechaCreacion DATE,
+    @FechaModificacion DATE,
+    @Usuario NVARCHAR(100),
+    @NomGrpArticulo NVARCHAR(100),
+    @PorcDescAuto NVARCHAR(100),
+    @ArtInv BIT,
+    @ArtVent BIT,
+    @ArtCompra BIT,
+    @Bloqueado BIT,
+    @Cod_Clase NVARCHAR(100),
+    @Cod_Categoria NVARCHAR(100),
+    @Categoria NVARCHAR(100),
+    @NomCategoria NVARCHAR(100),
+    @Tipo NVARCHAR(100),
+    @NomTipo NVARCHAR(100),
+    @Composicion NVARCHAR(100),
+    @NomComposicion NVARCHAR(100),
+    @FormGeom NVARCHAR(100),
+    @NomFormGeom NVARCHAR(100),
+    @Textura NVARCHAR(100),
+    @NomTextura NVARCHAR(100),
+    @DescAdicional NVARCHAR(100),
+    @Color NVARCHAR(100),
+    @NomColor NVARCHAR(100),
+    @Medida NVARCHAR(100),
+    @UndMedida NVARCHAR(100),
+    @CBM NVARCHAR(100),
+    @Disponible BIT,
+    @Serial NVARCHAR(100),
+    @HasIMEI BIT,
+    @IdSubgrupo NVARCHAR(100),
+    @Subgrupo NVARCHAR(100),
+    @Departamento NVARCHAR(100),
+    @Marca NVARCHAR(100),
+    @NomMarca NVARCHAR(100),
+    @Perecedero BIT,
+    @Lote NVARCHAR(100),
+    @FechaExpiracion DATE,
+    @CostoUSD DECIMAL(18,4),
+    @CostoBs DECIMAL(18,4),
+    @AlicuotaTransporte DECIMAL(18,4),
+    @AlicuotaImpuesto DECIMAL(18,4),
+    @AlicuotaOtros DECIMAL(18,4),
+    @CostoUnitarioTotalBs DECIMAL(18,4),
+    @CostoUnitarioTotalOM DECIMAL(18,4),
+    @IDGrpUndMedida NVARCHAR(100),
+    @UMCompra NVARCHAR(100),
+    @FactorUMCompra DECIMAL(18,4),
+    @CodMoneda NVARCHAR(100) AS
+UPDATE NORVALOR_SAP_ARTICULO SET NomArticulo = @NomArticulo, GrpArticulo = @GrpArticulo, ListaPrecio = @ListaPrecio, CodBarra = @CodBarra, CodigoAlmacenDefault = @CodigoAlmacenDefault, Existencia = @Existencia, Estatus = @Estatus, Impuesto = @Impuesto, Exento = @Exento, UMVenta = @UMVenta, FactorUM = @FactorUM, Pesable = @Pesable, TIPO_DIST = @TIPO_DIST, CANTVENT_AUT = @CANTVENT_AUT, Precio = @Precio, PrecioUsd = @PrecioUsd, FechaModificacion = @FechaModificacion, Usuario = @Usuario, NomGrpArticulo = @NomGrpArticulo, PorcDescAuto = @PorcDescAuto, ArtInv = @ArtInv, ArtVent = @ArtVent, ArtCompra = @ArtCompra, Bloqueado = @Bloqueado, Cod_Clase = @Cod_Clase, Cod_Categoria = @Cod_Categoria, Categoria = @Categoria, NomCategoria = @NomCategoria, Tipo = @Tipo, NomTipo = @NomTipo, Composicion = @Composicion, NomComposicion = @NomComposicion, FormGeom = @FormGeom, NomFormGeom = @NomFormGeom, Textura = @Textura, NomTextura = @NomTextura, DescAdicional = @DescAdicional, Color = @Color, NomColor = @NomColor, Medida = @Medida, UndMedida = @UndMedida, CBM = @CBM, Disponible = @Disponible, Serial = @Serial, HasIMEI = @HasIMEI, IdSubgrupo = @IdSubgrupo, Subgrupo = @Subgrupo, Departamento = @Departamento, Marca = @Marca, NomMarca = @NomMarca, Perecedero = @Perecedero, Lote = @Lote, FechaExpiracion = @FechaExpiracion, CostoUSD = @CostoUSD, CostoBs = @CostoBs, AlicuotaTransporte = @AlicuotaTransporte, AlicuotaImpuesto = @AlicuotaImpuesto, AlicuotaOtros = @AlicuotaOtros, CostoUnitarioTotalBs = @CostoUnitarioTotalBs, CostoUnitarioTotalOM = @CostoUnitarioTotalOM, IDGrpUndMedida = @IDGrpUndMedida, UMCompra = @UMCompra, FactorUMCompra = @FactorUMCompra, CodMoneda = @CodMoneda
+WHERE CodArticulo = @CodArticulo;
+INSERT INTO NORVALOR_SAP_ARTICULO (CodArticulo, NomArticulo, GrpArticulo, ListaPrecio, CodBarra, CodigoAlmacenDefault, Existencia, Estatus, Impuesto, Exento, UMVenta, FactorUM, Pesable, TIPO_DIST, CANTVENT_AUT, Precio, PrecioUsd, FechaCreacion, FechaModificacion, Usuario, NomGrpArticulo, PorcDescAuto, ArtInv, ArtVent, ArtCompra, Bloqueado, Cod_Clase, Cod_Categoria, Categoria, NomCategoria, Tipo, NomTipo, Composicion, NomComposicion, FormGeom, NomFormGeom, Textura, NomTextura, DescAdicional, Color, NomColor, Medida, UndMedida, CBM, Disponible, Serial, HasIMEI, IdSubgrupo, Subgrupo, Departamento, Marca, NomMarca, Perecedero, Lote, FechaExpiracion, CostoUSD, CostoBs, AlicuotaTransporte, AlicuotaImpuesto, AlicuotaOtros, CostoUnitarioTotalBs, CostoUnitarioTotalOM, IDGrpUndMedida, UMCompra, FactorUMCompra, CodMoneda)
+SELECT @CodArticulo, @NomArticulo, @GrpArticulo, @ListaPrecio, @CodBarra, @CodigoAlmacenDefault, @Existencia, @Estatus, @Impuesto, @Exento, @UMVenta, @FactorUM, @Pesable, @TIPO_DIST, @CANTVENT_AUT, @Precio, @PrecioUsd, @FechaCreacion, @FechaModificacion, @Usuario, @NomGrpArticulo, @PorcDescAuto, @ArtInv, @ArtVent, @ArtCompra, @Bloqueado, @Cod_Clase, @Cod_Categoria, @Categoria, @NomCategoria, @Tipo, @NomTipo, @Composicion, @NomComposicion, @FormGeom, @NomFormGeom, @Textura, @NomTextura, @DescAdicional, @Color, @NomColor, @Medida, @UndMedida, @CBM, @Disponible, @Serial, @HasIMEI, @IdSubgrupo, @Subgrupo, @Departamento, @Marca, @NomMarca, @Perecedero, @Lote, @FechaExpiracion, @CostoUSD, @CostoBs, @AlicuotaTransporte, @AlicuotaImpuesto, @AlicuotaOtros, @CostoUnitarioTotalBs, @CostoUnitarioTotalOM, @IDGrpUndMedida, @UMCompra, @FactorUMCompra, @CodMoneda
+WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_SAP_ARTICULO WHERE CodArticulo = @CodArticulo);
+UPDATE NORVALOR_SAP_PRECIOS SET PrecioBs = @Precio, PrecioUSD = @PrecioUsd, Costo = @CostoBs, CodMoneda = @CodMoneda,
+    CodigoAlmacen = @CodigoAlmacenDefault, FechaModificacion = @FechaModificacion, Usuario = @Usuario
+WHERE CodigoListaPrecio = @ListaPrecio AND CodArticulo = @CodArticulo;
+INSERT INTO NORVALOR_SAP_PRECIOS (CodigoListaPrecio, CodArticulo, PrecioBs, PrecioUSD, Costo, CodMoneda, CodigoAlmacen, FechaCreacion, FechaModificacion, Usuario)
+SELECT @ListaPrecio, @CodArticulo, @Precio, @PrecioUsd, @CostoBs, @CodMoneda, @CodigoAlmacenDefault, @FechaCreacion, @FechaModificacion, @Usuario
+WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_SAP_PRECIOS WHERE CodigoListaPrecio = @ListaPrecio AND CodArticulo = @CodArticulo)
+GO

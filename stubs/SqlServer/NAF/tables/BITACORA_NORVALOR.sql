@@ -1,0 +1,7 @@
+-- NAF ERP (Oracle) table BITACORA_NORVALOR, as the SQL Server stand-in keeps it for WSPOS tests and local runs.
+CREATE TABLE BITACORA_NORVALOR (
+    CENTROD NVARCHAR(100),
+    FECHA_NORVALOR DATETIME,
+    PROCESO NVARCHAR(100),
+    MENSAJE NVARCHAR(100)
+);

@@ -1,0 +1,120 @@
+Imports System.Data.SqlClient
+
+''' <summary>
+''' The NAF ERP (Oracle, here its stand-in catalog NAF) through the started service: transfers sent
+''' through its package, POS documents written into its tables and read back, stock and offers
+''' taken from it.
+''' </summary>
+<Collection("Servicio")>
+Public Class NafTests
+
+    Private Shared Function Nuevo(Prefijo As String) As String
+        Return Prefijo & Guid.NewGuid().ToString("N").Substring(0, 8).ToUpperInvariant()
+    End Function
+
+    ''' <summary>Runs SQL on the NAF catalog, as only NAF itself writes there.</summary>
+    Private Shared Function Naf(Sql As String, ParamArray Valores() As Object) As Object
+        Using Cn As New SqlConnection("Data Source=127.0.0.1,1433;Initial Catalog=NAF;User ID=wspos;Password=wspos")
+            Cn.Open()
+            Using Cmd As New SqlCommand(Sql, Cn)
+                For i As Integer = 0 To Valores.Length - 1
+                    Cmd.Parameters.AddWithValue("@p" & i, Valores(i))
+                Next
+                Return Cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+    ''' <summary>The JSON a Get...Oracle method answers, read with the service's own Json.NET.</summary>
+    Private Shared Function Tabla(Json As String) As DataTable
+        Dim Conversor As Type = Reflection.Assembly.LoadFrom(IO.Path.Combine(Servicio.Raiz, "src", "bin", "Newtonsoft.Json.dll")).GetType("Newtonsoft.Json.JsonConvert")
+        Return CType(Conversor.GetMethod("DeserializeObject", {GetType(String), GetType(Type)}).Invoke(Nothing, {Json, GetType(DataSet)}), DataSet).Tables("TABLA")
+    End Function
+
+    ''' <summary>A store transfer: saved in the POS, sent to NAF's package header, lines and close.</summary>
+    Private Shared Function Traslado(Documento As String) As DataSet
+        Assert.NotNull(Servicio.Llamar("InsertTrasladoOficinaHDR", "NDocumento", Documento, "CodAlmOrigen", "N6A", "NomAlmOrigen", "Tienda",
+            "CodAlDestino", "N6O", "NomDestino", "Oficina", "Fecha", Date.Today, "Enviado", False, "CodSucursalOrigen", "N6",
+            "CodSucursalDestino", "01", "Recibido", False, "CorreoEnviado", False, "LogError", "", "EnviadoaSAP", False, "Observacion", "Prueba"))
+        For i As Integer = 1 To 2
+            Servicio.Llamar("InsertTrasladoOficinaLINE", "CodArticulo", "N6ART" & i, "NomArticulo", "Articulo " & i, "Cantidad", i * 2, "Precio", 2.5D,
+                "Estado", True, "NDocumento", Documento, "Id", i, "Serial", "", "Imei", "", "Disponible", True, "Serializado", False,
+                "EstadoDestino", False, "EstadoOrigen", True, "CodSucursalDestino", "01", "CodSucursalOrigen", "N6", "CodAlmOrigen", "N6A",
+                "CodAlDestino", "N6O", "Clase", "C1", "Categoria", "K1", "NArticulo", "N6ART" & i, "CodAlterArticulo", "ALT" & i)
+        Next
+        Return Servicio.ComoDataSet(Servicio.Llamar("GetRegistrosTrasladoOficina", "Solicitud", "", "Ndocumento", Documento))
+    End Function
+
+    <Fact>
+    Public Sub UnTrasladoDeTiendaLlegaANafPorSuPaquete()
+        Dim Documento As String = Nuevo("N6T")
+        Dim Datos As DataSet = Traslado(Documento)
+        Assert.Equal(2, Datos.Tables("LINE").Rows.Count)
+
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateTrasladoOracle", "Datos", Datos).Value)
+        Assert.Equal("EVD", Naf("SELECT ESTADO FROM ARINTE WHERE NO_DOC_VISTA = @p0", Documento))
+        Dim Lineas As DataTable = Tabla(Servicio.Llamar("GettrasladoRenglonesOracle", "DocEntry", Documento).Value)
+        Assert.Equal({"N6ART1", "N6ART2"}, Lineas.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("NO_ARTI"))).OrderBy(Function(x) x).ToArray())
+        Assert.Equal(4D, Lineas.Select("NO_ARTI = 'N6ART2'")(0)("CANTIDAD"))
+
+        ' Sent again, the package refuses the header and no line goes.
+        Assert.Equal("Ha ocurrido un error actualizando la cabecera del traslado(El traslado " & Documento & " ya existe)",
+                     Servicio.Llamar("CreateTrasladoOracle", "Datos", Datos).Value)
+    End Sub
+
+    <Fact>
+    Public Sub UnaFacturaEnviadaANafSeSumaSeLeeYSeBorra()
+        Dim Centro As String = Nuevo("C").Substring(0, 6)
+        For Each Doc In {New With {.Mov = Centro & "F1", .Tipo = "FA", .Total = "116,50"}, New With {.Mov = Centro & "D1", .Tipo = "DV", .Total = "16,50"}}
+            Assert.Equal("SUCCESSFULL", Servicio.Llamar("INSERT_PVHENCABEZADO_ORACLE", "NO_CIA", "01", "NO_TRANSA_MOV", Doc.Mov, "CENTROD", Centro,
+                "TIPO_DOC", Doc.Tipo, "NO_FISICO", Doc.Mov, "NOMBRE_CLIENTE", "Cliente N6", "TOTAL_BRUTO", "100,50", "TOTAL_IMP", "16",
+                "TOTAL", Doc.Total, "FECHA", Date.Today.ToString("dd/MM/yyyy")).Value)
+        Next
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("INSERT_PVHLINEAS_ORACLE", "NO_CIA", "01", "NO_TRANSA_MOV", Centro & "F1", "LINEA", "1",
+            "NO_ARTI", "N6ART1", "CANTIDAD", "2", "PRECIO", "50,25").Value)
+
+        Dim Hoy As String = Date.Today.ToString("yyyyMMdd")
+        Dim Facturas As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetDatosFacturasOracle", "CodSucursal", Centro, "Desde", Hoy, "Hasta", Hoy))
+        Assert.Equal(2, Facturas.Tables("TABLA").Rows.Count)
+        Assert.Equal(100D, CDec(Facturas.Tables("TABLA2").Rows(0)("TOTAL"))) ' the return subtracts
+        Assert.Equal(100.5D, CDec(Facturas.Tables("TABLA2").Rows(0)("TOTAL_BRUTO"))) ' only invoices
+        Dim Lineas As DataTable = Servicio.ComoDataSet(Servicio.Llamar("GetDatosFacturaEspecificaOracle", "NFactura", Centro & "F1")).Tables(0)
+        Assert.Equal(50.25D, CDec(Lineas.Rows(0)("PRECIO")))
+
+        Assert.Equal("true", Servicio.Llamar("DocumentoPVHEncabezadoExiste", "NO_TRANSA_MOV", Centro & "F1").Value)
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("BorrarDocumentoPVHEncabezado", "NO_TRANSA_MOV", Centro & "F1").Value)
+        Assert.Equal("false", Servicio.Llamar("DocumentoPVHEncabezadoExiste", "NO_TRANSA_MOV", Centro & "F1").Value)
+        Assert.Equal(0, Servicio.ComoDataSet(Servicio.Llamar("GetDatosFacturaEspecificaOracle", "NFactura", Centro & "F1")).Tables(0).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub LaExistenciaDeNafPasaAlPos()
+        Dim Almacen As String = Nuevo("B"), Articulo As String = Nuevo("N6X")
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("INSERT_ARINMA_ORACLE", "NO_CIA", "01", "BODEGA", Almacen, "NO_ARTI", Articulo,
+            "SAL_ANT_UN", "10", "COMP_UN", "5,5", "OTRS_UN", "0", "VENT_UN", "3", "CONS_UN", "0").Value)
+        Dim Stock As DataTable = Tabla(Servicio.Llamar("GetExistenciaOracle", "almacen", Almacen).Value)
+        Assert.Equal(12.5D, CDec(Stock.Rows(0)("existencia")))
+
+        Dim Datos As New DataSet
+        Datos.Tables.Add(Stock.Copy())
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("SincronizarExistenciaOracleAll", "TipoConexion", "", "UrlERP", "", "Datos", Datos).Value)
+        Dim Pos As DataTable = Servicio.ComoDataSet(Servicio.Llamar("VerificarExistencias", "CodArticulo", Articulo)).Tables(0)
+        Assert.Equal(Almacen, Pos.Rows(0)("CodigoAlmacen"))
+        Assert.Equal(12.5D, CDec(Pos.Rows(0)("Existencia")))
+    End Sub
+
+    <Fact>
+    Public Sub UnaOfertaDeNafSeMarcaProcesadaUnaVez()
+        Dim Centro As String = Nuevo("O").Substring(0, 6)
+        Naf("INSERT INTO PVENCABEZADO_OFERTA_NORVALOR (NO_CIA, CENTROD, COD_OFERTA, DESCRIPCION, PORCENTAJE, IND_PROCESADO) VALUES ('01', @p0, 'OF1', 'Oferta', 10, 'N')", Centro)
+        Naf("INSERT INTO PVDETALLE_OFERTA_NORVALOR (NO_CIA, CENTROD, COD_OFERTA, NO_ARTI, TIPO_ACCION, IND_PROCESADO) VALUES ('01', @p0, 'OF1', 'N6ART1', 'A', 'N')", Centro)
+        Assert.Equal(1, Servicio.ComoDataSet(Servicio.Llamar("GetPromocionesNAFHDR", "CodSucursal", Centro)).Tables(0).Rows.Count)
+        Assert.Equal(1, Servicio.ComoDataSet(Servicio.Llamar("GetPromocionesNAFDetalles", "CodSucursal", Centro)).Tables(0).Rows.Count)
+
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("UpdatePromocionOracle", "Sucursal", Centro, "CodOferta", "OF1").Value)
+        Assert.Equal(0, Servicio.ComoDataSet(Servicio.Llamar("GetPromocionesNAFHDR", "CodSucursal", Centro)).Tables(0).Rows.Count)
+        Assert.Equal(0, Servicio.ComoDataSet(Servicio.Llamar("GetPromocionesNAFDetalles", "CodSucursal", Centro)).Tables(0).Rows.Count)
+        Assert.Equal("Ha ocurrido un error actualizando la promocion (No existe la oferta OF9)('01', '" & Centro & "','OF9')",
+                     Servicio.Llamar("UpdatePromocionOracle", "Sucursal", Centro, "CodOferta", "OF9").Value)
+    End Sub
+End Class

@@ -1,0 +1,125 @@
+''' <summary>
+''' SAP Business One sync and integrator: what only SAP writes goes into the SAP catalog directly;
+''' the service reads it, copies it into the POS, moves POS stock and clears the integrator queues.
+''' </summary>
+<Collection("Servicio")>
+Public Class SapSincronizacionTests
+
+    Private Shared Numero As Integer = CInt(Date.Now.Ticks \ 10000000 Mod 100000000) * 10
+
+    ''' <summary>A SAP document number no earlier run has used.</summary>
+    Private Shared Function Nuevo() As Integer
+        Numero += 1
+        Return Numero
+    End Function
+
+    ''' <summary>Runs one parameterized statement (@p0, @p1, ...) on SAP's own database.</summary>
+    Private Shared Sub EnSap(Sql As String, ParamArray Valores() As Object)
+        Using Cn As New SqlClient.SqlConnection("Data Source=127.0.0.1,1433;Initial Catalog=SAP;User ID=wspos;Password=wspos")
+            Cn.Open()
+            Dim Cmd As New SqlClient.SqlCommand(Sql, Cn)
+            For i As Integer = 0 To Valores.Length - 1
+                Cmd.Parameters.AddWithValue("@p" & i, Valores(i))
+            Next
+            Cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Private Shared Function Tablas(Metodo As String, ParamArray Argumentos() As Object) As DataSet
+        Return Servicio.ComoDataSet(Servicio.Llamar(Metodo, Argumentos))
+    End Function
+
+    ''' <summary>The POS stock of an article in one warehouse, 0 when it has none.</summary>
+    Private Shared Function Existencia(Articulo As String, Almacen As String) As Decimal
+        Dim Datos As DataSet = Tablas("GetExistenciasSucursales", "CodArticulo", Articulo)
+        If Datos.Tables.Count = 0 Then Return 0
+        For Each Fila As DataRow In Datos.Tables(0).Rows
+            If CStr(Fila("CodigoAlmacen")) = Almacen Then Return CDec(Fila("Existencia"))
+        Next
+        Return 0
+    End Function
+
+    ''' <summary>Company settings with at least one POS warehouse, as the article sync needs them.</summary>
+    Private Shared Sub Ajustes()
+        Dim Datos As DataSet = Tablas("GetParametrizacionSelectAll")
+        If Datos.Tables(0).Rows.Count > 0 AndAlso Datos.Tables(1).Rows.Count > 0 Then Return
+        For Each T As DataTable In {Datos.Tables(0), Datos.Tables(1)}
+            If T.Rows.Count > 0 Then Continue For
+            Dim Fila As DataRow = T.Rows.Add()
+            For Each C As DataColumn In T.Columns
+                Fila(C) = If(C.DataType Is GetType(String), "", If(C.DataType Is GetType(Boolean), CObj(False), If(C.DataType Is GetType(Date), CObj(Date.Today), CObj(0))))
+            Next
+        Next
+        If Datos.Tables(1).Rows(0)("CodigoAlmacen") = "" Then Datos.Tables(1).Rows(0)("CodigoAlmacen") = "S5W"
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateParametrizaciones", "Usuario", "T", "DatosParametrizacion", Datos).Value)
+    End Sub
+
+    <Fact>
+    Public Sub LosArticulosYCodigosDeBarraDeSapPasanAlPos()
+        Ajustes()
+        Dim n As Integer = Nuevo(), Articulo As String = "S5A" & n, Barra As String = "S5B" & n
+        EnSap("INSERT INTO OITM (ItemCode, ItemName, ItmsGrpCod, TaxCodeAR, InvntItem, SellItem, PrchseItem, frozenFor, ManSerNum, UgpEntry, FirmCode, U_PRECIOFIJO) VALUES (@p0, 'Tornillo S5', 95, 'IVA', 'Y', 'Y', 'Y', 'N', 'N', 95, -1, 'N')", Articulo)
+        EnSap("INSERT INTO ITM1 (ItemCode, PriceList, Price, Currency) VALUES (@p0, 95, 10, 'USD')", Articulo)
+        EnSap("INSERT INTO OITB (ItmsGrpCod, ItmsGrpNam) SELECT 95, 'Grupo S5' WHERE NOT EXISTS (SELECT 1 FROM OITB WHERE ItmsGrpCod = 95)")
+        EnSap("INSERT INTO OUGP (UgpEntry, UgpCode) SELECT 95, 'UG95' WHERE NOT EXISTS (SELECT 1 FROM OUGP WHERE UgpEntry = 95)")
+        EnSap("INSERT INTO OPLN (ListNum, ListName, PrimCurr) SELECT 95, 'Lista S5', 'USD' WHERE NOT EXISTS (SELECT 1 FROM OPLN WHERE ListNum = 95)")
+        EnSap("INSERT INTO OBCD (BcdCode, ItemCode) VALUES (@p0, @p1)", Barra, Articulo)
+
+        ' GetArticulosSAPAll answers JSON, which the integrator turns back into a DataSet with the service's own Json.NET.
+        Dim Json As String = Servicio.Llamar("GetArticulosSAPAll", "CodListaPrecio", "95", "IntervaloFecha", 0).Value
+        Dim Conversor As Type = Reflection.Assembly.LoadFrom(IO.Path.Combine(Servicio.Raiz, "src", "bin", "Newtonsoft.Json.dll")).GetType("Newtonsoft.Json.JsonConvert")
+        Dim Articulos As DataSet = Conversor.GetMethod("DeserializeObject", {GetType(String), GetType(Type)}).Invoke(Nothing, {Json, GetType(DataSet)})
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("SincronizarArticulosSAPB1Integrador", "Datos", Articulos).Value)
+        Dim Maestro As DataRow = Tablas("GetMaestroArticuloByCodigo", "CodArticulo", Articulo, "CodListaPrecio", "").Tables(0).Rows(0)
+        Assert.Equal("Tornillo S5", Maestro("NomArticulo"))
+        Assert.Equal("Grupo S5", Maestro("NomGrpArticulo"))
+
+        Dim DeSap As DataSet = Tablas("GetItemCodeByCodeBar", "BarCode", Barra)
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("SincronizarBarrasSAPB1All", "TipoConexion", "", "UrlERP", "", "Datos", DeSap).Value)
+        Assert.Equal(Articulo, Tablas("GetItemCodeByCodeBarPOS", "CodBarra", Barra).Tables(0).Rows(0)("CodArticulo"))
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("DeleteBarCodeSapArticuloIntegrador", "CodArticulo", Articulo, "CodBarra", Barra).Value)
+        Assert.Equal("UNSUCCESSFULL", Servicio.Llamar("DeleteBarCodeSapArticuloIntegrador", "CodArticulo", Articulo, "CodBarra", Barra).Value)
+        Assert.Equal(0, Tablas("GetItemCodeByCodeBarPOS", "CodBarra", Barra).Tables(0).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub LaExistenciaDeSapReemplazaLaDelPos()
+        Dim Articulo As String = "S5X" & Nuevo()
+        Dim Stock As New DataSet
+        Stock.Tables.Add().Columns.AddRange({New DataColumn("itemcode"), New DataColumn("whscode"), New DataColumn("onhand", GetType(Decimal))})
+        Stock.Tables(0).Rows.Add(Articulo, "S5W", 7.5D)
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("SincronizarExistenciaSAPB1All", "TipoConexion", "", "UrlERP", "", "Datos", Stock).Value)
+        Stock.Tables(0).Rows(0)("onhand") = 2D
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("SincronizarExistenciaSAPB1All", "TipoConexion", "", "UrlERP", "", "Datos", Stock).Value)
+        Assert.Equal(2D, Existencia(Articulo, "S5W"))
+    End Sub
+
+    <Fact>
+    Public Sub UnaEntradaDeInventarioDeSapSumaAlPosYSaleDeLaCola()
+        Dim Doc As Integer = Nuevo(), Articulo As String = "S5E" & Doc
+        EnSap("INSERT INTO OIGN (DocEntry, DocNum, DocDate, BPLId) VALUES (@p0, @p0, @p1, 5)", Doc, Date.Today)
+        EnSap("INSERT INTO IGN1 (DocEntry, LineNum, ItemCode, Quantity, WhsCode) VALUES (@p0, 0, @p1, 4, 'S5W')", Doc, Articulo)
+        EnSap("INSERT INTO [@NORVALOR_ENTRADAINV] (Code, Name, U_SUCURSAL) VALUES (@p0, @p0, 'S5')", CStr(Doc))
+        Dim Cola As DataTable = Tablas("GetEntradaINVIntegrador", "BplID", "S5").Tables(0)
+        Assert.Contains(Cola.Rows.Cast(Of DataRow)(), Function(f) CStr(f("Code")) = CStr(Doc))
+
+        Dim Lineas As DataSet = Tablas("GetExistenciaSAPEntradaPorInventarioSucursal", "DocEntry", Doc)
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("SincronizarExistenciaSAPB1IntegradorEntrada", "Datos", Lineas).Value)
+        Assert.Equal(4D, Existencia(Articulo, "S5W"))
+
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("BorrarEntradaInvIntegrador", "DocEntry", Doc).Value)
+        Assert.Equal("UNSUCCESSFULL", Servicio.Llamar("BorrarEntradaInvIntegrador", "DocEntry", Doc).Value)
+    End Sub
+
+    <Fact>
+    Public Sub UnaTransferenciaRestaDelOrigenYSumaAlDestino()
+        Dim Doc As Integer = Nuevo(), Articulo As String = "S5T" & Doc
+        EnSap("INSERT INTO WTR1 (DocEntry, LineNum, ItemCode, Quantity, WhsCode, FromWhsCod) VALUES (@p0, 0, @p1, 3, 'S5D', 'S5O')", Doc, Articulo)
+        Dim Lineas As DataSet = Tablas("GetExistenciaSAPTransferenciaSucursal", "DocEntry", Doc)
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("SincronizarExistenciaSAPB1IntegradorNoEncontradoResta", "Datos", Lineas).Value)
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("SincronizarExistenciaSAPB1IntegradorEncontrado", "Datos", Lineas).Value)
+        Assert.Equal(-3D, Existencia(Articulo, "S5O"))
+        Assert.Equal(3D, Existencia(Articulo, "S5D"))
+    End Sub
+
+End Class
