@@ -372,7 +372,7 @@ Partial Public Class Service1
 
         Dim i As Integer
 
-        For i = 0 To Datos.Tables(0).Rows.Count - 1
+        For i = 0 To Datos.Tables("LINE").Rows.Count - 1
             If Datos.Tables("LINE").Rows(i).RowState <> DataRowState.Deleted Then
 
                 cmd.Parameters.Clear()
@@ -440,12 +440,12 @@ Partial Public Class Service1
 
         Dim i As Integer
 
-        For i = 0 To Datos.Tables(0).Rows.Count - 1
+        For i = 0 To Datos.Tables("LINE").Rows.Count - 1
             If Datos.Tables("LINE").Rows(i).RowState <> DataRowState.Deleted Then
 
                 cmd.Parameters.Clear()
 
-                cmd.Parameters.Add("@NDocumento", SqlDbType.NVarChar).Value = Datos.Tables("HDR").Rows(i)("NDocumento")
+                cmd.Parameters.Add("@NDocumento", SqlDbType.NVarChar).Value = Datos.Tables("HDR").Rows(0)("NDocumento")
                 cmd.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = Datos.Tables("LINE").Rows(i)("CodArticulo")
                 cmd.Parameters.Add("@Cantidad", SqlDbType.Int).Value = cantidad
 

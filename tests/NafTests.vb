@@ -88,6 +88,24 @@ Public Class NafTests
     End Sub
 
     <Fact>
+    Public Sub UnCobroEnviadoANafSeLeePorSucursalYSeBorra()
+        Dim Centro As String = Nuevo("K").Substring(0, 6), Caja As String = "000001" & Centro & "16" ' NAF numbers a branch's payments ...<centre>16
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("INSERT_PVMOVIMIENTOS_CAJA_ORACLE", "NO_CIA", "01", "NO_TRANSA_CAJA", Caja,
+            "FECHA", Date.Today.ToString("dd/MM/yyyy"), "TOTAL_P", "50,75", "CENTROD", Centro, "CENTROF", "F1").Value)
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("INSERT_PVFORMA_PAGO_ORACLE", "NO_CIA", "01", "NO_TRANSA_CAJA", Caja, "FORMA_PAGO", "EF",
+            "MONTO", "50,75", "NO_FISICO_DOC", "F1", "TSTAMP", Date.Today.ToString("dd/MM/yyyy")).Value)
+
+        Dim Desde As String = Date.Today.AddDays(-1).ToString("yyyyMMdd"), Hasta As String = Date.Today.AddDays(1).ToString("yyyyMMdd")
+        Dim Cobros As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetDatosCobrosOracle", "CodSucursal", Centro, "Desde", Desde, "Hasta", Hasta))
+        Assert.Equal(50.75D, CDec(Cobros.Tables("TABLA2").Rows(0)("TOTAL_P")))
+        Assert.Equal(50.75D, CDec(Cobros.Tables("TABLA").Rows(0)("MONTO")))
+
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("BorrarDocumentoPHVMovimientosCaja", "NO_TRANSA_CAJA", Caja).Value)
+        Cobros = Servicio.ComoDataSet(Servicio.Llamar("GetDatosCobrosOracle", "CodSucursal", Centro, "Desde", Desde, "Hasta", Hasta))
+        Assert.Equal(0, Cobros.Tables("TABLA").Rows.Count + Cobros.Tables("TABLA2").Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub LaExistenciaDeNafPasaAlPos()
         Dim Almacen As String = Nuevo("B"), Articulo As String = Nuevo("N6X")
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("INSERT_ARINMA_ORACLE", "NO_CIA", "01", "BODEGA", Almacen, "NO_ARTI", Articulo,

@@ -3,7 +3,7 @@
 ' SqlClient (the connection string names it). SQL goes over with :name binds as @name and Oracle's
 ' TO_DATE, SYSDATE, NVL and DUAL in T-SQL; a PL/SQL block runs each package function pkg.f(..) as the
 ' plain procedure f of the NAF catalog (its answer: first column of its first row), and what
-' dbms_output.put_line prints is kept per connection for dbms_output.get_line.
+' dbms_output.put_line prints, once dbms_output.enable ran, is kept per connection for dbms_output.get_line.
 Namespace Global.System.Data.OracleClient
 
     Public Enum OracleType
@@ -12,11 +12,14 @@ Namespace Global.System.Data.OracleClient
         VarChar = 22
     End Enum
 
+    ''' A session: the text it was opened with and its dbms_output buffer. Each command borrows a pooled
+    ''' SqlConnection for its own run, so a session the caller never closes holds no socket.
     Public Class OracleConnection
         Implements IDisposable
         Public Property ConnectionString As String
-        Friend Sql As SqlConnection
+        Public ReadOnly Property State As ConnectionState = ConnectionState.Closed
         Friend ReadOnly Output As New Queue(Of Object)
+        Friend Enabled As Boolean ' dbms_output.enable ran
 
         Public Sub New()
         End Sub
@@ -25,25 +28,25 @@ Namespace Global.System.Data.OracleClient
             Me.ConnectionString = connectionString
         End Sub
 
-        Public ReadOnly Property State As ConnectionState
-            Get
-                Return If(Sql Is Nothing, ConnectionState.Closed, Sql.State)
-            End Get
-        End Property
-
         Public Sub Open()
-            Sql = New SqlConnection(ConnectionString)
-            Sql.Open()
+            Using cn = Sql() ' the server must answer
+            End Using
+            _State = ConnectionState.Open
         End Sub
 
+        Friend Function Sql() As SqlConnection
+            Dim cn As New SqlConnection(ConnectionString)
+            cn.Open()
+            Return cn
+        End Function
+
         Public Sub Close()
-            Sql?.Close()
-            Output.Clear()
+            _State = ConnectionState.Closed
+            Output.Clear() : Enabled = False
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
             Close()
-            Sql?.Dispose()
         End Sub
     End Class
 
@@ -151,7 +154,7 @@ Namespace Global.System.Data.OracleClient
             Dim text = CommandText.Trim().TrimEnd(";"c).Trim()
             If Regex.IsMatch(text, "^(COMMIT|ROLLBACK)$", IC) Then Return ds ' each statement of the stand-in commits itself
             If Regex.IsMatch(text, "^(DECLARE|BEGIN)\b", IC) Then Block(text) : Return ds
-            Using sc As New SqlCommand("", Connection.Sql)
+            Using cn = Connection.Sql(), sc As New SqlCommand("", cn)
                 sc.CommandText = ToTSql(text, sc)
                 Using rd = sc.ExecuteReader()
                     Do While Not rd.IsClosed
@@ -173,10 +176,10 @@ Namespace Global.System.Data.OracleClient
             Dim parts = Regex.Split(text, "('(?:[^']|'')*')")
             For i = 0 To parts.Length - 1 Step 2
                 Dim s = parts(i)
-                If i + 2 < parts.Length AndAlso Regex.IsMatch(s, "\bTO_DATE\s*\(\s*(:\w+|'(?:[^']|'')*')\s*,\s*$", IC) Then
-                    ' TO_DATE(x, 'format'): x read with the format here, sent as a date
-                    Dim m = Regex.Match(s, "\bTO_DATE\s*\(\s*(:\w+)?\s*,\s*$", IC)
-                    Dim x As Object = If(m.Groups(1).Success, Parameters(m.Groups(1).Value)?.Value, Nothing)
+                Dim m = Regex.Match(s, "\bTO_DATE\s*\(\s*:(\w+)\s*,\s*$", IC)
+                If i + 2 < parts.Length AndAlso m.Success Then
+                    ' TO_DATE(:x, 'format'): x read with the format here, sent as a date
+                    Dim x As Object = Parameters(m.Groups(1).Value)?.Value
                     Dim name = "@to_date" & i
                     sc.Parameters.AddWithValue(name, ToDate(x, parts(i + 1).Trim("'"c)))
                     parts(i) = s.Substring(0, m.Index) & name
@@ -228,11 +231,16 @@ Namespace Global.System.Data.OracleClient
             For Each st In Regex.Split(body, ";(?=(?:[^']*'[^']*')*[^']*$)")
                 st = st.Trim()
                 Dim m As Match
-                If st = "" OrElse Regex.IsMatch(st, "^(dbms_output\.enable\b.*|COMMIT|NULL)$", IC) Then Continue For
+                If st = "" OrElse Regex.IsMatch(st, "^(COMMIT|NULL)$", IC) Then Continue For
+                If Regex.IsMatch(st, "^dbms_output\.enable\b", IC) Then Connection.Enabled = True : Continue For
                 m = Regex.Match(st, "^(\w+)\s*:=\s*(.*)$", IC)
                 If m.Success Then vars(m.Groups(1).Value) = Eval(m.Groups(2).Value, vars) : Continue For
                 m = Regex.Match(st, "^dbms_output\.put_line\s*\((.*)\)$", IC)
-                If m.Success Then Connection.Output.Enqueue(Eval(m.Groups(1).Value, vars)) : Continue For
+                If m.Success Then
+                    Dim line = Eval(m.Groups(1).Value, vars)
+                    If Connection.Enabled Then Connection.Output.Enqueue(line)
+                    Continue For
+                End If
                 m = Regex.Match(st, "^dbms_output\.get_line\s*\(\s*:(\w+)\s*,\s*:(\w+)\s*\)$", IC)
                 If m.Success Then
                     Dim has = Connection.Output.Count > 0
@@ -258,7 +266,7 @@ Namespace Global.System.Data.OracleClient
             If Not m.Success Then Throw New NotSupportedException("PL/SQL not handled by the stand-in: " & e)
             ' pkg.f(args): the procedure f of the catalog, its arguments by position
             Dim name = m.Groups(1).Value
-            Using sc As New SqlCommand(name.Substring(name.LastIndexOf("."c) + 1), Connection.Sql)
+            Using cn = Connection.Sql(), sc As New SqlCommand(name.Substring(name.LastIndexOf("."c) + 1), cn)
                 sc.CommandType = CommandType.StoredProcedure
                 If m.Groups(2).Value.Trim() <> "" Then
                     For Each a In SplitArgs(m.Groups(2).Value)

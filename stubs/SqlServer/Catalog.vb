@@ -112,6 +112,8 @@ Class Catalog
             Dim col = """" & Sql.Unmask(c.Groups(1).Value, lits).Trim(""""c) & """"
             Dim type = Regex.Replace(c.Groups(2).Value, "\s*\(\s*MAX\s*\)", "", RegexOptions.IgnoreCase)
             type = Regex.Replace(type, "^(DECIMAL|NUMERIC)\s*\(\s*(\d+)\s*(?:,\s*(\d+)\s*)?\)$", Function(x) x.Groups(1).Value & "_" & x.Groups(2).Value & "_" & If(x.Groups(3).Success, x.Groups(3).Value, "0"), RegexOptions.IgnoreCase)
+            ' Exact numbers are kept as REAL, so that dividing two of them gives a fraction as in SQL Server.
+            type = Regex.Replace(type, "^(DECIMAL|NUMERIC|MONEY|SMALLMONEY)(_\d+_\d+)?$", "$0_REAL", RegexOptions.IgnoreCase)
             If Regex.IsMatch(type, "CHAR|TEXT", RegexOptions.IgnoreCase) Then type &= " COLLATE NOCASE"
             Dim rest = Regex.Replace(c.Groups(3).Value, "\bCOLLATE\s+\w+|\bROWGUIDCOL\b", "", RegexOptions.IgnoreCase)
             rest = Sql.Rewrite(rest)
