@@ -122,4 +122,17 @@ Public Class SapSincronizacionTests
         Assert.Equal(3D, Existencia(Articulo, "S5D"))
     End Sub
 
+    <Fact>
+    Public Sub LosPreciosDeSapSalenEnUnaColumnaPorLista()
+        Dim n As Integer = Nuevo(), Articulo As String = "S5P" & n
+        EnSap("INSERT INTO OPLN (ListNum, ListName) SELECT @p0, 'Lista' WHERE NOT EXISTS (SELECT 1 FROM OPLN WHERE ListNum = @p0)", 951)
+        EnSap("INSERT INTO OPLN (ListNum, ListName) SELECT @p0, 'Lista' WHERE NOT EXISTS (SELECT 1 FROM OPLN WHERE ListNum = @p0)", 952)
+        EnSap("INSERT INTO OITM (ItemCode, CreateDate, UpdateDate) VALUES (@p0, @p1, @p1)", Articulo, Date.Today)
+        EnSap("INSERT INTO ITM1 (ItemCode, PriceList, Price) VALUES (@p0, 951, 10), (@p0, 952, 12.5)", Articulo)
+        Dim Precios As String = Servicio.Llamar("GetPreciosArticulosSAPB1integrador", "CodArticulo", Articulo, "CodListaPrecio", "951,952").Value
+        Assert.Contains("""951"":10.0,""952"":12.5", Precios)
+        Dim Recientes As String = Servicio.Llamar("GetPreciosArticulosSAPAllNew", "CodListaPrecio", "951,952", "IntervaloFecha", -1).Value
+        Assert.Contains(Articulo, Recientes)
+    End Sub
+
 End Class

@@ -220,7 +220,7 @@ Module Sql
         Dim r As New List(Of Stmt)
         masked = Regex.Replace(masked, "^\s*BEGIN\b(?!\s+TRAN)(.*)\bEND\s*;?\s*$", "$1", RegexOptions.Singleline Or IC)
         For Each part In SplitSelects(masked).Split(";"c)
-            Dim t = Rewrite(part).Trim()
+            Dim t = Rewrite(Pivot(Fechas(part, lits), lits)).Trim()
             If t = "" OrElse Regex.IsMatch(t, "^SET\s+\w+\s+(ON|OFF)$", IC) Then Continue For
             Dim names As New List(Of String)
             For Each m As Match In Regex.Matches(t, "(?<![@\w])@\w+")
@@ -247,6 +247,33 @@ Module Sql
             r.Append(m.Value)
         Next
         Return r.ToString()
+    End Function
+
+    ''' BETWEEN 'yyyyMMdd' AND 'yyyyMMdd': SQL Server reads both as dates; here they are written as SQLite's.
+    Function Fechas(s As String, lits As List(Of String)) As String
+        For Each m As Match In Regex.Matches(s, "\bBETWEEN\s*\x01(\d+)\x01\s*AND\s*\x01(\d+)\x01", IC)
+            For Each g In {m.Groups(1).Value, m.Groups(2).Value}
+                lits(CInt(g)) = Regex.Replace(lits(CInt(g)), "^'((?:19|20)\d\d)(0[1-9]|1[012])(0[1-9]|[12]\d|3[01])'$", "'$1-$2-$3 00:00:00.000'")
+            Next
+        Next
+        Return s
+    End Function
+
+    ''' SELECT cols FROM (query) T PIVOT(agg(value) FOR key IN ([a], [b])) P: the listed columns become
+    ''' agg(CASE WHEN key = 'a' THEN value END), grouped by the other columns.
+    Function Pivot(s As String, lits As List(Of String)) As String
+        Dim m = Regex.Match(s, "^\s*SELECT\s+(.*?)\s+FROM\s*(\(.*\))\s*(?:AS\s+)?\w+\s+PIVOT\s*\(\s*(\w+)\s*\(\s*([\w.]+)\s*\)\s+FOR\s+([\w.]+)\s+IN\s*\(([^)]*)\)\s*\)\s*(?:AS\s+)?\w+\s*$", IC Or RegexOptions.Singleline)
+        If Not m.Success Then Return s
+        Dim keys = SplitTop(m.Groups(6).Value).Select(Function(k) Unmask(k.Trim(), lits)).ToList(), cols As New List(Of String), groups As New List(Of String)
+        For Each c In SplitTop(m.Groups(1).Value).Select(Function(x) x.Trim())
+            If keys.Contains(Unmask(c, lits)) Then
+                lits.Add("'" & Unmask(c, lits).Trim(""""c).Replace("'", "''") & "'")
+                cols.Add(m.Groups(3).Value & "(CASE WHEN CAST(" & m.Groups(5).Value & " AS TEXT) = " & ChrW(1) & (lits.Count - 1) & ChrW(1) & " THEN " & m.Groups(4).Value & " END) AS " & c)
+            Else
+                cols.Add(c) : groups.Add(c)
+            End If
+        Next
+        Return "SELECT " & String.Join(", ", cols) & " FROM " & m.Groups(2).Value & " AS T" & If(groups.Count > 0, " GROUP BY " & String.Join(", ", groups), "")
     End Function
 
     ''' CREATE PROCEDURE name @p type [= default] [OUTPUT], ... AS body; Nothing for other batches.
@@ -299,6 +326,7 @@ Module Sql
         s = Regex.Replace(s, "\bdbo\.", "", IC)
         s = Regex.Replace(s, "\bISNULL\s*\(", "IFNULL(", IC)
         s = Regex.Replace(s, "\bLEN\s*\(", "LENGTH(", IC)
+        s = Calls(s, "QUOTENAME", Function(a) "('[' || " & a(0) & " || ']')")
         s = Regex.Replace(s, "\bSUBSTRING\s*\(", "substr(", IC)
         s = Regex.Replace(s, "\bGETDATE\s*\(\s*\)", NowExpr, IC)
         s = Regex.Replace(s, "\bNEWID\s*\(\s*\)", "upper(hex(randomblob(4))||'-'||hex(randomblob(2))||'-'||hex(randomblob(2))||'-'||hex(randomblob(2))||'-'||hex(randomblob(6)))", IC)

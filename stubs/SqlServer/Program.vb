@@ -71,7 +71,7 @@ Class Session
                             If m.Success AndAlso Cat.Procs.TryGetValue(Sql.ProcName(m.Groups(1).Value), p) Then
                                 o.Done(&HFD, If(Execute(p.Body, p.Params.ToDictionary(Function(d) d.Name, Function(d) d.Default, StringComparer.OrdinalIgnoreCase), o, True), 0, 2), 0, 0)
                             Else
-                                o.Done(&HFD, If(Execute(Sql.Parse(text), New Dictionary(Of String, Object), o, False), 0, 2), 0, 0)
+                                o.Done(&HFD, If(Execute(Sql.Parse(Variables.Expand(Db, text, New Dictionary(Of String, Object))), New Dictionary(Of String, Object), o, False), 0, 2), 0, 0)
                             End If
                         Case 3 : Rpc(r, o)
                         Case 14 : TranRequest(r, o)
@@ -169,10 +169,10 @@ Class Session
         End While
         Dim values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase), stmts As List(Of Stmt)
         If name.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
-            stmts = Sql.Parse(CStr(args(0).Value))
             For Each a In args.Skip(2)
                 values(a.Name) = a.Value
             Next
+            stmts = Sql.Parse(Variables.Expand(Db, CStr(args(0).Value), values))
         Else
             Dim p As Proc = Nothing
             If Not Cat.Procs.TryGetValue(Sql.ProcName(name), p) Then
@@ -263,7 +263,7 @@ Class Session
                 If TypeOf conv(j) Is Byte() AndAlso CType(conv(j), Byte()).Length > 8000 Then c.IsMax = True
             Next
             Dim name = rd.GetName(i)
-            c.Name = If(Regex.IsMatch(name, "^[\p{L}_][\p{L}\p{N}_ ]*$"), name, "")
+            c.Name = If(Regex.IsMatch(name, "^[\p{L}\p{N}_][\p{L}\p{N}_ ]*$"), name, "")
             cols(i) = c
         Next
         o.U8(&H81) : o.U16(n)
