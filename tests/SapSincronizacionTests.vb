@@ -135,4 +135,17 @@ Public Class SapSincronizacionTests
         Assert.Contains(Articulo, Recientes)
     End Sub
 
+    <Fact>
+    Public Sub UnaEntradaDeSapSeLeeConElGrupoDeSuArticulo()
+        Dim n As Integer = Nuevo(), Articulo As String = "S5G" & n
+        EnSap("INSERT INTO OITB (ItmsGrpCod, ItmsGrpNam) VALUES (@p0, 'Grupo S5')", n)
+        EnSap("INSERT INTO OITM (ItemCode, ItmsGrpCod) VALUES (@p0, @p1)", Articulo, n)
+        EnSap("INSERT INTO OIGN (DocEntry, DocNum, DocDate, ObjType) VALUES (@p0, @p0, @p1, '59')", n, Date.Today)
+        EnSap("INSERT INTO IGN1 (DocEntry, LineNum, ItemCode, Dscription, Quantity, WhsCode, UomCode, NumPerMsr) VALUES (@p0, 0, @p1, 'Art', 3, 'S5W', 'PZA', 1)", n, Articulo)
+        Dim Entrada As String = Servicio.Llamar("GetEntradasPorInventraioIntegrador", "CodAlm", "'S5W'", "DocNum", n).Value
+        Assert.Contains("""ItemCode"":""" & Articulo & """", Entrada)
+        Assert.Contains("""InQty"":""3"",", Entrada)
+        Assert.Contains("""ItmsGrpNam"":""Grupo S5""", Entrada)
+    End Sub
+
 End Class
