@@ -46,7 +46,8 @@ Module Variables
             End If
             m = Regex.Match(st, "^\s*EXEC(?:UTE)?\s+(?:sp_executesql\s+)?\(?\s*(@\w+)\s*\)?(?:\s*,.*)?;?\s*$", IC)
             If m.Success Then
-                result.Append(Expand(db, CStr(vars(m.Groups(1).Value)), values)).Append(";")
+                ' A NULL batch runs nothing, as in SQL Server.
+                If vars(m.Groups(1).Value) IsNot Nothing Then result.Append(Expand(db, CStr(vars(m.Groups(1).Value)), values)).Append(";")
             Else
                 result.Append(Sql.Unmask(st, lits)).Append(";")
             End If
