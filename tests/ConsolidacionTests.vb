@@ -95,4 +95,19 @@ Public Class ConsolidacionTests
         Assert.Equal(9D, CDec(Tablas("GetCierreXStandAlone").Tables(0).Select("NcorteX = '" & Numero & "'")(0)("Total")))
     End Sub
 
+    <Fact>
+    Public Sub LaEntradaDeUnArticuloEnSapSumaAmbasTablasConSuUltimaFecha()
+        Dim Articulo As String = Nuevo("KE")
+        Using Cn As New SqlClient.SqlConnection("Data Source=127.0.0.1,1433;Initial Catalog=SAP;User ID=wspos;Password=wspos")
+            Cn.Open()
+            Dim Cmd As New SqlClient.SqlCommand("INSERT INTO IGN1 (DocEntry, LineNum, ItemCode, Quantity, WhsCode, DocDate) VALUES (1, 0, @p0, 3, 'K1', @p1)", Cn)
+            Cmd.Parameters.AddWithValue("@p0", Articulo)
+            Cmd.Parameters.AddWithValue("@p1", New Date(2026, 12, 15))
+            Cmd.ExecuteNonQuery()
+        End Using
+        Dim Entrada As DataRow = Tablas("GetConsultaEntradaPorAlmacenDataset", "ItemCode", Articulo, "Almacen", "K1").Tables(0).Rows(0)
+        Assert.Equal("3", Entrada("Quantity"))
+        Assert.StartsWith("15/12/2026", CStr(Entrada("DocDate")))
+    End Sub
+
 End Class

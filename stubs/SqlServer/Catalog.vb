@@ -324,6 +324,8 @@ Module Sql
         s = Regex.Replace(s, "\bSET\s+NOCOUNT\s+(ON|OFF)\b", "", IC)
         s = Regex.Replace(s, "\bWITH\s*\(\s*(NOLOCK|ROWLOCK|UPDLOCK|HOLDLOCK|READPAST)(\s*,\s*\w+)*\s*\)|\(\s*NOLOCK\s*\)", "", IC)
         s = Regex.Replace(s, "\bdbo\.", "", IC)
+        ' ISNULL takes the type of its first argument: a missing latest or earliest date with 0 is 1900-01-01.
+        s = Regex.Replace(s, "\bISNULL\s*\(\s*((?:MAX|MIN)\s*\(\s*[\w.]*(?:Date|Fecha)\w*\s*\))\s*,\s*0\s*\)", "IFNULL($1, '1900-01-01 00:00:00.000')", IC)
         s = Regex.Replace(s, "\bISNULL\s*\(", "IFNULL(", IC)
         s = Regex.Replace(s, "\bLEN\s*\(", "LENGTH(", IC)
         s = Calls(s, "QUOTENAME", Function(a) "('[' || " & a(0) & " || ']')")
