@@ -1,5 +1,3 @@
-Imports System.Data.SqlClient
-
 ''' <summary>
 ''' The NAF ERP (Oracle, here its stand-in catalog NAF) through the started service: transfers sent
 ''' through its package, POS documents written into its tables and read back, stock and offers

@@ -1,5 +1,3 @@
-Imports System.Data.SqlClient
-
 ''' <summary>
 ''' SAP Business One posting (job 35) through the started service and the DI API stand-in: a cut's
 ''' invoice, its payment, credit note and journal entries, credit sales, and what SAP refuses.
