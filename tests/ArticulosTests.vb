@@ -8,21 +8,8 @@ Public Class ArticulosTests
     ''' <summary>This run's key, so that runs on one database don't meet.</summary>
     Private Shared ReadOnly K As String = Now.ToString("HHmmssfff")
 
-    Private Shared Function Llamar(Metodo As String, ParamArray Argumentos() As Object) As String
-        Return Servicio.Llamar(Metodo, Argumentos).Value
-    End Function
-
     Private Shared Function Tabla(Metodo As String, ParamArray Argumentos() As Object) As DataTable
-        Return Servicio.ComoDataSet(Servicio.Llamar(Metodo, Argumentos)).Tables(0)
-    End Function
-
-    ''' <summary>Adds to a table a row holding the empty value of each column's type.</summary>
-    Private Shared Function Nueva(T As DataTable) As DataRow
-        Dim Fila As DataRow = T.Rows.Add()
-        For Each C As DataColumn In T.Columns
-            Fila(C) = If(C.DataType Is GetType(String), "", If(C.DataType Is GetType(Boolean), CObj(False), If(C.DataType Is GetType(Date), CObj(Date.Today), CObj(0))))
-        Next
-        Return Fila
+        Return Servicio.Tablas(Metodo, Argumentos).Tables(0)
     End Function
 
     ''' <summary>
@@ -30,25 +17,21 @@ Public Class ArticulosTests
     ''' column and value on top. Saving articles needs the company settings; they are made once.
     ''' </summary>
     Private Shared Function Articulo(Codigo As String, Lista As String, Precio As Decimal, ParamArray Valores() As String) As String
-        Dim Ajustes As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetParametrizacionSelectAll"))
-        If Ajustes.Tables(0).Rows.Count = 0 Then
-            Nueva(Ajustes.Tables(0))
-            Assert.Equal("SUCCESSFULL", Llamar("CreateUpdateParametrizaciones", "Usuario", "T", "DatosParametrizacion", Ajustes))
-        End If
+        Servicio.Ajustes()
         Dim Datos As DataSet = Tabla("GetArticulosSapSelectAll").DataSet
         Datos.Tables(0).Rows.Clear()
-        Dim Fila As DataRow = Nueva(Datos.Tables(0))
+        Dim Fila As DataRow = Servicio.Fila(Datos.Tables(0))
         Fila("CodArticulo") = Codigo : Fila("NomArticulo") = "Articulo " & Codigo : Fila("ListaPrecio") = Lista
         Fila("Precio") = Precio : Fila("PrecioUsd") = Precio / 10
         For i As Integer = 0 To Valores.Length - 1 Step 2
             Fila(Valores(i)) = Valores(i + 1)
         Next
-        Return Llamar("CreateUpdateArticulosKLKPOS", "DatosArticulo", Datos)
+        Return Servicio.Valor("CreateUpdateArticulosKLKPOS", "DatosArticulo", Datos)
     End Function
 
     Private Shared Function Lista(Base As String, Factor As Decimal) As String
-        Dim Codigo As String = Llamar("GetNextCodListaPrecio")
-        Assert.Equal("0", Llamar("CreateUpdate_ListaPrecio", "CodigoListaPrecio", Codigo, "NombreListaPrecio", "Lista " & K, "FechaCreacion", Date.Today,
+        Dim Codigo As String = Servicio.Valor("GetNextCodListaPrecio")
+        Assert.Equal("0", Servicio.Valor("CreateUpdate_ListaPrecio", "CodigoListaPrecio", Codigo, "NombreListaPrecio", "Lista " & K, "FechaCreacion", Date.Today,
             "FechaModificacion", Date.Today, "Usuario", "T", "CodListaBase", Base, "Factor", Factor, "CodMonedaPrimaria", "Bs", "Bloqueado", False, "PermiteVenta", True))
         Return Codigo
     End Function
@@ -56,83 +39,83 @@ Public Class ArticulosTests
     <Fact>
     Public Sub UnArticuloSeCreaConSusMaestrosSeBuscaPorBarrasYSeBorra()
         Dim Grupo As String = "G" & K, Marca As String = "M" & K, Art As String = "A4" & K
-        Assert.Equal("SUCCESSFULL", Llamar("CreateUpdateGrupoArticulo", "CodGrpArt", Grupo, "Descripcion", "Grupo"))
-        Assert.Equal("1", Llamar("CreateMarca", "Codigo", Marca, "Nombre", "Marca", "FechaCreacion", Date.Today, "FechaModificacion", Date.Today, "Usuario", "T"))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateGrupoArticulo", "CodGrpArt", Grupo, "Descripcion", "Grupo"))
+        Assert.Equal("1", Servicio.Valor("CreateMarca", "Codigo", Marca, "Nombre", "Marca", "FechaCreacion", Date.Today, "FechaModificacion", Date.Today, "Usuario", "T"))
         Assert.Equal("1", Articulo(Art, "", 10D, "GrpArticulo", Grupo, "NomGrpArticulo", "Grupo", "Marca", Marca, "CodBarra", "B" & Art))
 
         Assert.Equal(Grupo, Tabla("GetMaestroArticuloByCodigo", "CodArticulo", Art, "CodListaPrecio", "").Rows(0)("GrpArticulo"))
         Assert.Equal(1, Tabla("GetListaArticuloByMarca", "Marca", Marca).Rows.Count)
         Dim Barras As DataTable = Tabla("GetCodBarrasByCodArticulo", "CodArticulo", Art)
         Barras.Rows.Add(Art, "C" & Art)
-        Assert.Equal("SUCCESSFULL", Llamar("CreateUpdateBarras", "Datos", Barras.DataSet))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateBarras", "Datos", Barras.DataSet))
         Assert.Equal(Art, Tabla("GetItemCodeByCodeBarPOS_SAP_Articulo", "CodBarra", "C" & Art).Rows(0)("CodArticulo"))
         Assert.Equal(2, Tabla("GetCodBarrasByCodArticulo", "CodArticulo", Art).Rows.Count)
         Assert.Equal("Articulo " & Art, Tabla("GetArticuloConsultaEtiquetas", "CodigoBarra", "C" & Art, "CodListaPrecio", "").Rows(0)("NomArticulo"))
 
-        Assert.Equal("SUCCESSFULL", Llamar("DeleteArticulos", "CodArticulo", Art))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("DeleteArticulos", "CodArticulo", Art))
         Assert.Equal(0, Tabla("GetItemCodeByCodeBarPOS_SAP_Articulo", "CodBarra", "C" & Art).Rows.Count)
-        Assert.Equal("SUCCESSFULL", Llamar("DeleteGrupoArticulo", "CodGrpArt", Grupo))
-        Assert.Equal("1", Llamar("DeleteMarcaByCodigo", "Codigo", Marca))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("DeleteGrupoArticulo", "CodGrpArt", Grupo))
+        Assert.Equal("1", Servicio.Valor("DeleteMarcaByCodigo", "Codigo", Marca))
     End Sub
 
     <Fact>
     Public Sub UnAlmacenYUnGrupoDeUnidadesSeGuardanYSeLeen()
         Dim Almacen As String = "W" & K, Grupo As String = "GU" & K
-        Assert.Equal("1", Llamar("CreateUpdateAlmacen", "CodigoAlmacen", Almacen, "NombreAlmacen", "Galpon", "CodSucursal", "S1", "User", "T"))
+        Assert.Equal("1", Servicio.Valor("CreateUpdateAlmacen", "CodigoAlmacen", Almacen, "NombreAlmacen", "Galpon", "CodSucursal", "S1", "User", "T"))
         Assert.Equal("S1", Tabla("GetAlmacenByCodigo", "codigo", Almacen).Rows(0)("CodSucursal"))
-        Assert.Equal("1", Llamar("CreateUpdateUnidadMedida", "Codigo", "U1" & K, "Descripcion", "Unidad", "FactorUM", 1D, "Bloqueado", False, "IDUsuario", "T"))
-        Assert.Equal("1", Llamar("CreateUpdateUnidadMedida", "Codigo", "U12" & K, "Descripcion", "Caja", "FactorUM", 12D, "Bloqueado", False, "IDUsuario", "T"))
+        Assert.Equal("1", Servicio.Valor("CreateUpdateUnidadMedida", "Codigo", "U1" & K, "Descripcion", "Unidad", "FactorUM", 1D, "Bloqueado", False, "IDUsuario", "T"))
+        Assert.Equal("1", Servicio.Valor("CreateUpdateUnidadMedida", "Codigo", "U12" & K, "Descripcion", "Caja", "FactorUM", 12D, "Bloqueado", False, "IDUsuario", "T"))
 
-        Dim Datos As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetGrupoUndMedidaMaestroByCodigo", "CodGrpUM", Grupo))
-        Dim Hdr As DataRow = Nueva(Datos.Tables(0))
+        Dim Datos As DataSet = Servicio.Tablas("GetGrupoUndMedidaMaestroByCodigo", "CodGrpUM", Grupo)
+        Dim Hdr As DataRow = Servicio.Fila(Datos.Tables(0))
         Hdr("Id_GrpUndMd") = Grupo : Hdr("NombreGrpUndMedida") = "Cajas" : Hdr("Usuario") = "T"
         For Each Unidad As String In {"U1", "U12"}
-            Dim Linea As DataRow = Nueva(Datos.Tables(1))
+            Dim Linea As DataRow = Servicio.Fila(Datos.Tables(1))
             Linea("Id_UndMd") = Unidad & K : Linea("NombreUndMedida") = Unidad
         Next
-        Assert.Equal("1", Llamar("CreateUpdateGrupoUndMedida", "DatosGrpUndMed", Datos))
+        Assert.Equal("1", Servicio.Valor("CreateUpdateGrupoUndMedida", "DatosGrpUndMed", Datos))
         Dim Unidades As DataTable = Tabla("GetUnidadesMedidaByGrupoUM", "CodGrpUM", Grupo)
         Assert.Equal(12D, CDec(Unidades.Select("Id_UndMd = 'U12" & K & "'")(0)("FactorUndMd")))
 
         Datos.Tables(1).Rows.RemoveAt(1)
-        Assert.Equal("1", Llamar("CreateUpdateGrupoUndMedida", "DatosGrpUndMed", Datos))
+        Assert.Equal("1", Servicio.Valor("CreateUpdateGrupoUndMedida", "DatosGrpUndMed", Datos))
         Assert.Equal(1, Tabla("GetUnidadesMedidaByGrupoUM", "CodGrpUM", Grupo).Rows.Count)
-        Assert.Equal("1", Llamar("DeleteGrupoUndMedida", "CodGrpUndMed", Grupo))
-        Assert.Equal(0, Servicio.ComoDataSet(Servicio.Llamar("GetGrupoUndMedidaMaestroByCodigo", "CodGrpUM", Grupo)).Tables(0).Rows.Count)
+        Assert.Equal("1", Servicio.Valor("DeleteGrupoUndMedida", "CodGrpUndMed", Grupo))
+        Assert.Equal(0, Servicio.Tablas("GetGrupoUndMedidaMaestroByCodigo", "CodGrpUM", Grupo).Tables(0).Rows.Count)
     End Sub
 
     <Fact>
     Public Sub UnaListaDerivadaTomaYSigueLosPreciosDeSuBase()
         Dim Art As String = "A6" & K, Base As String = Lista("", 1D), Derivada As String = Lista(Base, 1.5D)
         Assert.Equal("1", Articulo(Art, Base, 10D))
-        Assert.Equal("0", Llamar("CreatePreciosArticulosByListaBase", "CodListaPrecio", Derivada, "CodListaPrecioBase", Base, "Factor", 1.5D))
+        Assert.Equal("0", Servicio.Valor("CreatePreciosArticulosByListaBase", "CodListaPrecio", Derivada, "CodListaPrecioBase", Base, "Factor", 1.5D))
         Assert.Equal(15D, CDec(Tabla("GetArticulosPreciosByListaPrecio", "CodListaPrecio", Derivada).Rows(0)("PrecioBs")))
 
         Dim Precios As DataTable = Tabla("GetArticulosPreciosByListaPrecio", "CodListaPrecio", Base)
         Precios.Rows(0)("PrecioBsNuevo") = 12D
-        Assert.Equal("0", Llamar("Update_Precios", "Datos", Precios.DataSet))
-        Assert.Equal("0", Llamar("Update_PreciosSAPARTICULOS", "Datos", Precios.DataSet))
-        Assert.Equal("0", Llamar("UpdatePreciosArticulosByListaBase", "CodListaPrecio", Derivada, "CodListaPrecioBase", Base, "Factor", 1.5D))
+        Assert.Equal("0", Servicio.Valor("Update_Precios", "Datos", Precios.DataSet))
+        Assert.Equal("0", Servicio.Valor("Update_PreciosSAPARTICULOS", "Datos", Precios.DataSet))
+        Assert.Equal("0", Servicio.Valor("UpdatePreciosArticulosByListaBase", "CodListaPrecio", Derivada, "CodListaPrecioBase", Base, "Factor", 1.5D))
         Dim Maestro As DataRow = Tabla("GetMaestroArticuloByCodigo", "CodArticulo", Art, "CodListaPrecio", Derivada).Rows(0)
         Assert.Equal(12D, CDec(Maestro("Precio")))
         Assert.Equal(18D, CDec(Maestro("PrecioBs")))
-        Llamar("DeleteArticulos", "CodArticulo", Art)
+        Servicio.Valor("DeleteArticulos", "CodArticulo", Art)
     End Sub
 
     <Fact>
     Public Sub UnUsuarioSoloVeLosPreciosDeLasListasQueTieneAutorizadas()
         Dim Art As String = "A7" & K, Usuario As String = "P" & K, Base As String = Lista("", 1D), Otra As String = Lista(Base, 2D)
         Assert.Equal("1", Articulo(Art, Base, 10D))
-        Assert.Equal("0", Llamar("CreatePreciosArticulosByListaBase", "CodListaPrecio", Otra, "CodListaPrecioBase", Base, "Factor", 2D))
-        Assert.Equal("false", Llamar("GetuserlevelboolPrecios", "userid", Usuario))
+        Assert.Equal("0", Servicio.Valor("CreatePreciosArticulosByListaBase", "CodListaPrecio", Otra, "CodListaPrecioBase", Base, "Factor", 2D))
+        Assert.Equal("false", Servicio.Valor("GetuserlevelboolPrecios", "userid", Usuario))
 
         Dim Permisos As DataTable = Tabla("GetUserSecurityPrecios", "UserID", Usuario)
         Permisos.Select("CodigoListaPrecio = '" & Otra & "'")(0)("Mark") = True
-        Assert.Equal("1", Llamar("SaveUserSecurityPrecios", "Cambios", Permisos.DataSet))
-        Assert.Equal("true", Llamar("GetuserlevelboolPrecios", "userid", Usuario))
+        Assert.Equal("1", Servicio.Valor("SaveUserSecurityPrecios", "Cambios", Permisos.DataSet))
+        Assert.Equal("true", Servicio.Valor("GetuserlevelboolPrecios", "userid", Usuario))
         Dim Precios As DataTable = Tabla("GetPreciosArticulo", "CodArticulo", Art, "CodigoAlmacen", "", "IdUsuario", Usuario)
         Assert.Equal(20D, CDec(Precios.Rows.Cast(Of DataRow).Single()("PrecioBs")))
-        Llamar("DeleteArticulos", "CodArticulo", Art)
+        Servicio.Valor("DeleteArticulos", "CodArticulo", Art)
     End Sub
 
     ''' <summary>Every master an article names counts as assigned while the article lives.</summary>
@@ -142,47 +125,47 @@ Public Class ArticulosTests
         Assert.Equal("1", Articulo(Art, "", 1D, "Categoria", Codigo, "Textura", Codigo, "Composicion", Codigo, "FormGeom", Codigo, "Color", Codigo,
             "Tipo", Codigo, "IDGrpUndMedida", Codigo, "UMVenta", Codigo, "Departamento", Codigo))
         For Each Maestro As String In {"Categoria", "Textura", "Composicion", "FormaGeometrica", "Color", "TipoArticulo"}
-            Assert.Equal("true", Llamar("Get" & Maestro & "Asignado", "Codigo", Codigo))
+            Assert.Equal("true", Servicio.Valor("Get" & Maestro & "Asignado", "Codigo", Codigo))
         Next
-        Assert.Equal("true", Llamar("GetUndMedGrpUMAsignadaArticulo", "CodGrpUndMed", Codigo, "CodUndMed", Codigo))
+        Assert.Equal("true", Servicio.Valor("GetUndMedGrpUMAsignadaArticulo", "CodGrpUndMed", Codigo, "CodUndMed", Codigo))
 
-        Assert.Equal("1", Llamar("UpdateDepartamentoEnNORVALOR_SAP_ARTICULO", "Departamento", Codigo, "DepartamentoNew", "N" & Codigo))
+        Assert.Equal("1", Servicio.Valor("UpdateDepartamentoEnNORVALOR_SAP_ARTICULO", "Departamento", Codigo, "DepartamentoNew", "N" & Codigo))
         Assert.Equal(0, Tabla("GetListaArticuloByDepartamento", "Departamento", Codigo).Rows.Count)
         Assert.Equal(1, Tabla("GetListaArticuloByDepartamento", "Departamento", "N" & Codigo).Rows.Count)
 
-        Llamar("DeleteArticulos", "CodArticulo", Art)
-        Assert.Equal("false", Llamar("GetColorAsignado", "Codigo", Codigo))
-        Assert.Equal("false", Llamar("GetGrupoUndMedidaAsignado", "CodGrpUndMed", Codigo))
+        Servicio.Valor("DeleteArticulos", "CodArticulo", Art)
+        Assert.Equal("false", Servicio.Valor("GetColorAsignado", "Codigo", Codigo))
+        Assert.Equal("false", Servicio.Valor("GetGrupoUndMedidaAsignado", "CodGrpUndMed", Codigo))
     End Sub
 
     <Fact>
     Public Sub UnMaestroNoSeCreaDosVecesYElSiguienteNumeroAvanza()
-        Dim Codigo As String = Llamar("GetNextMarcaNumber")
-        Assert.Equal("1", Llamar("CreateMarca", "Codigo", Codigo, "Nombre", "Marca", "FechaCreacion", Date.Today, "FechaModificacion", Date.Today, "Usuario", "T"))
-        Assert.Equal("0", Llamar("CreateMarca", "Codigo", Codigo, "Nombre", "Otra", "FechaCreacion", Date.Today, "FechaModificacion", Date.Today, "Usuario", "T"))
-        Assert.True(String.CompareOrdinal(Llamar("GetNextMarcaNumber"), Codigo) > 0)
+        Dim Codigo As String = Servicio.Valor("GetNextMarcaNumber")
+        Assert.Equal("1", Servicio.Valor("CreateMarca", "Codigo", Codigo, "Nombre", "Marca", "FechaCreacion", Date.Today, "FechaModificacion", Date.Today, "Usuario", "T"))
+        Assert.Equal("0", Servicio.Valor("CreateMarca", "Codigo", Codigo, "Nombre", "Otra", "FechaCreacion", Date.Today, "FechaModificacion", Date.Today, "Usuario", "T"))
+        Assert.True(String.CompareOrdinal(Servicio.Valor("GetNextMarcaNumber"), Codigo) > 0)
         Assert.Equal("Marca", Tabla("GetMarcaByCodigo", "Codigo", Codigo).Rows(0)("Nombre"))
-        Assert.Equal("1", Llamar("DeleteMarcaByCodigo", "Codigo", Codigo))
-        Assert.Equal("0", Llamar("DeleteMarcaByCodigo", "Codigo", Codigo))
+        Assert.Equal("1", Servicio.Valor("DeleteMarcaByCodigo", "Codigo", Codigo))
+        Assert.Equal("0", Servicio.Valor("DeleteMarcaByCodigo", "Codigo", Codigo))
     End Sub
 
     <Fact>
     Public Sub LaExistenciaContadaPorLaPDAQuitaElArticuloDeLosDeExistenciaCero()
         Dim Art As String = "A9" & K, Almacen As String = "V" & K
         Assert.Equal("1", Articulo(Art, "", 1D))
-        Assert.Equal("1", Llamar("CreateUpdateAlmacen", "CodigoAlmacen", Almacen, "NombreAlmacen", "Nuevo", "CodSucursal", "S1", "User", "T"))
+        Assert.Equal("1", Servicio.Valor("CreateUpdateAlmacen", "CodigoAlmacen", Almacen, "NombreAlmacen", "Nuevo", "CodSucursal", "S1", "User", "T"))
         Assert.Equal(1, Tabla("CreateExistenciasAlmacen", "CodigoAlmacen", Almacen, "Usuario", "T").Select("CodArticulo = '" & Art & "'").Length)
-        Assert.Equal("true", Llamar("VerificaExistenciaCero", "CodArticulo", Art))
+        Assert.Equal("true", Servicio.Valor("VerificaExistenciaCero", "CodArticulo", Art))
 
         Dim Conteo As New DataSet
         Conteo.Tables.Add().Columns.Add("DocEntry")
         Conteo.Tables(0).Rows.Add("1")
         Conteo.Tables.Add().Columns.AddRange({New DataColumn("itemcode"), New DataColumn("whscode"), New DataColumn("CountQuantity", GetType(Decimal)), New DataColumn("CrtUserId")})
         Conteo.Tables(1).Rows.Add(Art, Almacen, 7D, "T")
-        Assert.Equal("0", Llamar("InsertOrUpdateExistenciasPDA", "Datos", Conteo))
-        Assert.Equal("false", Llamar("VerificaExistenciaCero", "CodArticulo", Art))
+        Assert.Equal("0", Servicio.Valor("InsertOrUpdateExistenciasPDA", "Datos", Conteo))
+        Assert.Equal("false", Servicio.Valor("VerificaExistenciaCero", "CodArticulo", Art))
         Assert.Equal(7D, CDec(Tabla("SeleccionarPrecioExistenciaPDA", "Busqueda", Art).Rows(0)("Existencia")))
-        Llamar("DeleteArticulos", "CodArticulo", Art)
+        Servicio.Valor("DeleteArticulos", "CodArticulo", Art)
     End Sub
 
     ''' <summary>A purchase order counted on a PDA: counted lines go to SAP B1, short ones to the audit.</summary>

@@ -34,14 +34,6 @@ Public Class CajaBovedaTests
         Return Fila
     End Function
 
-    Private Shared Function Datos(Metodo As String, ParamArray Argumentos() As Object) As DataSet
-        Return Servicio.ComoDataSet(Servicio.Llamar(Metodo, Argumentos))
-    End Function
-
-    Private Shared Function Valor(Metodo As String, ParamArray Argumentos() As Object) As String
-        Return Servicio.Llamar(Metodo, Argumentos).Value
-    End Function
-
     ''' <summary>
     ''' Calls a method whose first argument is a DataTable (Servicio.Llamar sends DataSets only): the
     ''' table's own schema, with its main-table mark, and its diffgram.
@@ -66,7 +58,7 @@ Public Class CajaBovedaTests
 
     ''' <summary>Opens the register "CB" under the given code for seller V1, order 1, fund 100.</summary>
     Private Shared Sub Abrir(Apertura As String)
-        Assert.Equal("SUCCESSFULL", Valor("CreateUpdateAperturaCaja", "CodApertura", Apertura, "CodCaja", "CB", "NomCaja", "Caja B", "FechaApertura", "", "MontoApertura", 100D,
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateAperturaCaja", "CodApertura", Apertura, "CodCaja", "CB", "NomCaja", "Caja B", "FechaApertura", "", "MontoApertura", 100D,
             "Arqueo", False, "CodigoVendedorSAP", "S1", "NombreVendedorSAP", "Sap", "CodigoVendedorPOS", "V1", "NombreVendedorPOS", "Ana", "Comentario", "", "FechaCreacion", Date.Today,
             "FechaModificacion", Date.Today, "Usuario", "T", "FechaHoraArqueo", Date.Today, "Orden", 1))
     End Sub
@@ -82,77 +74,70 @@ Public Class CajaBovedaTests
     <Fact>
     Public Sub UnaAperturaRecibeFondoEgresosYCobrosYSeArquea()
         Dim Ap As String = Unico("CBA")
-        Assert.Equal("true", Valor("VerificaNextAperturaCajaNumberDisponible", "CodApertura", Ap))
+        Assert.Equal("true", Servicio.Valor("VerificaNextAperturaCajaNumberDisponible", "CodApertura", Ap))
         Abrir(Ap)
-        Assert.Equal("false", Valor("VerificaNextAperturaCajaNumberDisponible", "CodApertura", Ap))
+        Assert.Equal("false", Servicio.Valor("VerificaNextAperturaCajaNumberDisponible", "CodApertura", Ap))
 
         Dim Almacen As New DataSet, Forma As New DataSet
         Tabla(Almacen, "A", "CodigoAlmacen AlmacenPredeterminado", "CodigoAlmacen", "CBA1", "AlmacenPredeterminado", True)
         Tabla(Forma, "F", "CodFPago", "CodFPago", "CBEF")
-        Assert.Equal("SUCCESSFULL", Valor("CreateUpdateCaja", "CodCaja", "CB", "NomCaja", "Caja B", "FechaCreacion", Date.Today, "FechaModificacion", Date.Today, "CodSeriePOS", "CB",
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateCaja", "CodCaja", "CB", "NomCaja", "Caja B", "FechaCreacion", Date.Today, "FechaModificacion", Date.Today, "CodSeriePOS", "CB",
             "DatosAlmacenes", Almacen, "DatosFormaPago", Forma, "DatosFormaReintegro", Forma))
-        Dim Numero As String = Valor("GetNextNumberFDC", "CodCaja", "CB")
+        Dim Numero As String = Servicio.Valor("GetNextNumberFDC", "CodCaja", "CB")
         Dim Fdc As New DataSet
         Tabla(Fdc, "HDR", Fondo, "NroFDC", Numero, "CodApertura", Ap, "CodCaja", "CB", "CodVendedorPOS", "V1", "MontoApertura", 100D)
         Tabla(Fdc, "LINE", Fondo, "NroFDC", Numero, "Numlinea", 1, "CodApertura", Ap, "CodCaja", "CB", "CodVendedorPOS", "V1", "TipoMoneda", "USD", "Monto", 10D, "MontoBs", 365D, "MontoUSD", 10D)
-        Assert.Equal("SUCCESSFULL", Valor("CreateUpdateFondoDeCaja", "DatosFDC", Fdc))
-        Assert.NotEqual(Numero, Valor("GetNextNumberFDC", "CodCaja", "CB"))
-        Assert.Equal(365D, CDec(Datos("GetTotalFondoCajaByCodApertura", "CodApertura", Ap, "CodVendedorPOS", "V1").Tables(0).Rows(0)("MontoBs")))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateFondoDeCaja", "DatosFDC", Fdc))
+        Assert.NotEqual(Numero, Servicio.Valor("GetNextNumberFDC", "CodCaja", "CB"))
+        Assert.Equal(365D, CDec(Servicio.Tablas("GetTotalFondoCajaByCodApertura", "CodApertura", Ap, "CodVendedorPOS", "V1").Tables(0).Rows(0)("MontoBs")))
 
-        Assert.Equal("SUCCESSFULL", Valor("CreateUpdateArqueoCaja_Egresos", "CodApertura", Ap, "CodCaja", "CB", "CodigoVendedorPOS", "V1", "Orden", 1, "CodEgreso", 1,
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateArqueoCaja_Egresos", "CodApertura", Ap, "CodCaja", "CB", "CodigoVendedorPOS", "V1", "Orden", 1, "CodEgreso", 1,
             "CodTipoEgreso", "E1", "TipoEgreso", "TAXI", "Monto", 30D, "Id_Usuario", "T", "NombreUsuario", "T", "Comentario", ""))
         Dim Cobro As New DataSet
         Tabla(Cobro, "HDR", CobroHdr, "NroCobro", Ap, "CodCaja", "CB", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "Orden", 1, "MontoCobro", 250D)
         Dim Linea As DataRow = Tabla(Cobro, "LINE", CobroLine, "NroCobro", Ap, "NroLinea", 1, "CodCaja", "CB", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "Orden", 1, "TipoCobro", "EFECTIVO", "Monto", 200D)
         Linea.Table.Rows.Add(Linea.ItemArray)("NroLinea") = 2
         Linea.Table.Rows(1)("Monto") = 50D
-        Assert.Equal("SUCCESSFULL", Valor("CreateUpdateCobroTrans", "Cobro", Cobro, "Efectivo2", New DataSet, "EfectivoVueltosOM", New DataSet))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateCobroTrans", "Cobro", Cobro, "Efectivo2", New DataSet, "EfectivoVueltosOM", New DataSet))
 
-        Dim Montos As DataSet = Datos("GetArqueoCaja_MontosporVendedor", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "Orden", 1)
+        Dim Montos As DataSet = Servicio.Tablas("GetArqueoCaja_MontosporVendedor", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "Orden", 1)
         Assert.Equal(250D, CDec(Montos.Tables("Montos").Rows(0)("Monto")))
         Assert.Equal(30D, CDec(Montos.Tables("Egresos").Rows(0)("Monto")))
         Assert.Equal(10D, CDec(Montos.Tables("FondoDeCaja").Rows(0)("MontoUSD")))
 
         Assert.Equal("SUCCESSFULL", ConTabla("CreateArqueoCaja", "Datos", Cifras(Ap, 220D, "").Tables(0), "Orden", 1))
-        Assert.Equal(220D, CDec(Datos("GetArqueoCaja_MontosSelectrow", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "Orden", 1).Tables(0).Rows(0)("TotalEfectivo")))
+        Assert.Equal(220D, CDec(Servicio.Tablas("GetArqueoCaja_MontosSelectrow", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "Orden", 1).Tables(0).Rows(0)("TotalEfectivo")))
     End Sub
 
     <Fact>
     Public Sub UnCierreXYUnCierreZSeGuardanLeenYResumen()
         Dim Ap As String = Unico("CBX")
         Abrir(Ap)
-        Assert.Equal("SUCCESSFULL", Valor("NORVALORCierreDeCaja_X", "Datos", Cifras(Ap, 120D, "X1")))
-        Assert.Equal(120D, CDec(Datos("GetCierre_X_Reporte", "NCierre", "X1", "CodApertura", Ap, "CodCaja", "CB", "CodigoVendedorPOS", "V1").Tables("tabla1").Rows(0)("Efectivo")))
-        Assert.Single(Datos("NORVALOR_CIERRE_Z_ArqueosX", "CodApertura", Ap, "CodCaja", "CB").Tables(0).Rows)
-        Assert.Equal("true", Valor("NORVALOR_CIERRE_Z_VerificaCantCierresX", "CodApertura", Ap, "CodCaja", "CB"))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("NORVALORCierreDeCaja_X", "Datos", Cifras(Ap, 120D, "X1")))
+        Assert.Equal(120D, CDec(Servicio.Tablas("GetCierre_X_Reporte", "NCierre", "X1", "CodApertura", Ap, "CodCaja", "CB", "CodigoVendedorPOS", "V1").Tables("tabla1").Rows(0)("Efectivo")))
+        Assert.Single(Servicio.Tablas("NORVALOR_CIERRE_Z_ArqueosX", "CodApertura", Ap, "CodCaja", "CB").Tables(0).Rows)
+        Assert.Equal("true", Servicio.Valor("NORVALOR_CIERRE_Z_VerificaCantCierresX", "CodApertura", Ap, "CodCaja", "CB"))
 
         Assert.Equal("SUCCESSFULL", ConTabla("NORVALORCierreDeCaja", "Datos", Cifras(Ap, 120D, "Z1").Tables(0)))
         Assert.Equal("SUCCESSFULL", ConTabla("CreateCierreCaja", "Datos", Cifras(Ap, 120D, "Z1").Tables(0), "NombreVendedorPos", "Ana"))
-        Assert.Equal("SUCCESSFULL", Valor("UpdateAperturaCajaCerrar", "CodApertura", Ap))
-        Dim Cierre As DataSet = Datos("GetStructuraTablasCierre", "CodApertura", Ap)
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdateAperturaCajaCerrar", "CodApertura", Ap))
+        Dim Cierre As DataSet = Servicio.Tablas("GetStructuraTablasCierre", "CodApertura", Ap)
         Assert.True(CBool(Cierre.Tables("Apertura").Rows(0)("Cerrado")))
         Assert.Equal("Z1", Cierre.Tables("Apertura").Rows(0)("NCierre"))
         Assert.Equal(120D, CDec(Cierre.Tables("Apertura").Rows(0)("TotalEfectivo")))
         Assert.Single(Cierre.Tables("Cierre").Rows)
-        Assert.Equal(9, Datos("GetCierre_Z_MovimientosCaja", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "Orden", 1).Tables.Count)
-        Assert.Equal("SUCCESSFULL", Valor("UpdateTransaccionesCorteZ", "NCierre", "Z1", "CodApertura", Ap, "CodVendedor", "V1", "Orden", 1, "Numero", "Z1", "CodCaja", "CB"))
+        Assert.Equal(9, Servicio.Tablas("GetCierre_Z_MovimientosCaja", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "Orden", 1).Tables.Count)
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdateTransaccionesCorteZ", "NCierre", "Z1", "CodApertura", Ap, "CodVendedor", "V1", "Orden", 1, "Numero", "Z1", "CodCaja", "CB"))
 
-        Dim Ajustes As DataSet = Datos("GetParametrizacionSelectAll")
-        If Ajustes.Tables(0).Rows.Count = 0 Then
-            Dim Fila As DataRow = Ajustes.Tables(0).Rows.Add()
-            For Each C As DataColumn In Ajustes.Tables(0).Columns
-                Fila(C) = If(C.DataType Is GetType(String), "", If(C.DataType Is GetType(Boolean), CObj(False), If(C.DataType Is GetType(Date), CObj(Date.Today), CObj(0))))
-            Next
-            Assert.Equal("SUCCESSFULL", Valor("CreateUpdateParametrizaciones", "Usuario", "T", "DatosParametrizacion", Ajustes))
-        End If
-        Assert.Equal("SUCCESSFULL", Valor("CreateNORVALOR_RESUMENCIERRECAJA", "CodApertura", Ap, "CodCaja", "CB"))
+        Servicio.Ajustes()
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateNORVALOR_RESUMENCIERRECAJA", "CodApertura", Ap, "CodCaja", "CB"))
     End Sub
 
     ''' <summary>A pass of one USD line from register CB's opening to the operating register given.</summary>
     Private Shared Function PasarABoveda(Ap As String, Boveda As String, Monto As Decimal) As String
         Dim Numero As String = Unico("PB"), Monedas As New DataSet
         Tabla(Monedas, "LINE", Pase, "NroPase", Numero, "Nrolinea", 1, "CodApertura", Ap, "CodCaja", "CB", "NomCaja", "Caja B", "Tipo_Pase", "EFECTIVO", "TipoMoneda", "USD", "Monto", Monto, "Comentario", "")
-        Assert.Equal("SUCCESSFULL", Valor("CreateUpdatePaseBoveda", "Numero", Numero, "CodApertura", Ap, "CodCaja", "CB", "NomCaja", "Caja B", "Fecha", Date.Today, "TotalPase", Monto,
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdatePaseBoveda", "Numero", Numero, "CodApertura", Ap, "CodCaja", "CB", "NomCaja", "Caja B", "Fecha", Date.Today, "TotalPase", Monto,
             "Usuario", "T", "Autorizado", "T", "Recibido", "", "Contabilizado", False, "Rechazado", False, "FechaContabilizado", Date.Today, "Comentario", "", "Comentario1", "",
             "DataMonedas", Monedas, "idcajaoperativa", Boveda, "nomcajaoperativa", "Boveda", "TasaUSD", 36.5D, "TasaEUR", 40D, "TasaCOP", 0.01D, "CodigoVendedorPOS", "V1", "NombreVendedorPOS", "Ana"))
         Return Numero
@@ -161,24 +146,24 @@ Public Class CajaBovedaTests
     <Fact>
     Public Sub UnPaseABovedaSeApruebaYSumaAlSaldoDeLaCajaOperativa()
         Dim Boveda As String = Unico("BO"), Ap As String = Unico("CBP")
-        Assert.Equal("SUCCESSFULL", Valor("CreateUpdateCajaOperativa", "Id_CajaOperativa", Boveda, "Descripcion", "Boveda principal", "Fecha_Creacion", Date.Today, "Fecha_Modificacion", Date.Today,
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateCajaOperativa", "Id_CajaOperativa", Boveda, "Descripcion", "Boveda principal", "Fecha_Creacion", Date.Today, "Fecha_Modificacion", Date.Today,
             "Usuario", "T", "CuentaContable", "", "ContraPartida", "", "NombreCuenta", "", "NombreCuenta1", "", "Tipocaja", 1))
-        Assert.Equal("Boveda principal", Datos("GetCajaOperativaSelect", "Caja", Boveda).Tables(0).Rows(0)("Descripcion"))
-        Assert.Equal("SUCCESSFULL", Valor("UpdateCorrelativoPaseBoveda", "CodCaja", "CB", "NumPaseBoveda", "PB-000041"))
-        Assert.Equal("PB-000042", Datos("GetPaseBovedaCorrelativo", "CodCaja", "CB").Tables(0).Rows(0)(0))
+        Assert.Equal("Boveda principal", Servicio.Tablas("GetCajaOperativaSelect", "Caja", Boveda).Tables(0).Rows(0)("Descripcion"))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdateCorrelativoPaseBoveda", "CodCaja", "CB", "NumPaseBoveda", "PB-000041"))
+        Assert.Equal("PB-000042", Servicio.Tablas("GetPaseBovedaCorrelativo", "CodCaja", "CB").Tables(0).Rows(0)(0))
         Abrir(Ap)
         Dim Numero As String = PasarABoveda(Ap, Boveda, 40D)
-        Assert.Equal(Boveda, Datos("GetPasesBovedaSelectAll", "CodCaja", "CB", "CodApertura", Ap).Tables(0).Rows(0)("CodBovedaPrincipal"))
-        Assert.Equal("SUCCESSFULL", Valor("UpdatePasesBovedaAprobado", "NroPase", Numero, "CodCaja", "CB", "CodApertura", Ap, "Usuario", "Jefe"))
-        Assert.Equal(40D, CDec(Datos("GetArqueoCaja_PaseBoveda", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "TipoReporte", "X").Tables(0).Rows(0)("Monto")))
+        Assert.Equal(Boveda, Servicio.Tablas("GetPasesBovedaSelectAll", "CodCaja", "CB", "CodApertura", Ap).Tables(0).Rows(0)("CodBovedaPrincipal"))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdatePasesBovedaAprobado", "NroPase", Numero, "CodCaja", "CB", "CodApertura", Ap, "Usuario", "Jefe"))
+        Assert.Equal(40D, CDec(Servicio.Tablas("GetArqueoCaja_PaseBoveda", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "TipoReporte", "X").Tables(0).Rows(0)("Monto")))
 
         Dim Saldo As Object() = {"CodigoTipoCaja", Boveda, "TipoCaja", "Boveda", "CodigoMoneda", "USD", "TipoMoneda", "DOLAR", "MontoApertura", 0D, "SaldoDisponible", 40D,
             "FechaCreacion", Date.Today, "FechaModificacion", Date.Today, "Usuario", "T", "EnviadoASAP", False}
-        Assert.Equal("SUCCESSFULL", Valor("CreateUpdateSaldoDisponibleSuma", Saldo))
-        Assert.Equal("SUCCESSFULL", Valor("CreateUpdateSaldoDisponibleSuma", Saldo))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateSaldoDisponibleSuma", Saldo))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateSaldoDisponibleSuma", Saldo))
         Saldo(11) = 15D
-        Assert.Equal("SUCCESSFULL", Valor("CreateUpdateSaldoDisponibleResta", Saldo))
-        Assert.Equal(65D, CDec(Datos("GetBuscarSaldoDisponible", "Codigo", Boveda).Tables(0).Rows(0)("SaldoDisponible")))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateSaldoDisponibleResta", Saldo))
+        Assert.Equal(65D, CDec(Servicio.Tablas("GetBuscarSaldoDisponible", "Codigo", Boveda).Tables(0).Rows(0)("SaldoDisponible")))
     End Sub
 
     <Fact>
@@ -186,62 +171,62 @@ Public Class CajaBovedaTests
         Dim Ap As String = Unico("CBR")
         Abrir(Ap)
         Dim Numero As String = PasarABoveda(Ap, "BOR", 25D)
-        Assert.Equal("SUCCESSFULL", Valor("UpdatePaseBovedaLineRechazado", "NroPase", Numero, "CodCaja", "CB", "CodApertura", Ap, "Motivo", "Falta", "Usuario", "Jefe"))
-        Assert.Equal("UNSUCCESSFULL", Valor("UpdatePasesBovedaAprobado", "NroPase", Numero, "CodCaja", "CB", "CodApertura", Ap, "Usuario", "Jefe"))
-        Assert.Empty(Datos("GetArqueoCaja_PaseBoveda", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "TipoReporte", "X").Tables(0).Rows)
-        Assert.Contains(Datos("ListadoPasesLiberadosRechazadosXEstatus", "FechaInicio", Date.Today, "FechaFin", Date.Today, "Estatus", "RECHAZADO", "CodCaja", "CB").Tables(0).Rows.Cast(Of DataRow), Function(f) f("NroPase").ToString() = Numero)
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdatePaseBovedaLineRechazado", "NroPase", Numero, "CodCaja", "CB", "CodApertura", Ap, "Motivo", "Falta", "Usuario", "Jefe"))
+        Assert.Equal("UNSUCCESSFULL", Servicio.Valor("UpdatePasesBovedaAprobado", "NroPase", Numero, "CodCaja", "CB", "CodApertura", Ap, "Usuario", "Jefe"))
+        Assert.Empty(Servicio.Tablas("GetArqueoCaja_PaseBoveda", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "TipoReporte", "X").Tables(0).Rows)
+        Assert.Contains(Servicio.Tablas("ListadoPasesLiberadosRechazadosXEstatus", "FechaInicio", Date.Today, "FechaFin", Date.Today, "Estatus", "RECHAZADO", "CodCaja", "CB").Tables(0).Rows.Cast(Of DataRow), Function(f) f("NroPase").ToString() = Numero)
     End Sub
 
     <Fact>
     Public Sub UnVendedorSeAgregaALaAperturaYSeQuita()
         Dim Ap As String = Unico("CBV")
-        Assert.Equal("UNSUCCESSFULL", Valor("CreateUpdateAperturaCajaUser", "CodApertura", Ap, "CodigoVendedorPOS", "V2", "NombreVendedorPOS", "Luis"))
+        Assert.Equal("UNSUCCESSFULL", Servicio.Valor("CreateUpdateAperturaCajaUser", "CodApertura", Ap, "CodigoVendedorPOS", "V2", "NombreVendedorPOS", "Luis"))
         Abrir(Ap)
-        Assert.Equal("False", Valor("ArqueoCaja_VerifyAddUser", "CodApertura", Ap))
-        Assert.Equal("SUCCESSFULL", Valor("CreateUpdateAperturaCajaUser", "CodApertura", Ap, "CodigoVendedorPOS", "V2", "NombreVendedorPOS", "Luis"))
-        Assert.Equal(2, CInt(Datos("GetStructuraTablasCierre", "CodApertura", Ap).Tables("Arqueo").Rows(1)("Orden")))
-        Assert.Equal("SUCCESSFULL", Valor("ArqueoCaja_DeleteUser", "CodApertura", Ap, "CodigoVendedorPOS", "V2"))
-        Assert.Equal("SUCCESSFULL", Valor("AperturaCaja_Delete", "CodApertura", Ap, "CodigoVendedorPOS", "V1"))
-        Assert.Equal("true", Valor("VerificaNextAperturaCajaNumberDisponible", "CodApertura", Ap))
+        Assert.Equal("False", Servicio.Valor("ArqueoCaja_VerifyAddUser", "CodApertura", Ap))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateAperturaCajaUser", "CodApertura", Ap, "CodigoVendedorPOS", "V2", "NombreVendedorPOS", "Luis"))
+        Assert.Equal(2, CInt(Servicio.Tablas("GetStructuraTablasCierre", "CodApertura", Ap).Tables("Arqueo").Rows(1)("Orden")))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("ArqueoCaja_DeleteUser", "CodApertura", Ap, "CodigoVendedorPOS", "V2"))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("AperturaCaja_Delete", "CodApertura", Ap, "CodigoVendedorPOS", "V1"))
+        Assert.Equal("true", Servicio.Valor("VerificaNextAperturaCajaNumberDisponible", "CodApertura", Ap))
     End Sub
 
     <Fact>
     Public Sub UnValeSeGuardaSeLeeYSeCierra()
-        Dim Numero As String = Valor("GetValesCorrelativo")
+        Dim Numero As String = Servicio.Valor("GetValesCorrelativo")
         Dim Vales As New DataSet, Facturas As New DataSet
         For Each Nombre As String In {"HDR", "LINE"}
             Tabla(Vales, Nombre, Vale, "NroVale", Numero, "NroLinea", 1, "TipoMoneda", "USD", "Monto", 12D, "NomReceptor", "Pedro")
         Next
-        Assert.Equal("SUCCESSFULL", Valor("Create_Vales", "datos", Vales))
-        Dim Leido As DataSet = Datos("GetValesAll", "Nrodoc", Numero, "fecha", Date.Today)
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("Create_Vales", "datos", Vales))
+        Dim Leido As DataSet = Servicio.Tablas("GetValesAll", "Nrodoc", Numero, "fecha", Date.Today)
         Assert.Equal("Pedro", Leido.Tables("HDR").Rows(0)("NomReceptor"))
         Assert.Single(Leido.Tables("LINE").Rows)
-        Assert.NotEqual(Numero, Valor("GetValesCorrelativo"))
+        Assert.NotEqual(Numero, Servicio.Valor("GetValesCorrelativo"))
 
         Tabla(Facturas, "FACT", "NroVale CodTransaccion CodProveedor Proveedor NroFactura FechaFactura Monto CodCtaSAP TasaUSD TasaEUR MontoUsd Estatus CodArticulo NomArticulo Cantidad PrecioUnitario Iva TotalLinea",
               "NroVale", Numero, "NroFactura", "F1", "Monto", 12D, "Estatus", True)
-        Assert.Equal("SUCCESSFULL", Valor("CreateUpdate_Vales_factura", "NroVale", Numero, "datos", Facturas))
-        Assert.Contains(Datos("GetValesAConciliarAll").Tables(0).Rows.Cast(Of DataRow), Function(f) f("NroVale").ToString() = Numero)
-        Assert.Equal("SUCCESSFULL", Valor("Cerrar_Vale", "Nrodoc", Numero, "ComentarioVale", "Conciliado", "Cerrado", True))
-        Assert.DoesNotContain(Datos("GetbusquedavalesAll").Tables(0).Rows.Cast(Of DataRow), Function(f) f("NroVale").ToString() = Numero)
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdate_Vales_factura", "NroVale", Numero, "datos", Facturas))
+        Assert.Contains(Servicio.Tablas("GetValesAConciliarAll").Tables(0).Rows.Cast(Of DataRow), Function(f) f("NroVale").ToString() = Numero)
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("Cerrar_Vale", "Nrodoc", Numero, "ComentarioVale", "Conciliado", "Cerrado", True))
+        Assert.DoesNotContain(Servicio.Tablas("GetbusquedavalesAll").Tables(0).Rows.Cast(Of DataRow), Function(f) f("NroVale").ToString() = Numero)
     End Sub
 
     <Theory>
     <InlineData("GetMovimientoBovedaCorrelativo", "CreateUpdate_MovimientoBoveda", "UpdateMoviminetoBovedaEgresoAnulado", "GetMovimientosBovedaAll")>
     <InlineData("GetMovimientoBovedaCorrelativoIngresos", "CreateUpdate_MovimientoBovedaIngresos", "UpdateMoviminetoBovedaIngresoAnulado", "GetMovimientosBovedaIngresosAll")>
     Public Sub UnMovimientoDeBovedaSeGuardaYSeAnula(Correlativo As String, Crear As String, Anular As String, Leer As String)
-        Dim Numero As String = Valor(Correlativo)
+        Dim Numero As String = Servicio.Valor(Correlativo)
         Dim Mov As New DataSet
         For Each Nombre As String In {"HDR", "LINE"}
             Tabla(Mov, Nombre, Movimiento, "NroTransaccion", Numero, "NroLinea", 1, "TipoMoneda", "USD", "Monto", 70D, "Anulado", "0", "Motivo", "Deposito")
         Next
-        Assert.Equal("SUCCESSFULL", Valor(Crear, "datos", Mov))
-        Assert.NotEqual(Numero, Valor(Correlativo))
-        Assert.Equal("0", Valor(Anular, "NroTransaccion", Numero, "FechaTransaccion", Date.Today, "NReferencia", "R1"))
-        Dim Leido As DataSet = Datos(Leer, "Nrodoc", Numero, "fecha", Date.Today)
+        Assert.Equal("SUCCESSFULL", Servicio.Valor(Crear, "datos", Mov))
+        Assert.NotEqual(Numero, Servicio.Valor(Correlativo))
+        Assert.Equal("0", Servicio.Valor(Anular, "NroTransaccion", Numero, "FechaTransaccion", Date.Today, "NReferencia", "R1"))
+        Dim Leido As DataSet = Servicio.Tablas(Leer, "Nrodoc", Numero, "fecha", Date.Today)
         Assert.Equal("1", Leido.Tables("HDR").Rows(0)("Anulado"))
         Assert.Equal(70D, CDec(Leido.Tables("LINE").Rows(0)("Monto")))
-        Assert.Equal("-1", Valor(Anular, "NroTransaccion", Unico("NO"), "FechaTransaccion", Date.Today, "NReferencia", "R1"))
+        Assert.Equal("-1", Servicio.Valor(Anular, "NroTransaccion", Unico("NO"), "FechaTransaccion", Date.Today, "NReferencia", "R1"))
     End Sub
 
     <Fact>
@@ -251,15 +236,15 @@ Public Class CajaBovedaTests
         Tabla(Fac, "HDR", Factura, "NumFactura", Ap, "CodCaja", "CB", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "Orden", 1, "Total", 116D, "FacturaACredito", True, "EnEspera", False, "Cobrada", False)
         Fac.Tables.Add("LINE") : Fac.Tables.Add("IMPUESTOS")
         Tabla(Cobro, "FC", "NumFactura CodCaja CodCliente Orden NCobro DocEntry Total", "NumFactura", Ap, "CodCaja", "CB", "Total", 116D)
-        Assert.Equal("SUCCESSFULL", Valor("CreateUpdateFacturaTrans", "Factura", Fac, "Cobro", New DataSet, "Facturacobro", Cobro, "TipoFactura", "CREDITO", "Efectivo2", New DataSet, "EfectivoVueltosOM", New DataSet))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateFacturaTrans", "Factura", Fac, "Cobro", New DataSet, "Facturacobro", Cobro, "TipoFactura", "CREDITO", "Efectivo2", New DataSet, "EfectivoVueltosOM", New DataSet))
 
-        Assert.Equal("116", Valor("GetTotalFacturadoImpresora", "CodCaja", "CB", "CodApertura", Ap, "Cobrada", False))
-        Assert.Equal(116D, CDec(Datos("GetArqueoCaja_FacturaCredito", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "TipoReporte", "X").Tables(0).Rows(0)("Total")))
-        Assert.Equal("false", Valor("NORVALOR_CIERRE_Z_VerificaCantCierresX", "CodApertura", Ap, "CodCaja", "CB"))
-        Assert.Equal("SUCCESSFULL", Valor("NORVALOR_FACTURAHDR_Update_X", "CodCaja", "CB", "CodApertura", Ap, "NCorteX", "X1", "FechaFactura", Date.Today))
-        Assert.Equal("true", Valor("NORVALOR_CIERRE_Z_VerificaCantCierresX", "CodApertura", Ap, "CodCaja", "CB"))
-        Assert.Equal("UNSUCCESSFULL", Valor("NORVALOR_FACTURAHDR_Update_X", "CodCaja", "CB", "CodApertura", Ap, "NCorteX", "X2", "FechaFactura", Date.Today))
-        Assert.Equal(1, CInt(Datos("GetCierre_Z_MovimientosCaja", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "Orden", 1).Tables("Contadores").Rows(0)("Facturas")))
+        Assert.Equal("116", Servicio.Valor("GetTotalFacturadoImpresora", "CodCaja", "CB", "CodApertura", Ap, "Cobrada", False))
+        Assert.Equal(116D, CDec(Servicio.Tablas("GetArqueoCaja_FacturaCredito", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "TipoReporte", "X").Tables(0).Rows(0)("Total")))
+        Assert.Equal("false", Servicio.Valor("NORVALOR_CIERRE_Z_VerificaCantCierresX", "CodApertura", Ap, "CodCaja", "CB"))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("NORVALOR_FACTURAHDR_Update_X", "CodCaja", "CB", "CodApertura", Ap, "NCorteX", "X1", "FechaFactura", Date.Today))
+        Assert.Equal("true", Servicio.Valor("NORVALOR_CIERRE_Z_VerificaCantCierresX", "CodApertura", Ap, "CodCaja", "CB"))
+        Assert.Equal("UNSUCCESSFULL", Servicio.Valor("NORVALOR_FACTURAHDR_Update_X", "CodCaja", "CB", "CodApertura", Ap, "NCorteX", "X2", "FechaFactura", Date.Today))
+        Assert.Equal(1, CInt(Servicio.Tablas("GetCierre_Z_MovimientosCaja", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "Orden", 1).Tables("Contadores").Rows(0)("Facturas")))
     End Sub
 
 End Class

@@ -41,7 +41,7 @@ Public Class CobrosNotasCreditoTests
     End Function
 
     Private Shared Function Filas(Metodo As String, ParamArray Argumentos() As Object) As DataRowCollection
-        Return Servicio.ComoDataSet(Servicio.Llamar(Metodo, Argumentos)).Tables(0).Rows
+        Return Servicio.Tablas(Metodo, Argumentos).Tables(0).Rows
     End Function
 
     Private Shared Function Unico(Prefijo As String) As String
@@ -97,7 +97,7 @@ Public Class CobrosNotasCreditoTests
         Tabla(Efectivo, Denominacion, "NCobro", Numero, "denominacion", 20, "MontoPago", 20D, "TipoTransaccion", "COBRO")
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateCobroTrans", "Cobro", Cobro, "Efectivo2", Efectivo, "EfectivoVueltosOM", New DataSet).Value)
 
-        Dim Leido As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetTablaCobrosByCodigo", "NDocumento", Numero))
+        Dim Leido As DataSet = Servicio.Tablas("GetTablaCobrosByCodigo", "NDocumento", Numero)
         Assert.Equal(150D, CDec(Leido.Tables("HDR").Rows(0)("MontoCobro")))
         Assert.Equal(2, Leido.Tables("LINE").Rows.Count)
         Assert.Equal(20, CInt(Filas("GetTablasCobrosDenominacionUsByCodigo", "NCobro", Numero)(0)("Denominacion")))
@@ -109,7 +109,7 @@ Public Class CobrosNotasCreditoTests
         Dim Numero As String = Unico("NC")
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateNotaCreditoTrans", "NotaCredito", Nota(Numero, "C11"), "Factura", Factura(Numero)).Value)
 
-        Dim Leida As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetTablasNCreditoByCodigo", "NDocumento", Numero, "CodCaja", "N11"))
+        Dim Leida As DataSet = Servicio.Tablas("GetTablasNCreditoByCodigo", "NDocumento", Numero, "CodCaja", "N11")
         Assert.Equal(116D, CDec(Leida.Tables("HDR").Rows(0)("Total")))
         Assert.Equal(100D, CDec(Leida.Tables("LINE").Rows(0)("PrecioUnt")))
         Assert.Equal(16D, CDec(Leida.Tables("IMPUESTO").Rows(0)("MontoImpuesto")))
@@ -144,7 +144,7 @@ Public Class CobrosNotasCreditoTests
         Dim Datos As DataSet = Nota(Numero, "C11")
         Datos.Tables(2).Columns.Remove("MontoImpuesto")
         Assert.Throws(Of Exception)(Function() Servicio.Llamar("CreateUpdateNotaCreditoTrans", "NotaCredito", Datos, "Factura", Factura(Numero)))
-        Dim Leida As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetTablasNCreditoByCodigo", "NDocumento", Numero, "CodCaja", "N11"))
+        Dim Leida As DataSet = Servicio.Tablas("GetTablasNCreditoByCodigo", "NDocumento", Numero, "CodCaja", "N11")
         Assert.Equal(0, Leida.Tables("HDR").Rows.Count + Leida.Tables("LINE").Rows.Count)
     End Sub
 
@@ -173,7 +173,7 @@ Public Class CobrosNotasCreditoTests
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("GetUpdateFacturaLineDevuelto", Linea.Concat({"NumLineas", 1}).ToArray()).Value)
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("UpdateFacturaCreditoMontoPendiente", "NumFactura", Ap, "CodApertura", Ap, "Caja", "N11", "CodCliente", "C11", "Monto", 16D, "MontoUSD", 0D).Value)
 
-        Dim Leida As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetTablasFacturasByCodigonc", "NDocumento", Ap, "CodCaja", "N11", "CodApertura", Ap))
+        Dim Leida As DataSet = Servicio.Tablas("GetTablasFacturasByCodigonc", "NDocumento", Ap, "CodCaja", "N11", "CodApertura", Ap)
         Assert.Equal(100D, CDec(Leida.Tables("HDR").Rows(0)("MontoSinAplicar")))
         Assert.True(CBool(Leida.Tables("LINE").Rows(0)("Devolucion")))
         Assert.Equal("UNSUCCESSFULL", Servicio.Llamar("UpdateFacturaCreditoMontoPendiente", "NumFactura", Ap, "CodApertura", Ap, "Caja", "N11", "CodCliente", "OTRO", "Monto", 16D, "MontoUSD", 0D).Value)
@@ -189,7 +189,7 @@ Public Class CobrosNotasCreditoTests
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("UpdateCorrelativoReciboCobro", "Correlativo", Numero, "CodCaja", "R72").Value)
         Assert.NotEqual(Numero, Servicio.Llamar("GetNextCorrelativoReciboCobro", "CodCaja", "R72").Value)
 
-        Dim Leido As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetTablasReciboCobroByCodigoReimpresion", "NDocumento", Numero, "CodCaja", "R72", "CodApertura", "AP72"))
+        Dim Leido As DataSet = Servicio.Tablas("GetTablasReciboCobroByCodigoReimpresion", "NDocumento", Numero, "CodCaja", "R72", "CodApertura", "AP72")
         Assert.Equal(40D, CDec(Leido.Tables("HDR").Rows(0)("TotalAbonado")))
         Assert.Equal("F72", Leido.Tables("LINE").Rows(0)("NFactura"))
         Assert.Contains(Filas("GetReciboCobroReimpresion", "CodCliente", "C72").Cast(Of DataRow), Function(f) f("NroRecibo").ToString() = Numero)
@@ -202,7 +202,7 @@ Public Class CobrosNotasCreditoTests
         Tabla(Reintegro, ReintegroLine, "NroReInt", Numero, "NroLinea", 1, "CodCaja", "R73", "Monto", 50D)
         Tabla(Billetes, Denominacion, "denominacion", 10, "MontoPago", 50D, "TipoTransaccion", "REINTEGRO")
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateReintegroTrans", "Reintegro", Reintegro, "Denominacion", Billetes).Value)
-        Dim Leido As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetTablaReitegroByCodigo", "NDocumento", Numero, "CodCaja", "R73"))
+        Dim Leido As DataSet = Servicio.Tablas("GetTablaReitegroByCodigo", "NDocumento", Numero, "CodCaja", "R73")
         Assert.Equal("NC73", Leido.Tables("HDR").Rows(0)("NumNC"))
         Assert.Equal(50D, CDec(Leido.Tables("LINE").Rows(0)("Monto")))
         Assert.Equal("NC73", Filas("GetTablasCobrosDenominacionUsByCodigo", "NCobro", Numero)(0)("NFactura"))

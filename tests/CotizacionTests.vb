@@ -22,10 +22,10 @@ Public Class CotizacionTests
                 Tabla.Columns.Add(Nombre, If(Logicos.Contains(" " & Nombre & " "), GetType(Boolean), If(Fechas.Contains(" " & Nombre & " "), GetType(Date), If(Textos.Contains(" " & Nombre & " "), GetType(String), GetType(Decimal)))))
             Next
         Next
-        Dim Encabezado As DataRow = Nuevo(Datos.Tables(0), Numero, Caja)
+        Dim Encabezado As DataRow = Servicio.Fila(Datos.Tables(0), "NumFactura", Numero, "CodCaja", Caja)
         Encabezado("EnEspera") = True
         For i As Integer = 0 To Articulos.Length - 1 Step 2
-            Dim Linea As DataRow = Nuevo(Datos.Tables(1), Numero, Caja)
+            Dim Linea As DataRow = Servicio.Fila(Datos.Tables(1), "NumFactura", Numero, "CodCaja", Caja)
             Linea("NumLineas") = i \ 2 + 1
             Linea("CodArticulo") = Articulos(i)
             Linea("Cantidad") = 1
@@ -38,16 +38,6 @@ Public Class CotizacionTests
         Return Datos
     End Function
 
-    Private Shared Function Nuevo(Tabla As DataTable, Numero As String, Caja As String) As DataRow
-        Dim Fila As DataRow = Tabla.Rows.Add()
-        For Each Columna As DataColumn In Tabla.Columns
-            Fila(Columna) = If(Columna.DataType Is GetType(Boolean), False, If(Columna.DataType Is GetType(Date), CObj(Date.Today), 0D))
-        Next
-        Fila("NumFactura") = Numero
-        Fila("CodCaja") = Caja
-        Return Fila
-    End Function
-
     <Fact>
     Public Sub UnaCotizacionSeGuardaSeLeeYSeProcesa()
         Dim Numero As String = Servicio.Llamar("GetNextCorrelativoCotizacion", "CodCaja", "Q1").Value
@@ -55,14 +45,14 @@ Public Class CotizacionTests
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("UpdateCorrelativoCotizacion", "Correlativo", Numero, "CodCaja", "Q1").Value)
         Assert.Equal("CT-" & (CInt(Numero.Substring(3)) + 1).ToString("00000000"), Servicio.Llamar("GetNextCorrelativoCotizacion", "CodCaja", "Q1").Value)
 
-        Dim Tablas As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetTablasCotizacionByCodigoEsperaNew", "NDocumento", Numero, "CodCaja", "Q1", "CodApertura", "0"))
+        Dim Tablas As DataSet = Servicio.Tablas("GetTablasCotizacionByCodigoEsperaNew", "NDocumento", Numero, "CodCaja", "Q1", "CodApertura", "0")
         Assert.Equal(1, Tablas.Tables("HDR").Rows.Count)
         Assert.Equal(2, Tablas.Tables("LINE").Rows.Count)
         Assert.Equal(4.8D, Math.Round(CDec(Tablas.Tables("IMPUESTO").Rows(0)("MontoImpuesto")), 2))
-        Assert.Equal(1, Servicio.ComoDataSet(Servicio.Llamar("GetCotizacionEnEspera", "CodCaja", "Q1", "CodApertura", "0")).Tables(0).Rows.Count)
+        Assert.Equal(1, Servicio.Tablas("GetCotizacionEnEspera", "CodCaja", "Q1", "CodApertura", "0").Tables(0).Rows.Count)
 
         Servicio.Llamar("UpdateCotizacionProcesada", "NCotizacion", Numero, "CodCaja", "Q1", "Rif", "0", "CodApertura", "0")
-        Assert.Equal(0, Servicio.ComoDataSet(Servicio.Llamar("GetCotizacionEnEspera", "CodCaja", "Q1", "CodApertura", "0")).Tables(0).Rows.Count)
+        Assert.Equal(0, Servicio.Tablas("GetCotizacionEnEspera", "CodCaja", "Q1", "CodApertura", "0").Tables(0).Rows.Count)
     End Sub
 
     <Fact>
@@ -70,7 +60,7 @@ Public Class CotizacionTests
         Dim Datos As DataSet = Cotizacion("CT-00000009", "C9", "A001", 10D)
         Datos.Tables(1).Columns.Remove("Precio")
         Assert.Throws(Of Exception)(Function() Servicio.Llamar("CreateUpdateCotizacion", "Factura", Datos, "TasaUsd", 1D))
-        Assert.Equal(0, Servicio.ComoDataSet(Servicio.Llamar("GetTablasCotizacionByCodigoEsperaNew", "NDocumento", "CT-00000009", "CodCaja", "C9", "CodApertura", "0")).Tables("HDR").Rows.Count)
+        Assert.Equal(0, Servicio.Tablas("GetTablasCotizacionByCodigoEsperaNew", "NDocumento", "CT-00000009", "CodCaja", "C9", "CodApertura", "0").Tables("HDR").Rows.Count)
     End Sub
 
 End Class

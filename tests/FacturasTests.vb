@@ -29,14 +29,7 @@ Public Class FacturasTests
                     If(Text.RegularExpressions.Regex.IsMatch(Nombre, "^(Monto|Total|Precio|Porc|Tasa|Cantidad|Costo|SubTotal|Exento|Retencion|Base|Iva|Descuento|ArtFactorUM)"), GetType(Decimal), GetType(String))))))
             Next
         End If
-        Dim Nueva As DataRow = Tabla.Rows.Add()
-        For Each Columna As DataColumn In Tabla.Columns
-            Nueva(Columna) = If(Columna.DataType Is GetType(Boolean), False, If(Columna.DataType Is GetType(Date), CObj(Date.Today), If(Columna.DataType Is GetType(String), CObj(""), 0)))
-        Next
-        For i As Integer = 0 To Valores.Length - 1 Step 2
-            Nueva(CStr(Valores(i))) = Valores(i + 1)
-        Next
-        Return Nueva
+        Return Servicio.Fila(Tabla, Valores)
     End Function
 
     ''' <summary>An invoice of one line per pair of article and price (quantity 2, 16 % tax) for a customer, with its tax total.</summary>
@@ -67,29 +60,25 @@ Public Class FacturasTests
                                "Efectivo2", Billetes, "EfectivoVueltosOM", New DataSet).Value
     End Function
 
-    Private Shared Function Tablas(Metodo As String, ParamArray Argumentos() As Object) As DataSet
-        Return Servicio.ComoDataSet(Servicio.Llamar(Metodo, Argumentos))
-    End Function
-
     <Fact>
     Public Sub UnaFacturaSeGuardaSeLeeYSeReimprime()
         Dim Numero As String = "FA-" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Assert.Equal("SUCCESSFULL", Guardar(Factura(Numero, "F1", "J-F1", "A001", 10D, "A002", 5D), "CONTADO"))
 
-        Dim Leida As DataSet = Tablas("GetTablasFacturasByCodigo", "NDocumento", Numero, "CodCaja", "F1")
+        Dim Leida As DataSet = Servicio.Tablas("GetTablasFacturasByCodigo", "NDocumento", Numero, "CodCaja", "F1")
         Assert.Equal(2, Leida.Tables("LINE").Rows.Count)
         Assert.Equal(4.8D, CDec(Leida.Tables("IMPUESTO").Rows(0)("MontoImpuesto")))
-        Dim Copia As DataSet = Tablas("GetTablasFacturasByCodigoReimprimir", "NDocumento", Numero, "CodCaja", "F1", "CodApertura", "APF1")
+        Dim Copia As DataSet = Servicio.Tablas("GetTablasFacturasByCodigoReimprimir", "NDocumento", Numero, "CodCaja", "F1", "CodApertura", "APF1")
         Assert.Equal(34.8D, CDec(Copia.Tables("HDR").Rows(0)("Total")))
         Assert.Equal({False, True}, Copia.Tables("LINE").Rows.Cast(Of DataRow).Select(Function(r) CBool(r("AplicoDescuentoEspecial"))).ToArray())
-        Assert.Equal(2, Tablas("GetTablasDocumentoByCodigoReimprimir", "NDocumento", Numero, "CodCaja", "F1", "CodApertura", "APF1", "TipoDoc", "FA").Tables("LINE").Rows.Count)
-        Assert.Equal(1, Tablas("GetCobrosByCodigo", "NDocumento", "C" & Numero).Tables("LINE").Rows.Count)
-        Dim Stock As DataSet = Tablas("GetAuditoriaPorDocumentosStock", "DocNum", Numero, "ObjType", "13", "TipoDoc", "FA", "TipoDocCancel", "", "FechaDesde", Date.Today, "FechaHasta", Date.Today)
+        Assert.Equal(2, Servicio.Tablas("GetTablasDocumentoByCodigoReimprimir", "NDocumento", Numero, "CodCaja", "F1", "CodApertura", "APF1", "TipoDoc", "FA").Tables("LINE").Rows.Count)
+        Assert.Equal(1, Servicio.Tablas("GetCobrosByCodigo", "NDocumento", "C" & Numero).Tables("LINE").Rows.Count)
+        Dim Stock As DataSet = Servicio.Tablas("GetAuditoriaPorDocumentosStock", "DocNum", Numero, "ObjType", "13", "TipoDoc", "FA", "TipoDocCancel", "", "FechaDesde", Date.Today, "FechaHasta", Date.Today)
         Assert.Equal({2D, 2D}, Stock.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CDec(r("Ouqty"))).ToArray())
 
-        Assert.Equal(Numero, Tablas("GetTransaccionesAEnviarIndividual", "CodCaja", "F1", "NumFactura", Numero).Tables(0).Rows(0)("NumFactura"))
+        Assert.Equal(Numero, Servicio.Tablas("GetTransaccionesAEnviarIndividual", "CodCaja", "F1", "NumFactura", Numero).Tables(0).Rows(0)("NumFactura"))
         Servicio.Llamar("UpdateFacturasStatus", "NumFactura", Numero, "CodCaja", "F1", "Cobrada", True, "EnviadoASAP", True, "E", "", "DocEntry", 7, "CodClienteContado", "")
-        Assert.DoesNotContain(Numero, Tablas("GetTransaccionesAEnviarPorCajas", "CodCaja", "F1").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("NumFactura"))))
+        Assert.DoesNotContain(Numero, Servicio.Tablas("GetTransaccionesAEnviarPorCajas", "CodCaja", "F1").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("NumFactura"))))
     End Sub
 
     <Fact>
@@ -103,14 +92,14 @@ Public Class FacturasTests
         Espera = Factura(Siguiente, "F2", "J-F2", "A001", 10D, "A003", 20D)
         Espera.Tables(0).Rows(0)("EnEspera") = True
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateFacturaenEsperaPreTrans", "Factura", Espera).Value)
-        Dim Leida As DataSet = Tablas("GetTablasFacturasByCodigoEspera", "NDocumento", Siguiente)
+        Dim Leida As DataSet = Servicio.Tablas("GetTablasFacturasByCodigoEspera", "NDocumento", Siguiente)
         Assert.Equal(2, Leida.Tables("LINE").Rows.Count)
         Assert.Equal(9.6D, CDec(Leida.Tables("IMPUESTO").Rows(0)("MontoImpuesto")))
-        Assert.Equal(1, Tablas("GetFacturasenEspera", "CodCaja", "F2", "CodigoVendedorPOS", "VF2", "CodApertura", "APF2").Tables("HDR").Rows.Count)
+        Assert.Equal(1, Servicio.Tablas("GetFacturasenEspera", "CodCaja", "F2", "CodigoVendedorPOS", "VF2", "CodApertura", "APF2").Tables("HDR").Rows.Count)
 
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("DeleteFacturasEnEspera", "NumFactura", Siguiente, "Rif", "J-F2", "CodApertura", "APF2").Value)
-        Assert.Equal(0, Tablas("GetFacturasenEsperaNuevo", "CodCaja", "F2", "CodApertura", "APF2").Tables("HDR").Rows.Count)
-        Assert.Equal(0, Tablas("GetFacturaLineEnEsperaNew", "NDocumento", Siguiente, "CodCaja", "F2", "CodApertura", "APF2").Tables(0).Rows.Count)
+        Assert.Equal(0, Servicio.Tablas("GetFacturasenEsperaNuevo", "CodCaja", "F2", "CodApertura", "APF2").Tables("HDR").Rows.Count)
+        Assert.Equal(0, Servicio.Tablas("GetFacturaLineEnEsperaNew", "NDocumento", Siguiente, "CodCaja", "F2", "CodApertura", "APF2").Tables(0).Rows.Count)
     End Sub
 
     <Fact>
@@ -118,13 +107,13 @@ Public Class FacturasTests
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateCliente", "CodCliente", "CF3", "RifCliente", "J-F3", "NomCliente", "Cliente F3", "Telefono", "", "Telefono1", "",
             "Correo", "", "Estatus", True, "Direccion", "", "E", "", "CreadoModificado", True, "Agente", "", "CodigoRet", "", "NombreRet", "", "Tasa", 0D,
             "correoe", "", "face", "", "twiter", "", "instag", "", "ListaPrecio", "", "DiasCredito", 0, "LimiteCredito", 0D).Value)
-        Assert.Equal("Cliente F3", Tablas("GetClienteSelectRif", "Rif", "J-F3").Tables(0).Rows(0)("NomCliente"))
+        Assert.Equal("Cliente F3", Servicio.Tablas("GetClienteSelectRif", "Rif", "J-F3").Tables(0).Rows(0)("NomCliente"))
         Dim Antes As Decimal = CDec(Servicio.Llamar("GetCliente_VerificarVenta", "CodCliente", "CF3", "CodArticulo", "A009", "Fecha", Date.Today).Value)
         Assert.Equal("SUCCESSFULL", Guardar(Factura("FA-" & Guid.NewGuid().ToString("N").Substring(0, 8), "F3", "CF3", "A009", 1D), "CONTADO"))
         Assert.Equal(Antes + 2, CDec(Servicio.Llamar("GetCliente_VerificarVenta", "CodCliente", "CF3", "CodArticulo", "A009", "Fecha", Date.Today).Value))
 
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("DeleteCliente", "CodCliente", "CF3").Value)
-        Assert.Equal(0, Tablas("GetClienteSelect", "CodCliente", "CF3").Tables(0).Rows.Count)
+        Assert.Equal(0, Servicio.Tablas("GetClienteSelect", "CodCliente", "CF3").Tables(0).Rows.Count)
     End Sub
 
     <Fact>
@@ -134,8 +123,8 @@ Public Class FacturasTests
         Datos.Tables(0).Rows(0)("FacturaACredito") = True
         Datos.Tables(0).Rows(0)("MontoSinAplicar") = 116D
         Assert.Equal("SUCCESSFULL", Guardar(Datos, "CREDITO"))
-        Assert.Equal(0, Tablas("GetCobrosByCodigo", "NDocumento", "C" & Numero).Tables("HDR").Rows.Count)
-        Assert.Contains(Numero, Tablas("GetFacturasCredito", "CodCliente", "J-F4").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("NumFactura"))))
+        Assert.Equal(0, Servicio.Tablas("GetCobrosByCodigo", "NDocumento", "C" & Numero).Tables("HDR").Rows.Count)
+        Assert.Contains(Numero, Servicio.Tablas("GetFacturasCredito", "CodCliente", "J-F4").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("NumFactura"))))
     End Sub
 
     <Fact>
@@ -145,7 +134,7 @@ Public Class FacturasTests
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateCaja", "CodCaja", "F6", "NomCaja", "Caja F6", "FechaCreacion", Date.Today, "FechaModificacion", Date.Today,
             "IGTF", False, "Merchant", False, "BalanzaConectada", False, "RFID", False, "DatosAlmacenes", Vacio, "DatosFormaPago", Vacio, "DatosFormaReintegro", Vacio).Value)
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("UpdateCorrelativoCajaFacturaNew", "CodCaja", "F6", "NumActualFactPOS", "F6-0001-99999999", "NumActualFactFiscal", "00000009", "Manual", False).Value)
-        Dim Caja As DataRow = Tablas("GetCajaSelectCorrelativos", "CodCaja", "F6").Tables(0).Rows(0)
+        Dim Caja As DataRow = Servicio.Tablas("GetCajaSelectCorrelativos", "CodCaja", "F6").Tables(0).Rows(0)
         Assert.Equal("F6-0002-00000001", Caja("NumActualFactPOS"))
         Assert.Equal("00000010", Caja("NumActualFact"))
     End Sub
@@ -157,7 +146,7 @@ Public Class FacturasTests
         Datos.Tables(1).Columns.Remove("PrecioUnt")
         Dim Fallo As Exception = Assert.ThrowsAny(Of Exception)(Function() Guardar(Datos, "CONTADO"))
         Assert.Contains("FACTURALINE", Fallo.Message)
-        Assert.Equal(0, Tablas("GetFacturasByCodigo", "NDocumento", Numero).Tables("HDR").Rows.Count)
+        Assert.Equal(0, Servicio.Tablas("GetFacturasByCodigo", "NDocumento", Numero).Tables("HDR").Rows.Count)
     End Sub
 
 End Class

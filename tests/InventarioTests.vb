@@ -26,7 +26,7 @@ Public Class InventarioTests
     End Function
 
     Private Shared Function Existencia(Articulo As String, Almacen As String) As Decimal
-        Dim Filas As DataTable = Servicio.ComoDataSet(Servicio.Llamar("GetArticuloExistenciaPorAlmacen", "CodArticulo", Articulo, "CodAlmacen", Almacen)).Tables(0)
+        Dim Filas As DataTable = Servicio.Tablas("GetArticuloExistenciaPorAlmacen", "CodArticulo", Articulo, "CodAlmacen", Almacen).Tables(0)
         Return If(Filas.Rows.Count = 0, 0D, CDec(Filas.Rows(0)("Existencia")))
     End Function
 
@@ -48,7 +48,7 @@ Public Class InventarioTests
             "PrecioBs", 10D, "PrecioOM", 1D, "TotalBs", 40D, "TotalOM", 4D, "AlicuotaTransporte", 0D, "AlicuotaImpuesto", 0D, "AlicuotaOtros", 0D, "CostoUnitarioTotalBs", 10D, "CostoUnitarioTotalOM", 1D,
             "FechaExpiracion", Date.Today.AddYears(1), "Lote", "L1").Value)
         Assert.NotEqual(Orden, Servicio.Llamar("GetNextOrdenNumber").Value)
-        Assert.Equal(1, Servicio.ComoDataSet(Servicio.Llamar("GetOrdenById", "Id_Transaccion", Orden)).Tables(1).Rows.Count)
+        Assert.Equal(1, Servicio.Tablas("GetOrdenById", "Id_Transaccion", Orden).Tables(1).Rows.Count)
 
         Dim Numero As String = Servicio.Llamar("GetNextEntradaNumber").Value
         Entrada(Numero, "S1", Articulo, 4D)
@@ -58,7 +58,7 @@ Public Class InventarioTests
 
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("SetEXistenciaOrderlineporArticuloEstatus", "codigoorden", Orden, "codigoart", Articulo, "existencia", 4D).Value)
         Servicio.Llamar("UpdateEstatusOrdenLineporArticulo")
-        Dim Pendientes As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetBuscarOrdenSelectAll2"))
+        Dim Pendientes As DataSet = Servicio.Tablas("GetBuscarOrdenSelectAll2")
         Assert.True(Pendientes.Tables.Count = 0 OrElse Pendientes.Tables(0).Select("Id_Transaccion = '" & Orden & "'").Length = 0)
     End Sub
 
@@ -73,7 +73,7 @@ Public Class InventarioTests
         Assert.Equal(7D, Existencia(Articulo, Origen))
         Assert.Equal(Origen & "-000002", Servicio.Llamar("GetNextTrasladoNumber", "CodAlmOrigen", Origen).Value)
 
-        Dim Traslado As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetTablasTrasladoBySucursal", "NDocumento", Numero))
+        Dim Traslado As DataSet = Servicio.Tablas("GetTablasTrasladoBySucursal", "NDocumento", Numero)
         Assert.Equal(Destino, Traslado.Tables("HDR").Rows(0)("CodAlDestino"))
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateTrasladoSincronizadorNORVALOR", "Datos", Traslado, "NDocumento", Numero).Value)
         Assert.Equal(3D, Existencia(Articulo, Destino))
@@ -88,12 +88,12 @@ Public Class InventarioTests
             Assert.Equal("1", Servicio.Llamar("InsertarAuditoriaStockKLKPOS", "ObjectType", "59", "NDocumento", "D1", "CodArticulo", Articulo, "NomArticulo", "Art", "InQty", Movimiento(0), "OuQty", Movimiento(1),
                 "CodAlmacen", Almacen, "CodSucursal", "S1", "Sucursal", "S1", "GrupoArticulo", "", "TipoDoc", "EM", "NumLine", 1, "WhsCodeHome", Almacen, "WhsCodeDest", Almacen).Value)
         Next
-        Dim Auditoria As DataTable = Servicio.ComoDataSet(Servicio.Llamar("GetAuditoriaStockNew", "CodArticulo", Articulo, "FechaDesde", Date.Today, "FechaHasta", Date.Today.AddDays(1), "CodigoAlmacen", Almacen)).Tables(0)
+        Dim Auditoria As DataTable = Servicio.Tablas("GetAuditoriaStockNew", "CodArticulo", Articulo, "FechaDesde", Date.Today, "FechaHasta", Date.Today.AddDays(1), "CodigoAlmacen", Almacen).Tables(0)
         Assert.Equal({5D, 3D}, Auditoria.Rows.Cast(Of DataRow).Select(Function(r) CDec(r("Balance"))).ToArray())
         Assert.Contains("EM", Servicio.Llamar("GetTipoDocumentoAuditoriaStockAll").Descendants("TipoDoc").Select(Function(e) e.Value))
 
         Servicio.Llamar("CreateUpdateExistencia", "CodArticulo", Articulo, "CodigoAlmacen", Almacen, "Existencia", -2D, "FechaCreacion", Date.Today, "FechaModificacion", Date.Today)
-        Assert.Single(Servicio.ComoDataSet(Servicio.Llamar("GetListadoExistencia", "TipoInv", "N", "CodigoAlmacen", Almacen)).Tables(0).Rows)
+        Assert.Single(Servicio.Tablas("GetListadoExistencia", "TipoInv", "N", "CodigoAlmacen", Almacen).Tables(0).Rows)
         Assert.Empty(Servicio.Llamar("GetListadoExistencia", "TipoInv", "P", "CodigoAlmacen", Almacen).Descendants("Table"))
     End Sub
 
@@ -101,7 +101,7 @@ Public Class InventarioTests
     Public Sub ElReporteDeRecepcionMuestraLasEntradasDeLaSucursal()
         Dim Sucursal As String = Nuevo()
         Entrada(Servicio.Llamar("GetNextEntradaNumber").Value, Sucursal, "A1", 6D)
-        Dim Reporte As DataTable = Servicio.ComoDataSet(Servicio.Llamar("GetReporteRecepcionMercancia", "CodSucursal", Sucursal, "NDocumento", "", "FechaDesde", Date.Today, "FechaHasta", Date.Today, "TipoDoc", "", "CodArticulo", "")).Tables(0)
+        Dim Reporte As DataTable = Servicio.Tablas("GetReporteRecepcionMercancia", "CodSucursal", Sucursal, "NDocumento", "", "FechaDesde", Date.Today, "FechaHasta", Date.Today, "TipoDoc", "", "CodArticulo", "").Tables(0)
         Assert.Equal(6D, CDec(Reporte.Rows.Cast(Of DataRow).Single()("Cantidad")))
     End Sub
 
@@ -129,7 +129,7 @@ Public Class InventarioTests
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateAjusteInventario", "Codigo", Codigo, "Fecha", Date.Today.ToString("yyyy-MM-dd"), "Comentario", "", "Tipo", "S", "CodigoAlmacen", Almacen, "Datos", Datos).Value)
         Assert.Equal(3D, Existencia(Articulo, Almacen))
         Assert.NotEqual(Codigo, Servicio.Llamar("GetNextAjusteInventarioNumber").Value)
-        Assert.Single(Servicio.ComoDataSet(Servicio.Llamar("GetAjusteInventarioLineSelectRow", "Codigo", Codigo)).Tables(0).Rows)
+        Assert.Single(Servicio.Tablas("GetAjusteInventarioLineSelectRow", "Codigo", Codigo).Tables(0).Rows)
     End Sub
 
     <Fact>

@@ -8,12 +8,8 @@ Public Class MovilTests
     ''' <summary>This run's key, so that runs on one database don't meet.</summary>
     Private Shared ReadOnly K As String = Now.ToString("HHmmssf")
 
-    Private Shared Function Llamar(Metodo As String, ParamArray Argumentos() As Object) As String
-        Return Servicio.Llamar(Metodo, Argumentos).Value
-    End Function
-
     Private Shared Function Tabla(Metodo As String, ParamArray Argumentos() As Object) As DataTable
-        Return Servicio.ComoDataSet(Servicio.Llamar(Metodo, Argumentos)).Tables(0)
+        Return Servicio.Tablas(Metodo, Argumentos).Tables(0)
     End Function
 
     ''' <summary>Calls a method the way the app does: HTTP POST with a JSON object; returns the body.</summary>
@@ -24,33 +20,16 @@ Public Class MovilTests
         End Using
     End Function
 
-    ''' <summary>Adds to a table a row holding the empty value of each column's type.</summary>
-    Private Shared Function Nueva(T As DataTable) As DataRow
-        Dim Fila As DataRow = T.Rows.Add()
-        For Each C As DataColumn In T.Columns
-            Fila(C) = If(C.DataType Is GetType(String), "", If(C.DataType Is GetType(Boolean), CObj(False), If(C.DataType Is GetType(Date), CObj(Date.Today), CObj(0))))
-        Next
-        Return Fila
-    End Function
-
-    ''' <summary>The company settings the mobile methods read; made once.</summary>
-    Private Shared Sub Ajustes()
-        Dim Datos As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetParametrizacionSelectAll"))
-        If Datos.Tables(0).Rows.Count > 0 Then Return
-        Nueva(Datos.Tables(0))
-        Assert.Equal("SUCCESSFULL", Llamar("CreateUpdateParametrizaciones", "Usuario", "T", "DatosParametrizacion", Datos))
-    End Sub
-
     ''' <summary>A customer, an article with stock, and the pieces of JSON the app sends for them.</summary>
     Private Shared Function Venta(Cliente As String, Articulo As String) As String
-        Ajustes()
+        Servicio.Ajustes()
         Assert.Equal("""SUCCESSFULL""", Movil("CreateUpdateClienteMovil", "{""CodCliente"":""" & Cliente & """,""RifCliente"":""" & Cliente & """,""NomCliente"":""Ana"",""Telefono"":""0412"",""Telefono1"":"""",""Correo"":""a@x.com"",""Estatus"":true,""Direccion"":""Calle 1"",""E"":"""",""CreadoModificado"":""1"",""Fecha"":"""",""Contribuyente"":false,""CodigoRet"":"""",""NombreRetencion"":"""",""Tasa"":0,""Facebook"":"""",""Instagram"":"""",""Twitter"":"""",""Puntos"":0}"))
-        Dim Articulos As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetArticulosSapSelectAll"))
+        Dim Articulos As DataSet = Servicio.Tablas("GetArticulosSapSelectAll")
         Articulos.Tables(0).Rows.Clear()
-        Dim Fila As DataRow = Nueva(Articulos.Tables(0))
+        Dim Fila As DataRow = Servicio.Fila(Articulos.Tables(0))
         Fila("CodArticulo") = Articulo : Fila("NomArticulo") = "Cuaderno" : Fila("Serial") = "NO" : Fila("Pesable") = "NO" : Fila("FactorUM") = 1
-        Assert.Equal("1", Llamar("CreateUpdateArticulosKLKPOS", "DatosArticulo", Articulos))
-        Assert.Equal("SUCCESSFULL", Llamar("CreateUpdateExistenciaindividual", "Codigo", Articulo, "Almacen", "M01", "Existencia", 5D, "Fechacreacion", Date.Today, "FechaModificacion", Date.Today, "Usuario", "T"))
+        Assert.Equal("1", Servicio.Valor("CreateUpdateArticulosKLKPOS", "DatosArticulo", Articulos))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateExistenciaindividual", "Codigo", Articulo, "Almacen", "M01", "Existencia", 5D, "Fechacreacion", Date.Today, "FechaModificacion", Date.Today, "Usuario", "T"))
         Return """CodCliente"":""" & Cliente & """,""Tipo"":1,""CodigoVendedorSAP"":""MV"",""NombreVendedorSAP"":""Vendedor"",""CodigoVendedorPOS"":""MV"",""NombreVendedorPOS"":""Vendedor"",""TasaUSD"":40,""TasaEUR"":44,""TasaCOP"":0.01,""PorcDescuento"":0,""MontoDescuento"":0,""TipoFacturacion"":""V"",""NoFiscal"":false"
     End Function
 
@@ -81,7 +60,7 @@ Public Class MovilTests
         Assert.Equal("CT-00000001", Numero)
         Assert.Equal("""SUCCESSFULL""", Movil("CreateUpdateCotizacionMovilHDR", Encabezado(Comun, Numero, Caja)))
         Assert.Equal("""SUCCESSFULL""", Movil("CreateUpdateCotizacionMovilLINE", Linea(Comun, Numero, Caja, "MA" & K)))
-        Dim Pos As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetTablasCotizacionByCodigoEsperaNew", "NDocumento", Numero, "CodCaja", Caja, "CodApertura", "000001"))
+        Dim Pos As DataSet = Servicio.Tablas("GetTablasCotizacionByCodigoEsperaNew", "NDocumento", Numero, "CodCaja", Caja, "CodApertura", "000001")
         Assert.Equal(116D, CDec(Pos.Tables(0).Rows(0)("Total")))
         Assert.Equal(2D, CDec(Pos.Tables(1).Rows(0)("Cantidad")))
     End Sub
@@ -89,13 +68,8 @@ Public Class MovilTests
     <Fact>
     Public Sub UnaOfertaDeSapSeDesglosaEnCajasYPasaAOrdenDeVenta()
         Dim Doc As Integer = CInt(K), Oferta As String = CStr(Doc)
-        Using Sap As New SqlClient.SqlConnection("Data Source=127.0.0.1,1433;Initial Catalog=SAP;User ID=wspos;Password=wspos")
-            Sap.Open()
-            Dim Alta As New SqlClient.SqlCommand("INSERT INTO OQUT (DocEntry, DocNum, DocType, CANCELED, CardCode, CardName, DocDate) VALUES (" & Doc & ", " & Doc & ", 'I', 'N', 'C1', 'Ana', @Hoy)", Sap)
-            Alta.Parameters.AddWithValue("@Hoy", Date.Today)
-            Alta.ExecuteNonQuery()
-        End Using
-        Assert.Contains("""DocEntry"":" & Doc, Llamar("GetOfertasVentaSap", "IntervaloFecha", -1))
+        Servicio.EnCatalogo("SAP", "INSERT INTO OQUT (DocEntry, DocNum, DocType, CANCELED, CardCode, CardName, DocDate) VALUES (@p0, @p0, 'I', 'N', 'C1', 'Ana', @p1)", Doc, Date.Today)
+        Assert.Contains("""DocEntry"":" & Doc, Servicio.Valor("GetOfertasVentaSap", "IntervaloFecha", -1))
 
         ' The integrator copies the offer into the POS as GetOfertasVentaSap gave it, amounts as they are.
         Dim Datos As New DataSet
@@ -106,32 +80,32 @@ Public Class MovilTests
         For Each C As String In "DocEntry LineNum ItemCode Dscription Quantity Price Currency LineTotal WhsCode CodeBars TaxCode Weight1 unitMsr NumPerMsr ObjType LineStatus".Split(" "c)
             Lin.Columns.Add(C, If(C = "DocEntry" Or C = "LineNum", GetType(Integer), If("Quantity Price LineTotal Weight1 NumPerMsr".Contains(C), GetType(Decimal), GetType(String))))
         Next
-        Dim H As DataRow = Nueva(Hdr) : H("DocEntry") = Doc : H("DocNum") = Doc : H("DocTotal") = 116.5D : H("CANCELED") = "N"
-        Dim L As DataRow = Nueva(Lin) : L("DocEntry") = Doc : L("ItemCode") = "OV1" : L("Quantity") = 10 : L("WhsCode") = "01"
-        Assert.Equal("SUCCESSFULL", Llamar("SincronizarOfertaVentaSAPb1", "TipoConexion", "", "UrlERP", "", "Datos", Datos))
+        Dim H As DataRow = Servicio.Fila(Hdr) : H("DocEntry") = Doc : H("DocNum") = Doc : H("DocTotal") = 116.5D : H("CANCELED") = "N"
+        Dim L As DataRow = Servicio.Fila(Lin) : L("DocEntry") = Doc : L("ItemCode") = "OV1" : L("Quantity") = 10 : L("WhsCode") = "01"
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("SincronizarOfertaVentaSAPb1", "TipoConexion", "", "UrlERP", "", "Datos", Datos))
         Assert.Single(Tabla("GetOfertaVentaToDesgloseSelectAll").Select("DocEntry = " & Doc))
         Assert.Equal(116.5D, CDec(Tabla("GetOfertaVentaSapSelectRow", "DocEntry", Oferta).Rows(0)("DocTotal")))
 
         ' Ten pieces go into two boxes of the offer: the next box number counts only that offer's boxes.
-        Assert.Equal("1", Llamar("GetNextTipoDesgloseCajaNumber", "Ndoc", Oferta))
-        Dim Lineas As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetDesgloseLineSelectRow", "DocEntry", Oferta))
+        Assert.Equal("1", Servicio.Valor("GetNextTipoDesgloseCajaNumber", "Ndoc", Oferta))
+        Dim Lineas As DataSet = Servicio.Tablas("GetDesgloseLineSelectRow", "DocEntry", Oferta)
         For Each Caja As Integer In {1, 2}
-            Dim F As DataRow = Nueva(Lineas.Tables(0))
+            Dim F As DataRow = Servicio.Fila(Lineas.Tables(0))
             F("NumLinea") = Caja : F("ItemCode") = "OV1" : F("Quantity") = If(Caja = 1, 6, 4) : F("Ncaja") = Caja : F("TipoConteo") = "CAJA" : F("WhsCode") = "01"
         Next
-        Dim Desglose As String = Llamar("GetNextDesgloseNumber")
-        Assert.Equal("SUCCESSFULL", Llamar("CreateUpdateDesglose", "NumDesglose", Desglose, "NumOferta", Oferta, "CantCaja", "2", "Peso", 20D, "EnviadoaSap", False,
+        Dim Desglose As String = Servicio.Valor("GetNextDesgloseNumber")
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateDesglose", "NumDesglose", Desglose, "NumOferta", Oferta, "CantCaja", "2", "Peso", 20D, "EnviadoaSap", False,
             "Estatus", True, "CantPiezas", 10D, "Cliente", "Ana", "Sucursal", "Sede", "Fecha", Date.Today, "Supervisor", "S", "Auxiliar", "A", "CantCajaCont", 0, "DatosPedido1", Lineas))
-        Assert.Equal("3", Llamar("GetNextTipoDesgloseCajaNumber", "Ndoc", Oferta))
-        Assert.Equal("1", Llamar("GetNextTipoDesgloseContenedorNumber", "Ndoc", Oferta))
+        Assert.Equal("3", Servicio.Valor("GetNextTipoDesgloseCajaNumber", "Ndoc", Oferta))
+        Assert.Equal("1", Servicio.Valor("GetNextTipoDesgloseContenedorNumber", "Ndoc", Oferta))
         Assert.Equal(2, Tabla("GetCajasDesgloseByOfertaVenta", "NumDoc", Oferta).Rows.Count)
-        Assert.Equal(4D, CDec(Servicio.ComoDataSet(Servicio.Llamar("GetDesgloseSelect", "NumDesglose", Desglose, "NCaja", "2", "NContenedor", "")).Tables(1).Rows(0)("Quantity")))
+        Assert.Equal(4D, CDec(Servicio.Tablas("GetDesgloseSelect", "NumDesglose", Desglose, "NCaja", "2", "NContenedor", "").Tables(1).Rows(0)("Quantity")))
 
         ' Once processed the offer leaves the breakdown list, its boxes go to SAP as one order line.
-        Assert.Equal("SUCCESSFULL", Llamar("UpdateOfertaVentaProcesada", "DocEntry", Oferta))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdateOfertaVentaProcesada", "DocEntry", Oferta))
         Assert.Empty(Tabla("GetOfertaVentaToDesgloseSelectAll").Select("DocEntry = " & Doc))
-        Assert.Equal(10D, CDec(Servicio.ComoDataSet(Servicio.Llamar("GetObtenerDatosOfertaVentaEnvioSAPSelect", "DocNum", Oferta)).Tables(1).Rows(0)("Quantity")))
-        Assert.Equal("SUCCESSFULL", Llamar("UpdateOfertaVentaToOrdenVentaEnviadoASAP", "Codigo", Oferta, "ItemCode", "OV1"))
+        Assert.Equal(10D, CDec(Servicio.Tablas("GetObtenerDatosOfertaVentaEnvioSAPSelect", "DocNum", Oferta).Tables(1).Rows(0)("Quantity")))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdateOfertaVentaToOrdenVentaEnviadoASAP", "Codigo", Oferta, "ItemCode", "OV1"))
         Assert.Empty(Tabla("GetDesloseToOredenPorIntegrarSAP").Select("DocEntry = " & Doc))
     End Sub
 
@@ -144,10 +118,10 @@ Public Class MovilTests
     <Fact>
     Public Sub UnaCajaUsadaDejaDeEstarDisponible()
         Dim Codigo As String = "E" & K
-        Assert.Equal("SUCCESSFULL", Llamar("CreateUpdateTipoEmbalaje", "Codigo", Codigo, "NroId", Codigo, "TipoEmbalaje", "Caja", "Alto", 1D, "Ancho", 1D, "Largo", 1D,
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateTipoEmbalaje", "Codigo", Codigo, "NroId", Codigo, "TipoEmbalaje", "Caja", "Alto", 1D, "Ancho", 1D, "Largo", 1D,
             "FechaCreacion", Date.Today, "FechaModificacion", Date.Today, "Usuario", "T", "Disponible", True))
         Assert.Single(Tabla("GetTiposEmbalajeDisponibles").Select("Codigo = '" & Codigo & "'"))
-        Assert.Equal("SUCCESSFULL", Llamar("UpdateStatusTipoCaja", "NroId", Codigo))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdateStatusTipoCaja", "NroId", Codigo))
         Assert.Empty(Tabla("GetTiposEmbalajeDisponibles").Select("Codigo = '" & Codigo & "'"))
         Assert.Single(Tabla("GetTiposEmbalajeAll").Select("Codigo = '" & Codigo & "'"))
     End Sub

@@ -10,23 +10,9 @@ Public Class NafTests
         Return Prefijo & Guid.NewGuid().ToString("N").Substring(0, 8).ToUpperInvariant()
     End Function
 
-    ''' <summary>Runs SQL on the NAF catalog, as only NAF itself writes there.</summary>
-    Private Shared Function Naf(Sql As String, ParamArray Valores() As Object) As Object
-        Using Cn As New SqlConnection("Data Source=127.0.0.1,1433;Initial Catalog=NAF;User ID=wspos;Password=wspos")
-            Cn.Open()
-            Using Cmd As New SqlCommand(Sql, Cn)
-                For i As Integer = 0 To Valores.Length - 1
-                    Cmd.Parameters.AddWithValue("@p" & i, Valores(i))
-                Next
-                Return Cmd.ExecuteScalar()
-            End Using
-        End Using
-    End Function
-
-    ''' <summary>The JSON a Get...Oracle method answers, read with the service's own Json.NET.</summary>
+    ''' <summary>The JSON a Get...Oracle method answers, read as the integrator reads it (Json.NET).</summary>
     Private Shared Function Tabla(Json As String) As DataTable
-        Dim Conversor As Type = Reflection.Assembly.LoadFrom(IO.Path.Combine(Servicio.Raiz, "src", "bin", "Newtonsoft.Json.dll")).GetType("Newtonsoft.Json.JsonConvert")
-        Return CType(Conversor.GetMethod("DeserializeObject", {GetType(String), GetType(Type)}).Invoke(Nothing, {Json, GetType(DataSet)}), DataSet).Tables("TABLA")
+        Return Newtonsoft.Json.JsonConvert.DeserializeObject(Of DataSet)(Json).Tables("TABLA")
     End Function
 
     ''' <summary>A store transfer: saved in the POS, sent to NAF's package header, lines and close.</summary>
@@ -40,7 +26,7 @@ Public Class NafTests
                 "EstadoDestino", False, "EstadoOrigen", True, "CodSucursalDestino", "01", "CodSucursalOrigen", "N6", "CodAlmOrigen", "N6A",
                 "CodAlDestino", "N6O", "Clase", "C1", "Categoria", "K1", "NArticulo", "N6ART" & i, "CodAlterArticulo", "ALT" & i)
         Next
-        Return Servicio.ComoDataSet(Servicio.Llamar("GetRegistrosTrasladoOficina", "Solicitud", "", "Ndocumento", Documento))
+        Return Servicio.Tablas("GetRegistrosTrasladoOficina", "Solicitud", "", "Ndocumento", Documento)
     End Function
 
     <Fact>
@@ -50,7 +36,7 @@ Public Class NafTests
         Assert.Equal(2, Datos.Tables("LINE").Rows.Count)
 
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateTrasladoOracle", "Datos", Datos).Value)
-        Assert.Equal("EVD", Naf("SELECT ESTADO FROM ARINTE WHERE NO_DOC_VISTA = @p0", Documento))
+        Assert.Equal("EVD", Servicio.EnCatalogo("NAF", "SELECT ESTADO FROM ARINTE WHERE NO_DOC_VISTA = @p0", Documento))
         Dim Lineas As DataTable = Tabla(Servicio.Llamar("GettrasladoRenglonesOracle", "DocEntry", Documento).Value)
         Assert.Equal({"N6ART1", "N6ART2"}, Lineas.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("NO_ARTI"))).OrderBy(Function(x) x).ToArray())
         Assert.Equal(4D, Lineas.Select("NO_ARTI = 'N6ART2'")(0)("CANTIDAD"))
@@ -72,17 +58,17 @@ Public Class NafTests
             "NO_ARTI", "N6ART1", "CANTIDAD", "2", "PRECIO", "50,25").Value)
 
         Dim Hoy As String = Date.Today.ToString("yyyyMMdd")
-        Dim Facturas As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetDatosFacturasOracle", "CodSucursal", Centro, "Desde", Hoy, "Hasta", Hoy))
+        Dim Facturas As DataSet = Servicio.Tablas("GetDatosFacturasOracle", "CodSucursal", Centro, "Desde", Hoy, "Hasta", Hoy)
         Assert.Equal(2, Facturas.Tables("TABLA").Rows.Count)
         Assert.Equal(100D, CDec(Facturas.Tables("TABLA2").Rows(0)("TOTAL"))) ' the return subtracts
         Assert.Equal(100.5D, CDec(Facturas.Tables("TABLA2").Rows(0)("TOTAL_BRUTO"))) ' only invoices
-        Dim Lineas As DataTable = Servicio.ComoDataSet(Servicio.Llamar("GetDatosFacturaEspecificaOracle", "NFactura", Centro & "F1")).Tables(0)
+        Dim Lineas As DataTable = Servicio.Tablas("GetDatosFacturaEspecificaOracle", "NFactura", Centro & "F1").Tables(0)
         Assert.Equal(50.25D, CDec(Lineas.Rows(0)("PRECIO")))
 
         Assert.Equal("true", Servicio.Llamar("DocumentoPVHEncabezadoExiste", "NO_TRANSA_MOV", Centro & "F1").Value)
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("BorrarDocumentoPVHEncabezado", "NO_TRANSA_MOV", Centro & "F1").Value)
         Assert.Equal("false", Servicio.Llamar("DocumentoPVHEncabezadoExiste", "NO_TRANSA_MOV", Centro & "F1").Value)
-        Assert.Equal(0, Servicio.ComoDataSet(Servicio.Llamar("GetDatosFacturaEspecificaOracle", "NFactura", Centro & "F1")).Tables(0).Rows.Count)
+        Assert.Equal(0, Servicio.Tablas("GetDatosFacturaEspecificaOracle", "NFactura", Centro & "F1").Tables(0).Rows.Count)
     End Sub
 
     <Fact>
@@ -94,12 +80,12 @@ Public Class NafTests
             "MONTO", "50,75", "NO_FISICO_DOC", "F1", "TSTAMP", Date.Today.ToString("dd/MM/yyyy")).Value)
 
         Dim Desde As String = Date.Today.AddDays(-1).ToString("yyyyMMdd"), Hasta As String = Date.Today.AddDays(1).ToString("yyyyMMdd")
-        Dim Cobros As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetDatosCobrosOracle", "CodSucursal", Centro, "Desde", Desde, "Hasta", Hasta))
+        Dim Cobros As DataSet = Servicio.Tablas("GetDatosCobrosOracle", "CodSucursal", Centro, "Desde", Desde, "Hasta", Hasta)
         Assert.Equal(50.75D, CDec(Cobros.Tables("TABLA2").Rows(0)("TOTAL_P")))
         Assert.Equal(50.75D, CDec(Cobros.Tables("TABLA").Rows(0)("MONTO")))
 
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("BorrarDocumentoPHVMovimientosCaja", "NO_TRANSA_CAJA", Caja).Value)
-        Cobros = Servicio.ComoDataSet(Servicio.Llamar("GetDatosCobrosOracle", "CodSucursal", Centro, "Desde", Desde, "Hasta", Hasta))
+        Cobros = Servicio.Tablas("GetDatosCobrosOracle", "CodSucursal", Centro, "Desde", Desde, "Hasta", Hasta)
         Assert.Equal(0, Cobros.Tables("TABLA").Rows.Count + Cobros.Tables("TABLA2").Rows.Count)
     End Sub
 
@@ -114,7 +100,7 @@ Public Class NafTests
         Dim Datos As New DataSet
         Datos.Tables.Add(Stock.Copy())
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("SincronizarExistenciaOracleAll", "TipoConexion", "", "UrlERP", "", "Datos", Datos).Value)
-        Dim Pos As DataTable = Servicio.ComoDataSet(Servicio.Llamar("VerificarExistencias", "CodArticulo", Articulo)).Tables(0)
+        Dim Pos As DataTable = Servicio.Tablas("VerificarExistencias", "CodArticulo", Articulo).Tables(0)
         Assert.Equal(Almacen, Pos.Rows(0)("CodigoAlmacen"))
         Assert.Equal(12.5D, CDec(Pos.Rows(0)("Existencia")))
     End Sub
@@ -122,14 +108,14 @@ Public Class NafTests
     <Fact>
     Public Sub UnaOfertaDeNafSeMarcaProcesadaUnaVez()
         Dim Centro As String = Nuevo("O").Substring(0, 6)
-        Naf("INSERT INTO PVENCABEZADO_OFERTA_NORVALOR (NO_CIA, CENTROD, COD_OFERTA, DESCRIPCION, PORCENTAJE, IND_PROCESADO) VALUES ('01', @p0, 'OF1', 'Oferta', 10, 'N')", Centro)
-        Naf("INSERT INTO PVDETALLE_OFERTA_NORVALOR (NO_CIA, CENTROD, COD_OFERTA, NO_ARTI, TIPO_ACCION, IND_PROCESADO) VALUES ('01', @p0, 'OF1', 'N6ART1', 'A', 'N')", Centro)
-        Assert.Equal(1, Servicio.ComoDataSet(Servicio.Llamar("GetPromocionesNAFHDR", "CodSucursal", Centro)).Tables(0).Rows.Count)
-        Assert.Equal(1, Servicio.ComoDataSet(Servicio.Llamar("GetPromocionesNAFDetalles", "CodSucursal", Centro)).Tables(0).Rows.Count)
+        Servicio.EnCatalogo("NAF", "INSERT INTO PVENCABEZADO_OFERTA_NORVALOR (NO_CIA, CENTROD, COD_OFERTA, DESCRIPCION, PORCENTAJE, IND_PROCESADO) VALUES ('01', @p0, 'OF1', 'Oferta', 10, 'N')", Centro)
+        Servicio.EnCatalogo("NAF", "INSERT INTO PVDETALLE_OFERTA_NORVALOR (NO_CIA, CENTROD, COD_OFERTA, NO_ARTI, TIPO_ACCION, IND_PROCESADO) VALUES ('01', @p0, 'OF1', 'N6ART1', 'A', 'N')", Centro)
+        Assert.Equal(1, Servicio.Tablas("GetPromocionesNAFHDR", "CodSucursal", Centro).Tables(0).Rows.Count)
+        Assert.Equal(1, Servicio.Tablas("GetPromocionesNAFDetalles", "CodSucursal", Centro).Tables(0).Rows.Count)
 
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("UpdatePromocionOracle", "Sucursal", Centro, "CodOferta", "OF1").Value)
-        Assert.Equal(0, Servicio.ComoDataSet(Servicio.Llamar("GetPromocionesNAFHDR", "CodSucursal", Centro)).Tables(0).Rows.Count)
-        Assert.Equal(0, Servicio.ComoDataSet(Servicio.Llamar("GetPromocionesNAFDetalles", "CodSucursal", Centro)).Tables(0).Rows.Count)
+        Assert.Equal(0, Servicio.Tablas("GetPromocionesNAFHDR", "CodSucursal", Centro).Tables(0).Rows.Count)
+        Assert.Equal(0, Servicio.Tablas("GetPromocionesNAFDetalles", "CodSucursal", Centro).Tables(0).Rows.Count)
         Assert.Equal("Ha ocurrido un error actualizando la promocion (No existe la oferta OF9)('01', '" & Centro & "','OF9')",
                      Servicio.Llamar("UpdatePromocionOracle", "Sucursal", Centro, "CodOferta", "OF9").Value)
     End Sub

@@ -8,14 +8,6 @@ Public Class PromocionesDespachosTests
     ''' <summary>This run's key, so that runs on one database don't meet.</summary>
     Private Shared ReadOnly K As String = Now.ToString("HHmmssfff")
 
-    Private Shared Function Llamar(Metodo As String, ParamArray Argumentos() As Object) As String
-        Return Servicio.Llamar(Metodo, Argumentos).Value
-    End Function
-
-    Private Shared Function Tablas(Metodo As String, ParamArray Argumentos() As Object) As DataSet
-        Return Servicio.ComoDataSet(Servicio.Llamar(Metodo, Argumentos))
-    End Function
-
     ''' <summary>Adds to a DataSet a table of one row from pairs of column and value, typed by the values.</summary>
     Private Shared Function Tabla(Datos As DataSet, ParamArray Pares() As Object) As DataTable
         Dim T As DataTable = Datos.Tables.Add()
@@ -36,28 +28,20 @@ Public Class PromocionesDespachosTests
 
     ''' <summary>The company settings with a warehouse, made once through the settings' own method.</summary>
     Private Shared Function Almacen() As String
-        Dim Ajustes As DataSet = Tablas("GetParametrizacionSelectAll")
+        Dim Ajustes As DataSet = Servicio.Tablas("GetParametrizacionSelectAll")
         If Ajustes.Tables(1).Rows.Count = 0 Then
-            If Ajustes.Tables(0).Rows.Count = 0 Then Vacia(Ajustes.Tables(0))
-            Vacia(Ajustes.Tables(1))("CodigoAlmacen") = "W15"
-            Assert.Equal("SUCCESSFULL", Llamar("CreateUpdateParametrizaciones", "Usuario", "T", "DatosParametrizacion", Ajustes))
+            If Ajustes.Tables(0).Rows.Count = 0 Then Servicio.Fila(Ajustes.Tables(0))
+            Servicio.Fila(Ajustes.Tables(1))("CodigoAlmacen") = "W15"
+            Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateParametrizaciones", "Usuario", "T", "DatosParametrizacion", Ajustes))
         End If
         Return CStr(Ajustes.Tables(1).Rows(0)("CodigoAlmacen"))
     End Function
 
-    Private Shared Function Vacia(T As DataTable) As DataRow
-        Dim F As DataRow = T.Rows.Add()
-        For Each C As DataColumn In T.Columns
-            F(C) = If(C.DataType Is GetType(String), "", If(C.DataType Is GetType(Boolean), CObj(False), If(C.DataType Is GetType(Date), CObj(Date.Today), If(C.DataType Is GetType(TimeSpan), CObj(TimeSpan.Zero), CObj(0)))))
-        Next
-        Return F
-    End Function
-
     ''' <summary>A credit invoice of one line of the article from the warehouse, saved through the till's own method.</summary>
     Private Shared Function Factura(Numero As String, Articulo As String, Bodega As String) As String
-        Dim Datos As DataSet = Tablas("GetTablasFacturasByCodigoDespacho", "NDocumento", "", "CodCaja", "")
+        Dim Datos As DataSet = Servicio.Tablas("GetTablasFacturasByCodigoDespacho", "NDocumento", "", "CodCaja", "")
         For Each T As DataTable In Datos.Tables
-            Dim F As DataRow = Vacia(T)
+            Dim F As DataRow = Servicio.Fila(T)
             F("NumFactura") = Numero : F("CodCaja") = "D15"
         Next
         Datos.Tables(0).Rows(0)("CodApertura") = "1"
@@ -65,7 +49,7 @@ Public Class PromocionesDespachosTests
         L("NumLineas") = 1 : L("CodArticulo") = Articulo : L("CodigoAlmacen") = Bodega : L("Cantidad") = 1 : L("CodApertura") = "1" : L("AplicoDescuentoEspecial") = "False"
         Dim Cobro As New DataSet
         Tabla(Cobro, "NumFactura", Numero, "CodCaja", "D15", "CodCliente", "", "DocEntry", 0, "NCobro", "", "Orden", 0, "Total", 0D)
-        Return Llamar("CreateUpdateFacturaTrans", "Factura", Datos, "Cobro", New DataSet, "Facturacobro", Cobro, "TipoFactura", "CREDITO",
+        Return Servicio.Valor("CreateUpdateFacturaTrans", "Factura", Datos, "Cobro", New DataSet, "Facturacobro", Cobro, "TipoFactura", "CREDITO",
             "Efectivo2", New DataSet, "EfectivoVueltosOM", New DataSet)
     End Function
 
@@ -73,27 +57,27 @@ Public Class PromocionesDespachosTests
     Public Sub UnaFacturaSeDespachaPorLineaConSerialYSeImprimePorUbicacion()
         Dim Numero As String = "F" & K, Art As String = "E" & K
         Assert.Equal("SUCCESSFULL", Factura(Numero, Art, "W15"))
-        Assert.Equal(1, CInt(Tablas("GetByFacturaEntregaEstatus", "NFactura", Numero).Tables(0).Rows(0)("LineasPorDespachar")))
-        Assert.Equal("UNSUCCESSFULL", Llamar("SetByFacturaEntregaSerializado", "NumFactura", Numero, "CodCaja", "D15", "CodApertura", "1"))
-        Assert.Equal("SUCCESSFULL", Llamar("EntregaMercanciaPorLineaSerial", "NumFactura", Numero, "CodCaja", "D15", "CodArticulo", Art, "Almacen", "W15",
+        Assert.Equal(1, CInt(Servicio.Tablas("GetByFacturaEntregaEstatus", "NFactura", Numero).Tables(0).Rows(0)("LineasPorDespachar")))
+        Assert.Equal("UNSUCCESSFULL", Servicio.Valor("SetByFacturaEntregaSerializado", "NumFactura", Numero, "CodCaja", "D15", "CodApertura", "1"))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("EntregaMercanciaPorLineaSerial", "NumFactura", Numero, "CodCaja", "D15", "CodArticulo", Art, "Almacen", "W15",
             "Despachado", True, "linea", 1, "Serial", "ES" & K))
-        Assert.Equal("SUCCESSFULL", Llamar("SetByFacturaEntregaSerializado", "NumFactura", Numero, "CodCaja", "D15", "CodApertura", "1"))
-        Assert.Equal("ES" & K, Tablas("GetTablasFacturasByCodigoDespacho", "NDocumento", Numero, "CodCaja", "D15").Tables("LINE").Rows(0)("Serial"))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("SetByFacturaEntregaSerializado", "NumFactura", Numero, "CodCaja", "D15", "CodApertura", "1"))
+        Assert.Equal("ES" & K, Servicio.Tablas("GetTablasFacturasByCodigoDespacho", "NDocumento", Numero, "CodCaja", "D15").Tables("LINE").Rows(0)("Serial"))
 
-        Dim PorImprimir = Function() Tablas("GetFacturaImpresion").Tables(0).Select("NumFactura = '" & Numero & "'").Length
+        Dim PorImprimir = Function() Servicio.Tablas("GetFacturaImpresion").Tables(0).Select("NumFactura = '" & Numero & "'").Length
         Assert.Equal(1, PorImprimir())
-        Assert.Equal("SUCCESSFULL", Llamar("UpdateFacturaLineImpreso", "NumFactura", Numero, "CodCaja", "D15", "Ubicacion", "W15"))
-        Assert.Equal(0, Tablas("VerificarTodasLineasImpresasFacturaLINE", "NumFactura", Numero).Tables(0).Rows.Count)
-        Assert.Equal("SUCCESSFULL", Llamar("UpdateFacturaImpreso", "NumFactura", Numero, "CodCaja", "D15"))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdateFacturaLineImpreso", "NumFactura", Numero, "CodCaja", "D15", "Ubicacion", "W15"))
+        Assert.Equal(0, Servicio.Tablas("VerificarTodasLineasImpresasFacturaLINE", "NumFactura", Numero).Tables(0).Rows.Count)
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdateFacturaImpreso", "NumFactura", Numero, "CodCaja", "D15"))
         Assert.Equal(0, PorImprimir())
-        Assert.Equal("SUCCESSFULL", Llamar("UpdateReimprimirDespacho", "NumFactura", Numero, "CodCaja", "D15", "CodApertura", "1", "Ubicacion", "W15", "TipoDoc", "FAC"))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdateReimprimirDespacho", "NumFactura", Numero, "CodCaja", "D15", "CodApertura", "1", "Ubicacion", "W15", "TipoDoc", "FAC"))
         Assert.Equal(1, PorImprimir())
-        Assert.Equal(1, Tablas("VerificarTodasLineasImpresasFacturaLINE", "NumFactura", Numero).Tables(0).Rows.Count)
+        Assert.Equal(1, Servicio.Tablas("VerificarTodasLineasImpresasFacturaLINE", "NumFactura", Numero).Tables(0).Rows.Count)
     End Sub
 
     <Fact>
     Public Sub UnaPromocionSeGuardaConSusEscalasYSeLee()
-        Dim Numero As String = Llamar("GetNextPromocionNumber")
+        Dim Numero As String = Servicio.Valor("GetNextPromocionNumber")
         Dim Lineas As New DataSet
         Dim T As DataTable = Tabla(Lineas, "Codigo", Numero, "NroLinea", 1, "CantidadVenta", 3D, "CantidadPagar", 2D, "PorcDescuento", 0D, "PrecioPagar", 0D)
         Fila(T, "Codigo", Numero, "NroLinea", 2, "CantidadVenta", 6D, "CantidadPagar", 4D, "PorcDescuento", 0D, "PrecioPagar", 0D)
@@ -102,20 +86,20 @@ Public Class PromocionesDespachosTests
         For Each Texto As String In "MensajePromo CodTipoPromo CodGrupoArticulo CodSubGrupo CodMarca CodDepartamento CodCategoria CodComposicion usuario CodGrupoPromo ListasPrecios TipoCondAplicar CodigoListaPrecio".Split(" "c)
             Argumentos.AddRange({Texto, Nothing})
         Next
-        Assert.Equal("SUCCESSFULL", Llamar("CreateUpdatePromocion", Argumentos.ToArray()))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdatePromocion", Argumentos.ToArray()))
 
-        Assert.Equal("Lleve 3 pague 2", Tablas("GetPromocionHdrSelect", "Codigo", Numero).Tables(0).Rows(0)("Descripcion"))
-        Dim Escalas As DataTable = Tablas("GetPromocionLineSelect", "Codigo", Numero).Tables(0)
+        Assert.Equal("Lleve 3 pague 2", Servicio.Tablas("GetPromocionHdrSelect", "Codigo", Numero).Tables(0).Rows(0)("Descripcion"))
+        Dim Escalas As DataTable = Servicio.Tablas("GetPromocionLineSelect", "Codigo", Numero).Tables(0)
         Assert.Equal(2, Escalas.Rows.Count)
         Assert.Equal(4D, CDec(Escalas.Rows(1)("CantidadPagar")))
-        Assert.Single(Tablas("GetPromocionesSelectRow", "FechaDesde", Date.Today).Tables(0).Select("Codigo = '" & Numero & "'"))
-        Assert.NotEqual(Numero, Llamar("GetNextPromocionNumber"))
+        Assert.Single(Servicio.Tablas("GetPromocionesSelectRow", "FechaDesde", Date.Today).Tables(0).Select("Codigo = '" & Numero & "'"))
+        Assert.NotEqual(Numero, Servicio.Valor("GetNextPromocionNumber"))
     End Sub
 
     <Fact>
     Public Sub UnComboEsUnArticuloConExistenciaYPreciosEnBolivaresDeLaTasa()
         Dim Bodega As String = Almacen()
-        Dim Combo As String = Llamar("GetNextComboNumber")
+        Dim Combo As String = Servicio.Valor("GetNextComboNumber")
         Dim Datos As New DataSet
         Tabla(Datos, "CodCombo", Combo, "NombreCombo", "Combo " & K, "PrecioComboDolares", 5D, "PrecioComboBolivares", 0D, "Inactivo", False, "PorExistencia", False)
         Dim Lineas As DataTable = Nothing
@@ -128,49 +112,49 @@ Public Class PromocionesDespachosTests
         Datos.Tables.Add()
         Tabla(Datos, "CodListaArtAlt", "L" & K, "CodCombo", Combo, "CodArtOrigen", "A" & K, "NroLinea", "1", "CodArtAlt", "C" & K,
             "PrecioComboDolares", 2.5D, "PrecioComboBolivares", 0D, "FechaCreacion", Date.Today)
-        Assert.Equal("SUCCESSFULL", Llamar("CrearComboServicio1", "Combos", Datos))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CrearComboServicio1", "Combos", Datos))
 
-        Dim Leido As DataSet = Tablas("GetComboSelectAll", "Codigo", Combo)
+        Dim Leido As DataSet = Servicio.Tablas("GetComboSelectAll", "Codigo", Combo)
         Assert.Equal(2, Leido.Tables(1).Rows.Count)
-        Assert.Equal("C" & K, Tablas("GetComboGrupoReemplazo", "CodCombo", Combo, "CodArticulo", "A" & K, "CodListaArtAlt", "L" & K).Tables(0).Rows(0)("CodArtAlt"))
-        Assert.Equal(100000D, CDec(Tablas("GetExistenciasSucursales", "CodArticulo", Combo).Tables(0).Rows(0)("Existencia")))
-        Assert.Equal("SUCCESSFULL", Llamar("InsertOrUpdateExistenciaCombo", "CodCombo", Combo, "Cantidad", 7D, "Usuario", "T"))
-        Assert.Equal(7D, CDec(Tablas("GetExistenciasSucursales", "CodArticulo", Combo).Tables(0).Rows(0)("Existencia")))
+        Assert.Equal("C" & K, Servicio.Tablas("GetComboGrupoReemplazo", "CodCombo", Combo, "CodArticulo", "A" & K, "CodListaArtAlt", "L" & K).Tables(0).Rows(0)("CodArtAlt"))
+        Assert.Equal(100000D, CDec(Servicio.Tablas("GetExistenciasSucursales", "CodArticulo", Combo).Tables(0).Rows(0)("Existencia")))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("InsertOrUpdateExistenciaCombo", "CodCombo", Combo, "Cantidad", 7D, "Usuario", "T"))
+        Assert.Equal(7D, CDec(Servicio.Tablas("GetExistenciasSucursales", "CodArticulo", Combo).Tables(0).Rows(0)("Existencia")))
 
-        Assert.Equal("SUCCESSFULL", Llamar("UpdatePreciosCombo", "TasaUSD", 40D))
-        Assert.Equal(100D, CDec(Tablas("ConsultarLineaCodigo", "Codigo", Combo).Tables(0).Rows(0)("PrecioComboBolivares")))
-        Assert.Equal(200D, CDec(Tablas("GetComboSelectAll", "Codigo", Combo).Tables(0).Rows(0)("PrecioComboBolivares")))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdatePreciosCombo", "TasaUSD", 40D))
+        Assert.Equal(100D, CDec(Servicio.Tablas("ConsultarLineaCodigo", "Codigo", Combo).Tables(0).Rows(0)("PrecioComboBolivares")))
+        Assert.Equal(200D, CDec(Servicio.Tablas("GetComboSelectAll", "Codigo", Combo).Tables(0).Rows(0)("PrecioComboBolivares")))
     End Sub
 
     <Fact>
     Public Sub UnGrupoDePromocionReemplazaSusArticulosAlGuardarse()
-        Dim Grupo As String = Llamar("GetNextGrupoPromocionNumber")
+        Dim Grupo As String = Servicio.Valor("GetNextGrupoPromocionNumber")
         For Each Articulos As String() In {New String() {"X" & K, "Y" & K}, New String() {"Y" & K}}
             Dim Datos As New DataSet
             Dim T As DataTable = Tabla(Datos, "CodGrupoPromo", Grupo, "CodArticulo", Articulos(0), "TipoAccion", "LLEVA")
             If Articulos.Length > 1 Then Fila(T, "CodGrupoPromo", Grupo, "CodArticulo", Articulos(1), "TipoAccion", "REGALA")
-            Assert.Equal("SUCCESSFULL", Llamar("CreateUpdateGrupoPromocion", "CodGrupoPromo", Grupo, "Descripcion", "Grupo " & K, "CodGrupoArticulo", "",
+            Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateGrupoPromocion", "CodGrupoPromo", Grupo, "Descripcion", "Grupo " & K, "CodGrupoArticulo", "",
                 "CodSubGrupo", "", "CodMarca", "", "CodDepartamento", "", "CodCategoria", "", "CodComposicion", "", "SoloArticuloSelecionados", True, "DatosArtc", Datos))
         Next
-        Assert.Equal(1, Tablas("GetGrupoPromocionSelectAllByCodigo", "Codigo", Grupo).Tables(1).Rows.Count)
-        Assert.Equal("Y" & K, Tablas("GetPromocionGrupoLineSelect", "CodGrupoPromo", Grupo, "TipoAccion", "LLEVA").Tables(0).Rows(0)("CodArticulo"))
-        Assert.Equal(0, Tablas("GetPromocionGrupoLineSelect", "CodGrupoPromo", Grupo, "TipoAccion", "REGALA").Tables(0).Rows.Count)
-        Assert.NotEqual(Grupo, Llamar("GetNextGrupoPromocionNumber"))
+        Assert.Equal(1, Servicio.Tablas("GetGrupoPromocionSelectAllByCodigo", "Codigo", Grupo).Tables(1).Rows.Count)
+        Assert.Equal("Y" & K, Servicio.Tablas("GetPromocionGrupoLineSelect", "CodGrupoPromo", Grupo, "TipoAccion", "LLEVA").Tables(0).Rows(0)("CodArticulo"))
+        Assert.Equal(0, Servicio.Tablas("GetPromocionGrupoLineSelect", "CodGrupoPromo", Grupo, "TipoAccion", "REGALA").Tables(0).Rows.Count)
+        Assert.NotEqual(Grupo, Servicio.Valor("GetNextGrupoPromocionNumber"))
     End Sub
 
     <Fact>
     Public Sub UnSerialSeMarcaNoDisponibleYVuelveAEstarlo()
         Dim Art As String = "S" & K, Serial As String = "SN" & K
-        Assert.Equal("SUCCESSFULL", Llamar("InsertarSerialDestinoEntrega", "CodArticulo", Art, "Serial", Serial, "CodAlmacen", "W15", "Ubicacion", "U1", "NombreUbicacion", "Pasillo"))
-        Assert.Equal("true", Llamar("IsSerialExists", "CodArticulo", Art, "Serial", Serial, "Almacen", "W15"))
-        Assert.Equal("true", Llamar("CheckSerialAvailability", "CodSerial", Serial))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("InsertarSerialDestinoEntrega", "CodArticulo", Art, "Serial", Serial, "CodAlmacen", "W15", "Ubicacion", "U1", "NombreUbicacion", "Pasillo"))
+        Assert.Equal("true", Servicio.Valor("IsSerialExists", "CodArticulo", Art, "Serial", Serial, "Almacen", "W15"))
+        Assert.Equal("true", Servicio.Valor("CheckSerialAvailability", "CodSerial", Serial))
 
-        Assert.Equal("SUCCESSFULL", Llamar("MarcarSerialesNoDisponibles", "CodArticulo", Art, "Serial", Serial, "Imei", "", "CodAlmOrigen", "W15"))
-        Assert.Equal("false", Llamar("CheckSerialAvailability", "CodSerial", Serial))
-        Assert.Equal(0, Tablas("GetSerials", "CodArticle", Art, "CodAlmacen", "W15").Tables(0).Rows.Count)
-        Assert.Equal("false", Llamar("UpdateSerialAvailability", "CodArticulo", Art, "Almacen", "OTRO", "CodSerial", Serial, "Available", True))
-        Assert.Equal("true", Llamar("UpdateSerialAvailability", "CodArticulo", Art, "Almacen", "W15", "CodSerial", Serial, "Available", True))
-        Assert.Equal(Serial, Tablas("SearchSerialByCodArticle", "CodArticle", Art, "Almacen", "W15").Tables(0).Rows(0)("Serial"))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("MarcarSerialesNoDisponibles", "CodArticulo", Art, "Serial", Serial, "Imei", "", "CodAlmOrigen", "W15"))
+        Assert.Equal("false", Servicio.Valor("CheckSerialAvailability", "CodSerial", Serial))
+        Assert.Equal(0, Servicio.Tablas("GetSerials", "CodArticle", Art, "CodAlmacen", "W15").Tables(0).Rows.Count)
+        Assert.Equal("false", Servicio.Valor("UpdateSerialAvailability", "CodArticulo", Art, "Almacen", "OTRO", "CodSerial", Serial, "Available", True))
+        Assert.Equal("true", Servicio.Valor("UpdateSerialAvailability", "CodArticulo", Art, "Almacen", "W15", "CodSerial", Serial, "Available", True))
+        Assert.Equal(Serial, Servicio.Tablas("SearchSerialByCodArticle", "CodArticle", Art, "Almacen", "W15").Tables(0).Rows(0)("Serial"))
     End Sub
 
     <Fact>
@@ -180,29 +164,29 @@ Public Class PromocionesDespachosTests
             Dim Datos As New DataSet
             Tabla(Datos, "CodArticulo", Art, "Ubicacion", "U1", "Serial", Serial, "Descripcion", "Equipo", "NroFactura", "F" & K, "CodCaja", "D15",
                 "CodApertura", "1", "Devuelto", Devuelto, "NumNota", If(Devuelto, "N" & K, ""))
-            Assert.Equal("SUCCESSFULL", Llamar("CreateFacturaSerialesDespacho", "DatosDespacho", Datos))
-            Assert.Equal(Not Devuelto, Llamar("CheckSerialAvailability", "CodSerial", Serial) = "false")
+            Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateFacturaSerialesDespacho", "DatosDespacho", Datos))
+            Assert.Equal(Not Devuelto, Servicio.Valor("CheckSerialAvailability", "CodSerial", Serial) = "false")
         Next
-        Dim Vendidos As DataTable = Tablas("BuscarSerialeImeiByFacturaNC", "CodArticulo", Art, "Factura", "F" & K, "Codigocaja", "D15", "CodigoApertura", "1").Tables(0)
+        Dim Vendidos As DataTable = Servicio.Tablas("BuscarSerialeImeiByFacturaNC", "CodArticulo", Art, "Factura", "F" & K, "Codigocaja", "D15", "CodigoApertura", "1").Tables(0)
         Assert.Equal(Serial, Vendidos.Rows(0)("Serial"))
-        Assert.Equal("SUCCESSFULL", Llamar("UpdateSeriales1", "CodArticulo", Art, "Serial", Serial, "ubicacion", "U2"))
-        Assert.Equal("U2", Tablas("GetArticuloSerialAlmacen", "CodArticulo", Art, "serial", Serial).Tables(0).Rows(0)("Ubicacion"))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdateSeriales1", "CodArticulo", Art, "Serial", Serial, "ubicacion", "U2"))
+        Assert.Equal("U2", Servicio.Tablas("GetArticuloSerialAlmacen", "CodArticulo", Art, "serial", Serial).Tables(0).Rows(0)("Ubicacion"))
     End Sub
 
     <Fact>
     Public Sub UnArticuloCambiadoEnLaCentralSeEnviaALaSucursal()
         Dim Bodega As String = Almacen(), Art As String = "R" & K
-        Dim Datos As DataSet = Tablas("GetArticulosPPALSucursalIntegrador", "CodArticulo", "")
-        Dim F As DataRow = Vacia(Datos.Tables(0))
+        Dim Datos As DataSet = Servicio.Tablas("GetArticulosPPALSucursalIntegrador", "CodArticulo", "")
+        Dim F As DataRow = Servicio.Fila(Datos.Tables(0))
         F("CodArticulo") = Art : F("NomArticulo") = "Remoto" : F("CodBarra") = "0" : F("Serial") = "NO" : F("Precio") = 2.5D : F("PrecioUSD") = 2.5D
         For Each Logico As String In {"ArtInv", "ArtVent", "ArtCompra", "Bloqueado"} : F(Logico) = False : Next
         F("FactorUM") = 1 : F("FactorUMCompra") = 1
-        Assert.Equal("SUCCESSFULL", Llamar("SincronizarArticulosPPALIntegrador", "Datos", Datos))
-        Assert.Equal("true", Llamar("ExisteArticuloDestino", "CodArticulo", Art, "CodAlmDestino", Bodega))
-        Assert.Equal("SUCCESSFULL", Llamar("InsertOrUpdateTransaccionPOS", "object_type", "4", "transaction_type", "U", "num_of_cols_in_key", 1,
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("SincronizarArticulosPPALIntegrador", "Datos", Datos))
+        Assert.Equal("true", Servicio.Valor("ExisteArticuloDestino", "CodArticulo", Art, "CodAlmDestino", Bodega))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("InsertOrUpdateTransaccionPOS", "object_type", "4", "transaction_type", "U", "num_of_cols_in_key", 1,
             "list_of_key_cols_tab_del", "ItemCode", "list_of_cols_val_tab_del", Art))
-        Assert.Single(Tablas("GetArticulosIntegradorKLKPOS", "Sucursal", "S15").Tables(0).Select("CodArticulo = '" & Art & "'"))
-        Dim Enviado As DataRow = Tablas("GetArticulosPPALSucursalIntegrador", "CodArticulo", Art).Tables(0).Rows(0)
+        Assert.Single(Servicio.Tablas("GetArticulosIntegradorKLKPOS", "Sucursal", "S15").Tables(0).Select("CodArticulo = '" & Art & "'"))
+        Dim Enviado As DataRow = Servicio.Tablas("GetArticulosPPALSucursalIntegrador", "CodArticulo", Art).Tables(0).Rows(0)
         Assert.Equal(Art, Enviado("CodBarra"))
         Assert.Equal(2.5D, CDec(Enviado("PrecioUSD")))
     End Sub
@@ -210,17 +194,17 @@ Public Class PromocionesDespachosTests
     <Fact>
     Public Sub UnArticuloCambiadoQuedaPorEnviarALaSucursalHastaQueSeMarcaEnviado()
         Dim Art As String = "I" & K
-        Dim PorEnviar = Function() Tablas("GetArticulosIntegradorKLKPOS", "Sucursal", "S15").Tables(0).Select("CodArticulo = '" & Art & "'").Length = 1
-        Dim Cambio = Function() Llamar("InsertOrUpdateTransaccionPOS", "object_type", "4", "transaction_type", "U", "num_of_cols_in_key", 1,
+        Dim PorEnviar = Function() Servicio.Tablas("GetArticulosIntegradorKLKPOS", "Sucursal", "S15").Tables(0).Select("CodArticulo = '" & Art & "'").Length = 1
+        Dim Cambio = Function() Servicio.Valor("InsertOrUpdateTransaccionPOS", "object_type", "4", "transaction_type", "U", "num_of_cols_in_key", 1,
             "list_of_key_cols_tab_del", "ItemCode", "list_of_cols_val_tab_del", Art)
         Assert.Equal("SUCCESSFULL", Cambio())
         Assert.True(PorEnviar())
-        Assert.Equal("SUCCESSFULL", Llamar("ActualizaEstatusArticulosIntegradorKLKPOS", "Articulo", Art, "Sucursal", "S15"))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("ActualizaEstatusArticulosIntegradorKLKPOS", "Articulo", Art, "Sucursal", "S15"))
         Assert.False(PorEnviar())
         Threading.Thread.Sleep(20)
         Assert.Equal("SUCCESSFULL", Cambio())
         Assert.True(PorEnviar())
-        Assert.Equal("UNSUCCESSFULL", Llamar("InsertOrUpdateTransaccionPOS", "object_type", "99", "transaction_type", "U", "num_of_cols_in_key", 1,
+        Assert.Equal("UNSUCCESSFULL", Servicio.Valor("InsertOrUpdateTransaccionPOS", "object_type", "99", "transaction_type", "U", "num_of_cols_in_key", 1,
             "list_of_key_cols_tab_del", "x", "list_of_cols_val_tab_del", Art))
     End Sub
 

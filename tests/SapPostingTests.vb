@@ -5,28 +5,16 @@
 <Collection("Servicio")>
 Public Class SapPostingTests
 
-    Private Const Sap As String = "Data Source=127.0.0.1,1433;Initial Catalog=SAP;User ID=wspos;Password=wspos"
     Private Const Hdr As String = "CodCliente NomCliente FechaNota CodigoMoneda CodCaja NCorteZ CodApertura"
     Private Const Cobro As String = "Cliente Fecha NCorteZ TipoCobro CuentaSAP Monto MontoD ISLR ITF CodCaja CodApertura"
     Private Const CobroHdr As String = "NroCobro Rif CodCliente Cliente MontoCobro NFactura NCorteZ CodCaja NomCaja EnviadoASAP CodApertura CodigoVendedorPOS Orden NumCobroConsPOS Contado Error FechaCreacion FechaModificacion Usuario TasaUSD TasaEUR TasaCOP NumFactFiscal"
     Private Const CobroLine As String = "NroCobro NroLinea NFactura Monto FormadePago CuentaSAP CodFPago NCorteZ CodCaja NomCaja EnviadoASAP TipoCobro NTransaccion CodigoBanco NombreBanco CodApertura CodigoVendedorPOS Orden Usuario TarjetaCredito IdFPagoSAP PorcISLR MontoISLR PorcITF MontoITF Tasa MontoUSD BancotransferenciaUSD NTransaccionUSD ComentarioUSD MontoCambio TasaUSD TasaEUR TasaCOP TipoCobroIGTF FormadePagoIGTF CuentaSAPIGTF CodFPagoIGTF CodigoCuentaBancaria CodigoTarjeta CodigoBancoFPago CodigoCajaERP FormaPagoERP"
 
-    ''' <summary>Runs sql with @p0, @p1... on SAP's catalog; returns the first value.</summary>
-    Private Shared Function EnSap(Sql As String, ParamArray Valores() As Object) As Object
-        Using Cn As New SqlConnection(Sap), Cmd As New SqlCommand(Sql, Cn)
-            For i As Integer = 0 To Valores.Length - 1
-                Cmd.Parameters.AddWithValue("@p" & i, Valores(i))
-            Next
-            Cn.Open()
-            Return Cmd.ExecuteScalar()
-        End Using
-    End Function
-
     ''' <summary>What only SAP writes: its separators, an item and a 16 % tax code.</summary>
     Private Shared Sub Maestros()
-        EnSap("INSERT INTO OADM (DecSep, ThousSep) SELECT @p0, @p1 WHERE NOT EXISTS (SELECT 1 FROM OADM)", ",", ".")
-        EnSap("INSERT INTO OITM (ItemCode, ItemName) SELECT @p0, @p1 WHERE NOT EXISTS (SELECT 1 FROM OITM WHERE ItemCode = @p0)", "SP-ART", "Cuaderno")
-        EnSap("INSERT INTO OSTC (Code, Rate) SELECT @p0, @p1 WHERE NOT EXISTS (SELECT 1 FROM OSTC WHERE Code = @p0)", "SP16", 16)
+        Servicio.EnCatalogo("SAP", "INSERT INTO OADM (DecSep, ThousSep) SELECT @p0, @p1 WHERE NOT EXISTS (SELECT 1 FROM OADM)", ",", ".")
+        Servicio.EnCatalogo("SAP", "INSERT INTO OITM (ItemCode, ItemName) SELECT @p0, @p1 WHERE NOT EXISTS (SELECT 1 FROM OITM WHERE ItemCode = @p0)", "SP-ART", "Cuaderno")
+        Servicio.EnCatalogo("SAP", "INSERT INTO OSTC (Code, Rate) SELECT @p0, @p1 WHERE NOT EXISTS (SELECT 1 FROM OSTC WHERE Code = @p0)", "SP16", 16)
     End Sub
 
     ''' <summary>A table added to Datos with the named columns (typed from the first row) and the rows given.</summary>
@@ -55,23 +43,16 @@ Public Class SapPostingTests
 
     ''' <summary>A back-office customer, sent to SAP by CrearActualizarClientes.</summary>
     Private Shared Function Cliente(Codigo As String) As String
-        Dim Ajustes As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetParametrizacionSelectAll"))
-        If Ajustes.Tables(0).Rows.Count = 0 Then
-            Dim Fila As DataRow = Ajustes.Tables(0).Rows.Add()
-            For Each C As DataColumn In Ajustes.Tables(0).Columns
-                Fila(C) = If(C.DataType Is GetType(String), "", If(C.DataType Is GetType(Boolean), CObj(False), If(C.DataType Is GetType(Date), CObj(Date.Today), CObj(0))))
-            Next
-            Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateParametrizaciones", "Usuario", "T", "DatosParametrizacion", Ajustes).Value)
-        End If
+        Servicio.Ajustes()
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateCliente", "CodCliente", Codigo, "RifCliente", "J-" & Codigo, "NomCliente", "Tienda " & Codigo, "Telefono", "0212",
             "Telefono1", "", "Correo", "t@x.com", "Estatus", True, "Direccion", "Caracas", "E", "", "CreadoModificado", True, "Agente", "", "CodigoRet", "", "NombreRet", "",
             "Tasa", 0D, "correoe", "", "face", "", "twiter", "", "instag", "", "ListaPrecio", "", "DiasCredito", 0, "LimiteCredito", 0D).Value)
-        Return Servicio.ComoDataSet(Servicio.Llamar("CrearActualizarClientes", "CodCliente", Codigo)).Tables(0).Rows(0)("Error").ToString()
+        Return Servicio.Tablas("CrearActualizarClientes", "CodCliente", Codigo).Tables(0).Rows(0)("Error").ToString()
     End Function
 
     ''' <summary>The result row of a posting method: Caja, Z, Resultado, Descripcion, Serial.</summary>
     Private Shared Function Fila(Metodo As String, ParamArray Argumentos() As Object) As DataRow
-        Return Servicio.ComoDataSet(Servicio.Llamar(Metodo, Argumentos)).Tables(0).Rows(0)
+        Return Servicio.Tablas(Metodo, Argumentos).Tables(0).Rows(0)
     End Function
 
     Private Shared Function Corte() As String
@@ -83,34 +64,34 @@ Public Class SapPostingTests
         Maestros()
         Dim Z As String = Corte(), Cli As String = "SP" & Z
         Assert.Equal("SUCCESSFULL", Cliente(Cli))
-        Assert.Equal("Tienda " & Cli, EnSap("SELECT CardName FROM OCRD WHERE CardCode = @p0", Cli))
+        Assert.Equal("Tienda " & Cli, Servicio.EnCatalogo("SAP", "SELECT CardName FROM OCRD WHERE CardCode = @p0", Cli))
 
         Dim Factura As DataSet = Tabla(Tabla(New DataSet, Hdr, New Object() {Cli, "", Date.Today, "VES", "SP1", Z, "A1"}),
             "CodArticulo CodBarra Descripcion Cantidad Precio CodImpuesto CodigoAlmacen MontoDescuento PorcDescuento", New Object() {"SP-ART", "", "Cuaderno", 2D, 50D, "SP16", "01", 0D, 0D})
         Dim R As DataRow = Fila("CrearFacturasVentasConsolidadoPreliminar", "DatosFacturas", Factura, "CodSucursal", 1)
         Assert.Equal({"SP1", Z, "0", "Factura Procesada", "A1"}, R.ItemArray)
-        Assert.Equal(116D, CDec(EnSap("SELECT DocTotal FROM OINV WHERE NumAtCard = @p0", "Corte Z: " & Z)))
+        Assert.Equal(116D, CDec(Servicio.EnCatalogo("SAP", "SELECT DocTotal FROM OINV WHERE NumAtCard = @p0", "Corte Z: " & Z)))
 
         Dim Numero As String = Servicio.Llamar("GetNextNumCobro").Value, Ap As String = "AP" & Z, Pago As New DataSet
         Registro(Pago, CobroHdr, "NroCobro", Numero, "CodCliente", Cli, "NCorteZ", Z, "CodCaja", "SPC", "CodApertura", Ap, "MontoCobro", 116D)
         Registro(Pago, CobroLine, "NroCobro", Numero, "NroLinea", 1, "NCorteZ", Z, "CodCaja", "SPC", "CodApertura", Ap, "TipoCobro", "Efectivo", "CuentaSAP", "1.1.01", "Monto", 116D)
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateCobroTrans", "Cobro", Pago, "Efectivo2", New DataSet, "EfectivoVueltosOM", New DataSet).Value)
         Assert.Contains(Ap, Servicio.Llamar("GetListadoCobrosPorEnviarSAP").ToString())
-        Pago = Servicio.ComoDataSet(Servicio.Llamar("GetListadoCobrosPorEnviarSAPLINE", "CodCaja", "SPC", "CodApertura", Ap, "IdSucursal", "1"))
+        Pago = Servicio.Tablas("GetListadoCobrosPorEnviarSAPLINE", "CodCaja", "SPC", "CodApertura", Ap, "IdSucursal", "1")
         Assert.Equal({"SPC", Z, "0", "Cobro registrado", Ap}, Fila("CrearCobrosSAP", "Cobro", Pago, "CodSucursal", 1).ItemArray)
-        Assert.Equal("C", EnSap("SELECT DocStatus FROM OINV WHERE NumAtCard = @p0", "Corte Z: " & Z))
+        Assert.Equal("C", Servicio.EnCatalogo("SAP", "SELECT DocStatus FROM OINV WHERE NumAtCard = @p0", "Corte Z: " & Z))
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("UpdateCobroEnviadoASAP", "Caja", "SPC", "Apertura", Ap, "Sucursal", "1").Value)
         Assert.DoesNotContain(Ap, Servicio.Llamar("GetListadoCobrosPorEnviarSAP").ToString())
 
         Factura.Tables(1).Columns.RemoveAt(7)
         Factura.Tables(1).Rows(0)("Cantidad") = 1D
         Assert.Equal("NC Procesada", Fila("CrearNCVentasConsolidado", "DatosFacturas", Factura, "CodSucursal", 1)("Descripcion"))
-        Assert.Equal(58D, CDec(EnSap("SELECT DocTotal FROM ORIN WHERE NumAtCard = @p0", "Corte Z: " & Z)))
+        Assert.Equal(58D, CDec(Servicio.EnCatalogo("SAP", "SELECT DocTotal FROM ORIN WHERE NumAtCard = @p0", "Corte Z: " & Z)))
 
         Dim Asiento As DataSet = Tabla(Tabla(New DataSet, "Fecha NomCaja NCorteZ CodCaja Error", New Object() {Date.Today, "Caja SP1", Z, "SP1", ""}),
             "NCorteZ CuentaSAP Monto", New Object() {Z, "1.1.02", 3.5D})
-        Assert.Empty(Servicio.ComoDataSet(Servicio.Llamar("CrearAsientoSAP", "Cobro", Asiento)).Tables(0).Rows)
-        Assert.Equal(2, CInt(EnSap("SELECT COUNT(*) FROM OJDT WHERE Ref2 = @p0 AND LocTotal = 3.5", Z)))
+        Assert.Empty(Servicio.Tablas("CrearAsientoSAP", "Cobro", Asiento).Tables(0).Rows)
+        Assert.Equal(2, CInt(Servicio.EnCatalogo("SAP", "SELECT COUNT(*) FROM OJDT WHERE Ref2 = @p0 AND LocTotal = 3.5", Z)))
     End Sub
 
     <Fact>
@@ -122,12 +103,12 @@ Public Class SapPostingTests
             New Object() {"F" & Z, Cli, Date.Today, "Credito " & Z, "Valencia", "VES", "Corte Z: " & Z, "SP2", Z, ""}),
             "NumFactura NumLineas CodArticulo Descripcion Cantidad Precio PorcDescuento CodImpuesto CodigoAlmacen", New Object() {"F" & Z, 1D, "SP-ART", "Cuaderno", 1D, 100D, 10D, "SP16", "01"})
         Assert.Equal("Factura Procesada", Fila("CrearFacturasVentasCredito", "DatosFacturas", Factura, "CodSucursal", 1)("Descripcion"))
-        Assert.Equal("Credito " & Z, EnSap("SELECT CardName FROM OCRD WHERE CardCode = @p0", Cli))
+        Assert.Equal("Credito " & Z, Servicio.EnCatalogo("SAP", "SELECT CardName FROM OCRD WHERE CardCode = @p0", Cli))
 
         Dim Pago As DataSet = Tabla(New DataSet, "Cliente Fecha NCorteZ TipoCobro CuentaSAP Monto CodCaja CodApertura",
             New Object() {Cli, Date.Today, Z, "Transferencia", "1.1.03", 104.4D, "SP2", "A2"})
         Assert.Equal("Cobro registrado", Fila("CrearCobrosSAPCredito", "Cobro", Pago)("Descripcion"))
-        Assert.Equal(104.4D, CDec(EnSap("SELECT PaidToDate FROM OINV WHERE CardCode = @p0 AND DocStatus = 'C'", Cli)))
+        Assert.Equal(104.4D, CDec(Servicio.EnCatalogo("SAP", "SELECT PaidToDate FROM OINV WHERE CardCode = @p0 AND DocStatus = 'C'", Cli)))
     End Sub
 
     <Fact>
@@ -140,7 +121,7 @@ Public Class SapPostingTests
         Dim R As DataRow = Fila("CrearNCVentasConsolidado", "DatosFacturas", Factura, "CodSucursal", 1)
         Assert.Equal("-10", R("Resultado").ToString().Trim())
         Assert.Contains("NO-EXISTE", R("Descripcion").ToString())
-        Assert.Null(EnSap("SELECT DocEntry FROM ORIN WHERE NumAtCard = @p0", "Corte Z: " & Z))
+        Assert.Null(Servicio.EnCatalogo("SAP", "SELECT DocEntry FROM ORIN WHERE NumAtCard = @p0", "Corte Z: " & Z))
 
         Dim Pago As DataSet = Tabla(New DataSet, Cobro, New Object() {"SPX", Date.Today, Z, "Efectivo", "1.1.01", 10D, 10D, 0D, 0D, "SP3", "A3"})
         Assert.Contains("not an open invoice", Fila("CrearCobrosSAP", "Cobro", Pago, "CodSucursal", 1)("Descripcion").ToString())

@@ -13,25 +13,9 @@ Public Class SapSincronizacionTests
         Return Numero
     End Function
 
-    ''' <summary>Runs one parameterized statement (@p0, @p1, ...) on SAP's own database.</summary>
-    Private Shared Sub EnSap(Sql As String, ParamArray Valores() As Object)
-        Using Cn As New SqlClient.SqlConnection("Data Source=127.0.0.1,1433;Initial Catalog=SAP;User ID=wspos;Password=wspos")
-            Cn.Open()
-            Dim Cmd As New SqlClient.SqlCommand(Sql, Cn)
-            For i As Integer = 0 To Valores.Length - 1
-                Cmd.Parameters.AddWithValue("@p" & i, Valores(i))
-            Next
-            Cmd.ExecuteNonQuery()
-        End Using
-    End Sub
-
-    Private Shared Function Tablas(Metodo As String, ParamArray Argumentos() As Object) As DataSet
-        Return Servicio.ComoDataSet(Servicio.Llamar(Metodo, Argumentos))
-    End Function
-
     ''' <summary>The POS stock of an article in one warehouse, 0 when it has none.</summary>
     Private Shared Function Existencia(Articulo As String, Almacen As String) As Decimal
-        Dim Datos As DataSet = Tablas("GetExistenciasSucursales", "CodArticulo", Articulo)
+        Dim Datos As DataSet = Servicio.Tablas("GetExistenciasSucursales", "CodArticulo", Articulo)
         If Datos.Tables.Count = 0 Then Return 0
         For Each Fila As DataRow In Datos.Tables(0).Rows
             If CStr(Fila("CodigoAlmacen")) = Almacen Then Return CDec(Fila("Existencia"))
@@ -41,14 +25,10 @@ Public Class SapSincronizacionTests
 
     ''' <summary>Company settings with at least one POS warehouse, as the article sync needs them.</summary>
     Private Shared Sub Ajustes()
-        Dim Datos As DataSet = Tablas("GetParametrizacionSelectAll")
+        Dim Datos As DataSet = Servicio.Tablas("GetParametrizacionSelectAll")
         If Datos.Tables(0).Rows.Count > 0 AndAlso Datos.Tables(1).Rows.Count > 0 Then Return
         For Each T As DataTable In {Datos.Tables(0), Datos.Tables(1)}
-            If T.Rows.Count > 0 Then Continue For
-            Dim Fila As DataRow = T.Rows.Add()
-            For Each C As DataColumn In T.Columns
-                Fila(C) = If(C.DataType Is GetType(String), "", If(C.DataType Is GetType(Boolean), CObj(False), If(C.DataType Is GetType(Date), CObj(Date.Today), CObj(0))))
-            Next
+            If T.Rows.Count = 0 Then Servicio.Fila(T)
         Next
         If Datos.Tables(1).Rows(0)("CodigoAlmacen") = "" Then Datos.Tables(1).Rows(0)("CodigoAlmacen") = "S5W"
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateParametrizaciones", "Usuario", "T", "DatosParametrizacion", Datos).Value)
@@ -58,28 +38,26 @@ Public Class SapSincronizacionTests
     Public Sub LosArticulosYCodigosDeBarraDeSapPasanAlPos()
         Ajustes()
         Dim n As Integer = Nuevo(), Articulo As String = "S5A" & n, Barra As String = "S5B" & n
-        EnSap("INSERT INTO OITM (ItemCode, ItemName, ItmsGrpCod, TaxCodeAR, InvntItem, SellItem, PrchseItem, frozenFor, ManSerNum, UgpEntry, FirmCode, U_PRECIOFIJO) VALUES (@p0, 'Tornillo S5', 95, 'IVA', 'Y', 'Y', 'Y', 'N', 'N', 95, -1, 'N')", Articulo)
-        EnSap("INSERT INTO ITM1 (ItemCode, PriceList, Price, Currency) VALUES (@p0, 95, 10, 'USD')", Articulo)
-        EnSap("INSERT INTO OITB (ItmsGrpCod, ItmsGrpNam) SELECT 95, 'Grupo S5' WHERE NOT EXISTS (SELECT 1 FROM OITB WHERE ItmsGrpCod = 95)")
-        EnSap("INSERT INTO OUGP (UgpEntry, UgpCode) SELECT 95, 'UG95' WHERE NOT EXISTS (SELECT 1 FROM OUGP WHERE UgpEntry = 95)")
-        EnSap("INSERT INTO OPLN (ListNum, ListName, PrimCurr) SELECT 95, 'Lista S5', 'USD' WHERE NOT EXISTS (SELECT 1 FROM OPLN WHERE ListNum = 95)")
-        EnSap("INSERT INTO OBCD (BcdCode, ItemCode) VALUES (@p0, @p1)", Barra, Articulo)
+        Servicio.EnCatalogo("SAP", "INSERT INTO OITM (ItemCode, ItemName, ItmsGrpCod, TaxCodeAR, InvntItem, SellItem, PrchseItem, frozenFor, ManSerNum, UgpEntry, FirmCode, U_PRECIOFIJO) VALUES (@p0, 'Tornillo S5', 95, 'IVA', 'Y', 'Y', 'Y', 'N', 'N', 95, -1, 'N')", Articulo)
+        Servicio.EnCatalogo("SAP", "INSERT INTO ITM1 (ItemCode, PriceList, Price, Currency) VALUES (@p0, 95, 10, 'USD')", Articulo)
+        Servicio.EnCatalogo("SAP", "INSERT INTO OITB (ItmsGrpCod, ItmsGrpNam) SELECT 95, 'Grupo S5' WHERE NOT EXISTS (SELECT 1 FROM OITB WHERE ItmsGrpCod = 95)")
+        Servicio.EnCatalogo("SAP", "INSERT INTO OUGP (UgpEntry, UgpCode) SELECT 95, 'UG95' WHERE NOT EXISTS (SELECT 1 FROM OUGP WHERE UgpEntry = 95)")
+        Servicio.EnCatalogo("SAP", "INSERT INTO OPLN (ListNum, ListName, PrimCurr) SELECT 95, 'Lista S5', 'USD' WHERE NOT EXISTS (SELECT 1 FROM OPLN WHERE ListNum = 95)")
+        Servicio.EnCatalogo("SAP", "INSERT INTO OBCD (BcdCode, ItemCode) VALUES (@p0, @p1)", Barra, Articulo)
 
-        ' GetArticulosSAPAll answers JSON, which the integrator turns back into a DataSet with the service's own Json.NET.
-        Dim Json As String = Servicio.Llamar("GetArticulosSAPAll", "CodListaPrecio", "95", "IntervaloFecha", 0).Value
-        Dim Conversor As Type = Reflection.Assembly.LoadFrom(IO.Path.Combine(Servicio.Raiz, "src", "bin", "Newtonsoft.Json.dll")).GetType("Newtonsoft.Json.JsonConvert")
-        Dim Articulos As DataSet = Conversor.GetMethod("DeserializeObject", {GetType(String), GetType(Type)}).Invoke(Nothing, {Json, GetType(DataSet)})
+        ' GetArticulosSAPAll answers JSON, which the integrator turns back into a DataSet with Json.NET.
+        Dim Articulos As DataSet = Newtonsoft.Json.JsonConvert.DeserializeObject(Of DataSet)(Servicio.Valor("GetArticulosSAPAll", "CodListaPrecio", "95", "IntervaloFecha", 0))
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("SincronizarArticulosSAPB1Integrador", "Datos", Articulos).Value)
-        Dim Maestro As DataRow = Tablas("GetMaestroArticuloByCodigo", "CodArticulo", Articulo, "CodListaPrecio", "").Tables(0).Rows(0)
+        Dim Maestro As DataRow = Servicio.Tablas("GetMaestroArticuloByCodigo", "CodArticulo", Articulo, "CodListaPrecio", "").Tables(0).Rows(0)
         Assert.Equal("Tornillo S5", Maestro("NomArticulo"))
         Assert.Equal("Grupo S5", Maestro("NomGrpArticulo"))
 
-        Dim DeSap As DataSet = Tablas("GetItemCodeByCodeBar", "BarCode", Barra)
+        Dim DeSap As DataSet = Servicio.Tablas("GetItemCodeByCodeBar", "BarCode", Barra)
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("SincronizarBarrasSAPB1All", "TipoConexion", "", "UrlERP", "", "Datos", DeSap).Value)
-        Assert.Equal(Articulo, Tablas("GetItemCodeByCodeBarPOS", "CodBarra", Barra).Tables(0).Rows(0)("CodArticulo"))
+        Assert.Equal(Articulo, Servicio.Tablas("GetItemCodeByCodeBarPOS", "CodBarra", Barra).Tables(0).Rows(0)("CodArticulo"))
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("DeleteBarCodeSapArticuloIntegrador", "CodArticulo", Articulo, "CodBarra", Barra).Value)
         Assert.Equal("UNSUCCESSFULL", Servicio.Llamar("DeleteBarCodeSapArticuloIntegrador", "CodArticulo", Articulo, "CodBarra", Barra).Value)
-        Assert.Equal(0, Tablas("GetItemCodeByCodeBarPOS", "CodBarra", Barra).Tables(0).Rows.Count)
+        Assert.Equal(0, Servicio.Tablas("GetItemCodeByCodeBarPOS", "CodBarra", Barra).Tables(0).Rows.Count)
     End Sub
 
     <Fact>
@@ -97,13 +75,13 @@ Public Class SapSincronizacionTests
     <Fact>
     Public Sub UnaEntradaDeInventarioDeSapSumaAlPosYSaleDeLaCola()
         Dim Doc As Integer = Nuevo(), Articulo As String = "S5E" & Doc
-        EnSap("INSERT INTO OIGN (DocEntry, DocNum, DocDate, BPLId) VALUES (@p0, @p0, @p1, 5)", Doc, Date.Today)
-        EnSap("INSERT INTO IGN1 (DocEntry, LineNum, ItemCode, Quantity, WhsCode) VALUES (@p0, 0, @p1, 4, 'S5W')", Doc, Articulo)
-        EnSap("INSERT INTO [@NORVALOR_ENTRADAINV] (Code, Name, U_SUCURSAL) VALUES (@p0, @p0, 'S5')", CStr(Doc))
-        Dim Cola As DataTable = Tablas("GetEntradaINVIntegrador", "BplID", "S5").Tables(0)
+        Servicio.EnCatalogo("SAP", "INSERT INTO OIGN (DocEntry, DocNum, DocDate, BPLId) VALUES (@p0, @p0, @p1, 5)", Doc, Date.Today)
+        Servicio.EnCatalogo("SAP", "INSERT INTO IGN1 (DocEntry, LineNum, ItemCode, Quantity, WhsCode) VALUES (@p0, 0, @p1, 4, 'S5W')", Doc, Articulo)
+        Servicio.EnCatalogo("SAP", "INSERT INTO [@NORVALOR_ENTRADAINV] (Code, Name, U_SUCURSAL) VALUES (@p0, @p0, 'S5')", CStr(Doc))
+        Dim Cola As DataTable = Servicio.Tablas("GetEntradaINVIntegrador", "BplID", "S5").Tables(0)
         Assert.Contains(Cola.Rows.Cast(Of DataRow)(), Function(f) CStr(f("Code")) = CStr(Doc))
 
-        Dim Lineas As DataSet = Tablas("GetExistenciaSAPEntradaPorInventarioSucursal", "DocEntry", Doc)
+        Dim Lineas As DataSet = Servicio.Tablas("GetExistenciaSAPEntradaPorInventarioSucursal", "DocEntry", Doc)
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("SincronizarExistenciaSAPB1IntegradorEntrada", "Datos", Lineas).Value)
         Assert.Equal(4D, Existencia(Articulo, "S5W"))
 
@@ -114,8 +92,8 @@ Public Class SapSincronizacionTests
     <Fact>
     Public Sub UnaTransferenciaRestaDelOrigenYSumaAlDestino()
         Dim Doc As Integer = Nuevo(), Articulo As String = "S5T" & Doc
-        EnSap("INSERT INTO WTR1 (DocEntry, LineNum, ItemCode, Quantity, WhsCode, FromWhsCod) VALUES (@p0, 0, @p1, 3, 'S5D', 'S5O')", Doc, Articulo)
-        Dim Lineas As DataSet = Tablas("GetExistenciaSAPTransferenciaSucursal", "DocEntry", Doc)
+        Servicio.EnCatalogo("SAP", "INSERT INTO WTR1 (DocEntry, LineNum, ItemCode, Quantity, WhsCode, FromWhsCod) VALUES (@p0, 0, @p1, 3, 'S5D', 'S5O')", Doc, Articulo)
+        Dim Lineas As DataSet = Servicio.Tablas("GetExistenciaSAPTransferenciaSucursal", "DocEntry", Doc)
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("SincronizarExistenciaSAPB1IntegradorNoEncontradoResta", "Datos", Lineas).Value)
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("SincronizarExistenciaSAPB1IntegradorEncontrado", "Datos", Lineas).Value)
         Assert.Equal(-3D, Existencia(Articulo, "S5O"))
@@ -125,10 +103,10 @@ Public Class SapSincronizacionTests
     <Fact>
     Public Sub LosPreciosDeSapSalenEnUnaColumnaPorLista()
         Dim n As Integer = Nuevo(), Articulo As String = "S5P" & n
-        EnSap("INSERT INTO OPLN (ListNum, ListName) SELECT @p0, 'Lista' WHERE NOT EXISTS (SELECT 1 FROM OPLN WHERE ListNum = @p0)", 951)
-        EnSap("INSERT INTO OPLN (ListNum, ListName) SELECT @p0, 'Lista' WHERE NOT EXISTS (SELECT 1 FROM OPLN WHERE ListNum = @p0)", 952)
-        EnSap("INSERT INTO OITM (ItemCode, CreateDate, UpdateDate) VALUES (@p0, @p1, @p1)", Articulo, Date.Today)
-        EnSap("INSERT INTO ITM1 (ItemCode, PriceList, Price) VALUES (@p0, 951, 10), (@p0, 952, 12.5)", Articulo)
+        Servicio.EnCatalogo("SAP", "INSERT INTO OPLN (ListNum, ListName) SELECT @p0, 'Lista' WHERE NOT EXISTS (SELECT 1 FROM OPLN WHERE ListNum = @p0)", 951)
+        Servicio.EnCatalogo("SAP", "INSERT INTO OPLN (ListNum, ListName) SELECT @p0, 'Lista' WHERE NOT EXISTS (SELECT 1 FROM OPLN WHERE ListNum = @p0)", 952)
+        Servicio.EnCatalogo("SAP", "INSERT INTO OITM (ItemCode, CreateDate, UpdateDate) VALUES (@p0, @p1, @p1)", Articulo, Date.Today)
+        Servicio.EnCatalogo("SAP", "INSERT INTO ITM1 (ItemCode, PriceList, Price) VALUES (@p0, 951, 10), (@p0, 952, 12.5)", Articulo)
         Dim Precios As String = Servicio.Llamar("GetPreciosArticulosSAPB1integrador", "CodArticulo", Articulo, "CodListaPrecio", "951,952").Value
         Assert.Contains("""951"":10.0,""952"":12.5", Precios)
         Dim Recientes As String = Servicio.Llamar("GetPreciosArticulosSAPAllNew", "CodListaPrecio", "951,952", "IntervaloFecha", -1).Value
@@ -138,10 +116,10 @@ Public Class SapSincronizacionTests
     <Fact>
     Public Sub UnaEntradaDeSapSeLeeConElGrupoDeSuArticulo()
         Dim n As Integer = Nuevo(), Articulo As String = "S5G" & n
-        EnSap("INSERT INTO OITB (ItmsGrpCod, ItmsGrpNam) VALUES (@p0, 'Grupo S5')", n)
-        EnSap("INSERT INTO OITM (ItemCode, ItmsGrpCod) VALUES (@p0, @p1)", Articulo, n)
-        EnSap("INSERT INTO OIGN (DocEntry, DocNum, DocDate, ObjType) VALUES (@p0, @p0, @p1, '59')", n, Date.Today)
-        EnSap("INSERT INTO IGN1 (DocEntry, LineNum, ItemCode, Dscription, Quantity, WhsCode, UomCode, NumPerMsr) VALUES (@p0, 0, @p1, 'Art', 3, 'S5W', 'PZA', 1)", n, Articulo)
+        Servicio.EnCatalogo("SAP", "INSERT INTO OITB (ItmsGrpCod, ItmsGrpNam) VALUES (@p0, 'Grupo S5')", n)
+        Servicio.EnCatalogo("SAP", "INSERT INTO OITM (ItemCode, ItmsGrpCod) VALUES (@p0, @p1)", Articulo, n)
+        Servicio.EnCatalogo("SAP", "INSERT INTO OIGN (DocEntry, DocNum, DocDate, ObjType) VALUES (@p0, @p0, @p1, '59')", n, Date.Today)
+        Servicio.EnCatalogo("SAP", "INSERT INTO IGN1 (DocEntry, LineNum, ItemCode, Dscription, Quantity, WhsCode, UomCode, NumPerMsr) VALUES (@p0, 0, @p1, 'Art', 3, 'S5W', 'PZA', 1)", n, Articulo)
         Dim Entrada As String = Servicio.Llamar("GetEntradasPorInventraioIntegrador", "CodAlm", "'S5W'", "DocNum", n).Value
         Assert.Contains("""ItemCode"":""" & Articulo & """", Entrada)
         Assert.Contains("""InQty"":""3"",", Entrada)

@@ -66,6 +66,61 @@ Public Class Servicio
     End Function
 
     ''' <summary>
+    ''' The DataSet a web method returns.
+    ''' </summary>
+    Public Shared Function Tablas(Metodo As String, ParamArray Argumentos() As Object) As DataSet
+        Return ComoDataSet(Llamar(Metodo, Argumentos))
+    End Function
+
+    ''' <summary>
+    ''' The text a web method returns.
+    ''' </summary>
+    Public Shared Function Valor(Metodo As String, ParamArray Argumentos() As Object) As String
+        Return Llamar(Metodo, Argumentos).Value
+    End Function
+
+    ''' <summary>
+    ''' Adds a row with every column holding its type's empty value (text empty, figures 0, today, false)
+    ''' and the given pairs of column and value set.
+    ''' </summary>
+    Public Shared Function Fila(Tabla As DataTable, ParamArray Valores() As Object) As DataRow
+        Dim Nueva As DataRow = Tabla.Rows.Add()
+        For Each Columna As DataColumn In Tabla.Columns
+            Dim Tipo As Type = Columna.DataType
+            Nueva(Columna) = If(Tipo Is GetType(String), "", If(Tipo Is GetType(Boolean), CObj(False), If(Tipo Is GetType(Date), CObj(Date.Today), If(Tipo Is GetType(TimeSpan), CObj(TimeSpan.Zero), CObj(0)))))
+        Next
+        For i As Integer = 0 To Valores.Length - 1 Step 2
+            Nueva(CStr(Valores(i))) = Valores(i + 1)
+        Next
+        Return Nueva
+    End Function
+
+    ''' <summary>
+    ''' The company settings, made once through their own method when there are none.
+    ''' </summary>
+    Public Shared Function Ajustes() As DataSet
+        Dim Datos As DataSet = Tablas("GetParametrizacionSelectAll")
+        If Datos.Tables(0).Rows.Count > 0 Then Return Datos
+        Fila(Datos.Tables(0))
+        Assert.Equal("SUCCESSFULL", Valor("CreateUpdateParametrizaciones", "Usuario", "T", "DatosParametrizacion", Datos))
+        Return Tablas("GetParametrizacionSelectAll")
+    End Function
+
+    ''' <summary>
+    ''' Runs one batch (values as @p0, @p1...) on a catalog of the SQL Server stand-in, as the outside
+    ''' system that writes it would; returns the first value.
+    ''' </summary>
+    Public Shared Function EnCatalogo(Catalogo As String, Sql As String, ParamArray Valores() As Object) As Object
+        Using Conexion As New SqlClient.SqlConnection("Data Source=127.0.0.1,1433;Initial Catalog=" & Catalogo & ";User ID=wspos;Password=wspos"), Comando As New SqlClient.SqlCommand(Sql, Conexion)
+            For i As Integer = 0 To Valores.Length - 1
+                Comando.Parameters.AddWithValue("@p" & i, Valores(i))
+            Next
+            Conexion.Open()
+            Return Comando.ExecuteScalar()
+        End Using
+    End Function
+
+    ''' <summary>
     ''' Reads a DataSet that a web method returned.
     ''' </summary>
     Public Shared Function ComoDataSet(Resultado As XElement) As DataSet

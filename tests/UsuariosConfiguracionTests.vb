@@ -20,7 +20,7 @@ Public Class UsuariosConfiguracionTests
     End Function
 
     Private Shared Function Filas(Metodo As String, ParamArray Argumentos() As Object) As DataRowCollection
-        Return Servicio.ComoDataSet(Servicio.Llamar(Metodo, Argumentos)).Tables(0).Rows
+        Return Servicio.Tablas(Metodo, Argumentos).Tables(0).Rows
     End Function
 
     Private Shared Function Usuario(Id As String, Clave As String, Bloqueado As Boolean) As String
@@ -106,20 +106,15 @@ Public Class UsuariosConfiguracionTests
 
     <Fact>
     Public Sub UnaTasaNuevaQuedaAuditadaYLlegaALaTiendaHastaMarcarseEnviada()
-        Dim Parametros As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetParametrizacionSelectAll"))
-        Dim Principal As DataRow = Parametros.Tables("Principal").NewRow()
-        For Each Columna As DataColumn In Parametros.Tables("Principal").Columns
-            Principal(Columna) = If(Columna.DataType Is GetType(String), "", If(Columna.DataType Is GetType(Boolean), CObj(False), If(Columna.DataType Is GetType(Date), CObj(Date.Today), 0)))
-        Next
-        Principal("Numero") = "U26"
-        Parametros.Tables("Principal").Rows.Add(Principal)
+        Dim Parametros As DataSet = Servicio.Tablas("GetParametrizacionSelectAll")
+        Servicio.Fila(Parametros.Tables("Principal"), "Numero", "U26")
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateParametrizaciones", "Usuario", "U26", "DatosParametrizacion", Parametros).Value)
 
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdate_Auditori_TasaCambio", "datos",
             Tabla("TipoTasaCambio Fecha Tasa TasaAnterior ID_Usuario Usuario Hora", {"U26USD", Date.Today, 40.5D, 39D, "U26", "Ana", New TimeSpan(10, 30, 0)})).Value)
         Assert.Equal(40.5D, CDec(Filas("Get_Auditoria_TasaCambio", "FechaInicio", Date.Today, "FechaFin", Date.Today, "TipoTasa", "U26USD")(0)("Tasa")))
 
-        Dim PorEnviar As DataSet = Servicio.ComoDataSet(Servicio.Llamar("GetTasaPorEnviarConsolidado", "CodSucursal", "U26"))
+        Dim PorEnviar As DataSet = Servicio.Tablas("GetTasaPorEnviarConsolidado", "CodSucursal", "U26")
         Assert.Contains("U26USD", PorEnviar.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("TipoTasaCambio"))))
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("InsertOrUpdateTasasCons", "datostasa", PorEnviar).Value)
         Dim Recibir As DataRowCollection = Filas("GetTasasPorRecibirTienda", "CodigoSucursal", "U26")
