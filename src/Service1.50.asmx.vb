@@ -26,7 +26,7 @@ Partial Public Class Service1
                 Dim cn As New SqlClient.SqlConnection
                 Dim cms As New SqlClient.SqlCommand
 
-                cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
+                cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString_Sucursal
 
                 Step1 = "VALESHDR"
 

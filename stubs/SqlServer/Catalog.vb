@@ -38,7 +38,7 @@ Class Catalog
         If Not Regex.IsMatch(name, "^\w+$") Then Throw New ArgumentException("Cannot open database """ & name & """.")
         Me.Name = name.ToUpperInvariant()
         File = Path.Combine(DataDir, Me.Name & ".db")
-        Dir = If(Me.Name = "NORVALOR_BACKOFICE" OrElse Me.Name = "NORVALOR_SUCURSAL",
+        Dir = If(Me.Name = "NORVALOR_BACKOFICE",
                          Path.Combine(Root, "db", "NORVALOR_BACKOFICE"), Path.Combine(Root, "stubs", "SqlServer", Me.Name))
         Dim isNew = Not IO.File.Exists(File)
         Directory.CreateDirectory(DataDir)
