@@ -53,11 +53,12 @@ Public Class ProfitApiTests
                                      ({"ProfitGetTarjetas", "ProfitSincronizarTarjetas"}), ({"ProfitGetVendedores", "ProfitSincronizarVendedor"}),
                                      ({"ProfitGetAlmacenes", "ProfitSincronizarAlmacen"}), ({"ProfitGetMonedas", "ProfitSincronizarMonedas"}),
                                      ({"ProfitGetPlanDeCuentas", "ProfitSincronizarPlanDeCuentas"}), ({"ProfitGetListasPrecios", "ProfitSincronizarListaPrecios"}),
-                                     ({"ProfitGetImpuestos", "ProfitSincronizarImpuestos"})}
+                                     ({"ProfitGetImpuestos", "ProfitSincronizarImpuestos"}), ({"ProfitGetListasImpuestos", "ProfitSincronizarListaImpuestos"})}
             Assert.Equal("SUCCESSFULL", Servicio.Valor(Par(1), "Datos", Tabla(Par(0))))
         Next
         Assert.Single(Servicio.Tablas("GetCuentaBancoAll").Tables(0).Select($"CodigoBanco = '{K}C' AND NombreBanco = 'Banco'"))
         Assert.Single(Servicio.Tablas("GetTarjetaAll").Tables(0).Select($"CodigoTarjeta = '{K}'"))
+        Assert.Single(Servicio.Tablas("GetListasDePrecioSAPB1").Tables(0).Select($"CodigoListaPrecio = '{K}' AND NombreListaPrecio = 'Lista'"))
         Assert.Contains("""tasa_v"":40.5", Servicio.Valor("ProfitGetTasa", "CodigoMoneda", K))
     End Sub
 

@@ -13,7 +13,7 @@ Module Program
         {"Vendedores", "SELECT co_ven, ven_des, inactivo, comisionv FROM saVendedor"},
         {"Almacen", "SELECT co_alma, des_alma FROM saAlmacen"},
         {"integracion/despacho", "SELECT tipo_imp, porc_vent FROM saImpuesto"},
-        {"ListaDeImpuestos", "SELECT tipo_imp, porc_vent FROM saImpuesto"},
+        {"ListaDeImpuestos", "SELECT co_precio, des_precio FROM saTipoPrecio"},
         {"TipoPrecio", "SELECT co_precio, des_precio FROM saTipoPrecio"},
         {"Cuentas", "SELECT c.cod_cta, c.co_ban, b.des_ban, c.co_mone FROM saCuentaBancaria c LEFT JOIN saBanco b ON b.co_ban = c.co_ban"},
         {"Tasa", "SELECT TOP 1 co_mone, fecha, tasa_v FROM saTasa WHERE co_mone = @moneda ORDER BY fecha DESC"},

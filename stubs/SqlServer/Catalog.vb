@@ -82,6 +82,30 @@ Class Catalog
         Return files
     End Function
 
+    ReadOnly Shapes As New Dictionary(Of String, List(Of KeyValuePair(Of String, Col)))(StringComparer.OrdinalIgnoreCase)
+
+    ''' A table's columns and their declared types; Nothing for a table the catalog lacks.
+    Function Columns(db As SqliteConnection, tran As SqliteTransaction, table As String) As List(Of KeyValuePair(Of String, Col))
+        SyncLock Shapes
+            Dim r As List(Of KeyValuePair(Of String, Col)) = Nothing
+            If Shapes.TryGetValue(table, r) Then Return r
+            r = New List(Of KeyValuePair(Of String, Col))
+            Using cmd = db.CreateCommand()
+                cmd.CommandText = "SELECT name, type FROM pragma_table_info(@t)"
+                cmd.Transaction = tran
+                cmd.Parameters.AddWithValue("@t", table)
+                Using rd = cmd.ExecuteReader()
+                    While rd.Read()
+                        r.Add(New KeyValuePair(Of String, Col)(rd.GetString(0), Col.FromDecl(rd.GetString(1))))
+                    End While
+                End Using
+            End Using
+            If r.Count = 0 Then Return Nothing
+            Shapes(table) = r
+            Return r
+        End SyncLock
+    End Function
+
     Function Open() As SqliteConnection
         Dim cn As New SqliteConnection("Data Source=" & File & ";Default Timeout=60")
         cn.Open()
@@ -342,11 +366,11 @@ Module Sql
         s = Regex.Replace(s, "(\bON\b(?:(?!\b(?:JOIN|WHERE|GROUP|ORDER|ON)\b)[^)])*?)\bON\b", "$1AND", IC Or RegexOptions.Singleline)
         s = Calls(s, "CONVERT", Function(a)
                                     Dim t = Regex.Match(a(0), "^(\w+)\s*(?:\(\s*(\w+)[^)]*\))?$")
-                                    Return CastTo(a(1), t.Groups(1).Value, t.Groups(2).Value, If(a.Count > 2, a(2), ""))
+                                    Return CastTo(a(1), t.Groups(1).Value, t.Groups(2).Value, If(a.Count > 2, a(2), ""), a(0))
                                 End Function)
         s = Calls(s, "CAST", Function(a)
-                                 Dim t = Regex.Match(a(0), "^(.*)\s+AS\s+(\w+)\s*(?:\(\s*(\w+)[^)]*\))?$", RegexOptions.Singleline Or IC)
-                                 Return If(t.Success, CastTo(t.Groups(1).Value, t.Groups(2).Value, t.Groups(3).Value, ""), Nothing)
+                                 Dim t = Regex.Match(a(0), "^(.*)\s+AS\s+((\w+)\s*(?:\(\s*(\w+)[^)]*\))?)$", RegexOptions.Singleline Or IC)
+                                 Return If(t.Success, CastTo(t.Groups(1).Value, t.Groups(3).Value, t.Groups(4).Value, "", t.Groups(2).Value), Nothing)
                              End Function)
         s = Calls(s, "DATEDIFF", Function(a)
                                      Dim y = "(CAST(strftime('%Y'," & a(2) & ") AS INTEGER)-CAST(strftime('%Y'," & a(1) & ") AS INTEGER))"
@@ -377,13 +401,15 @@ Module Sql
         Return s
     End Function
 
-    Private Function CastTo(x As String, type As String, size As String, style As String) As String
+    Private Function CastTo(x As String, type As String, size As String, style As String, decl As String) As String
         Dim t = type.ToUpperInvariant()
         Select Case t
             Case "DATE" : Return "strftime('%Y-%m-%d 00:00:00.000'," & x & ")"
             Case "DATETIME", "SMALLDATETIME", "DATETIME2" : Return "strftime('%Y-%m-%d %H:%M:%f'," & x & ")"
             Case "TIME" : Return "strftime('%H:%M:%f'," & x & ")"
-            Case "DECIMAL", "NUMERIC", "MONEY", "SMALLMONEY", "FLOAT", "REAL" : Return "CAST(" & x & " AS REAL)"
+            ' An exact number keeps its declared type in the name (e.g. DECIMAL_18_2_REAL), for the result's type.
+            Case "DECIMAL", "NUMERIC", "MONEY", "SMALLMONEY" : Return "CAST(" & x & " AS " & Regex.Replace(decl, "\W+", "_").Trim("_"c) & "_REAL)"
+            Case "FLOAT", "REAL" : Return "CAST(" & x & " AS REAL)"
             Case "INT", "BIGINT", "SMALLINT", "TINYINT", "BIT" : Return "CAST(" & x & " AS INTEGER)"
         End Select
         If Not t.Contains("CHAR") AndAlso t <> "TEXT" AndAlso t <> "NTEXT" Then Return Nothing

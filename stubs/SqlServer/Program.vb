@@ -168,11 +168,17 @@ Class Session
             args.Add(a)
         End While
         Dim values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase), stmts As List(Of Stmt)
+        Dim types As New Dictionary(Of String, Col)(StringComparer.OrdinalIgnoreCase)
         If name.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
             For Each a In args.Skip(2)
                 values(a.Name) = a.Value
             Next
             stmts = Sql.Parse(Variables.Expand(Db, CStr(args(0).Value), values))
+            If args.Count > 1 Then
+                For Each m As Match In Regex.Matches(CStr(args(1).Value), "(@\w+)\s+(\w+(?:\s*\([^)]*\))?)")
+                    types(m.Groups(1).Value) = Col.FromDecl(m.Groups(2).Value)
+                Next
+            End If
         Else
             Dim p As Proc = Nothing
             If Not Cat.Procs.TryGetValue(Sql.ProcName(name), p) Then
@@ -186,10 +192,11 @@ Class Session
             For Each d In p.Params
                 Dim v As Object = Nothing
                 values(d.Name) = If(values.TryGetValue(d.Name, v), Coerce(v, d.Type), d.Default)
+                types(d.Name) = Col.FromDecl(d.Type)
             Next
             stmts = p.Body
         End If
-        Dim ok = Execute(stmts, values, o, True)
+        Dim ok = Execute(stmts, values, o, True, types)
         o.U8(&H79) : o.I32(0)
         For i = 0 To args.Count - 1
             If Not args(i).Output Then Continue For
@@ -199,7 +206,7 @@ Class Session
     End Sub
 
     ''' Runs statements, each SELECT giving a result set; on an error sends it and stops (False).
-    Private Function Execute(stmts As List(Of Stmt), values As Dictionary(Of String, Object), o As TdsOut, inProc As Boolean) As Boolean
+    Private Function Execute(stmts As List(Of Stmt), values As Dictionary(Of String, Object), o As TdsOut, inProc As Boolean, Optional types As Dictionary(Of String, Col) = Nothing) As Boolean
         Dim tok = If(inProc, &HFF, &HFD)
         For Each st In stmts
             Try
@@ -212,7 +219,7 @@ Class Session
                     Next
                     Using rd = cmd.ExecuteReader()
                         If rd.FieldCount > 0 Then
-                            Dim rows = WriteRows(rd, o)
+                            Dim rows = WriteRows(rd, o, New Types(Function(t) Cat.Columns(Db, Tran, t), types).Columns(st.Text))
                             o.Done(tok, &H11, &HC1, rows)
                         Else
                             rd.Close()
@@ -229,7 +236,7 @@ Class Session
         Return True
     End Function
 
-    Private Function WriteRows(rd As SqliteDataReader, o As TdsOut) As Integer
+    Private Function WriteRows(rd As SqliteDataReader, o As TdsOut, types As List(Of Col)) As Integer
         Dim n = rd.FieldCount, cols(n - 1) As Col, decl(n - 1) As String, rows As New List(Of Object())
         For i = 0 To n - 1
             Try
@@ -245,6 +252,9 @@ Class Session
         For i = 0 To n - 1
             ' decltype of a table column, else (expressions: SQLite's own names) the kind of the values
             Dim c = If(Array.IndexOf({"INTEGER", "REAL", "TEXT", "BLOB"}, decl(i)) >= 0, Nothing, Col.FromDecl(decl(i)))
+            ' an expression that SQL Server types as an exact number or a bit
+            Dim t = If(types IsNot Nothing AndAlso types.Count = n, types(i), Nothing)
+            If c Is Nothing AndAlso t IsNot Nothing AndAlso (t.K = Kind.Dec OrElse t.K = Kind.Bit) Then c = New Col With {.K = t.K, .Prec = t.Prec, .Scale = t.Scale}
             If c Is Nothing Then c = Col.FromValues(rows, i, If(decl(i) = "INTEGER", Kind.Int, If(decl(i) = "REAL", Kind.Flt, Kind.Text)))
             Dim conv(rows.Count - 1) As Object
             Try
