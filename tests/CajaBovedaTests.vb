@@ -201,6 +201,7 @@ Public Class CajaBovedaTests
         Dim Leido As DataSet = Servicio.Tablas("GetValesAll", "Nrodoc", Numero, "fecha", Date.Today)
         Assert.Equal("Pedro", Leido.Tables("HDR").Rows(0)("NomReceptor"))
         Assert.Single(Leido.Tables("LINE").Rows)
+        Assert.Empty(Servicio.Tablas("GetValesAll", "Nrodoc", Numero, "fecha", Date.Today.AddDays(-1)).Tables("HDR").Rows)
         Assert.NotEqual(Numero, Servicio.Valor("GetValesCorrelativo"))
 
         Tabla(Facturas, "FACT", "NroVale CodTransaccion CodProveedor Proveedor NroFactura FechaFactura Monto CodCtaSAP TasaUSD TasaEUR MontoUsd Estatus CodArticulo NomArticulo Cantidad PrecioUnitario Iva TotalLinea",
@@ -222,11 +223,12 @@ Public Class CajaBovedaTests
         Next
         Assert.Equal("SUCCESSFULL", Servicio.Valor(Crear, "datos", Mov))
         Assert.NotEqual(Numero, Servicio.Valor(Correlativo))
+        Assert.Equal("-1", Servicio.Valor(Anular, "NroTransaccion", Numero, "FechaTransaccion", Date.Today.AddDays(-1), "NReferencia", "R0"))
+        Assert.Empty(Servicio.Tablas(Leer, "Nrodoc", Numero, "fecha", Date.Today.AddDays(-1)).Tables("HDR").Rows)
         Assert.Equal("0", Servicio.Valor(Anular, "NroTransaccion", Numero, "FechaTransaccion", Date.Today, "NReferencia", "R1"))
         Dim Leido As DataSet = Servicio.Tablas(Leer, "Nrodoc", Numero, "fecha", Date.Today)
         Assert.Equal("1", Leido.Tables("HDR").Rows(0)("Anulado"))
         Assert.Equal(70D, CDec(Leido.Tables("LINE").Rows(0)("Monto")))
-        Assert.Equal("-1", Servicio.Valor(Anular, "NroTransaccion", Unico("NO"), "FechaTransaccion", Date.Today, "NReferencia", "R1"))
     End Sub
 
     <Fact>

@@ -53,14 +53,50 @@ Public Class ConsolidacionTests
     End Sub
 
     <Fact>
-    Public Sub UnValeConsolidadoSeEncuentraEnLaCentral()
-        Dim Numero As String = Nuevo("KV")
+    Public Sub UnValeDeLaSucursalLlegaALaCentralYQuedaEnviado()
+        Dim Numero As String = Servicio.Valor("GetValesCorrelativo")
         Dim Vale As DataSet = Servicio.Tablas("GetTablasValesByCodigoConsolidado", "NroVale", "-", "CodTransaccion", 1, "EnviadoASAP", False).Clone()
-        Servicio.Fila(Vale.Tables(0), "NroVale", Numero, "CodTransaccion", 1, "Monto", 8D)
+        Servicio.Fila(Vale.Tables(0), "NroVale", Numero, "Monto", 8D)
         Servicio.Fila(Vale.Tables(1), "NroVale", Numero, "CodTransaccion", 1, "NroLinea", 1, "Monto", 8D)
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("Create_Vales", "datos", Vale))
+        Vale = Servicio.Tablas("GetTablasValesByCodigoConsolidado", "NroVale", Numero, "CodTransaccion", 1, "EnviadoASAP", False)
         Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateValesTransConsolidado", "Vales", Vale, "IDSucursal", "K17", "Sucursal", "Sucursal K"))
         Assert.Equal("true", Servicio.Valor("GetValesExisteConsolidado", "NroVale", Numero, "CodTransaccion", "1", "IDSucursal", "K17"))
         Assert.Equal("false", Servicio.Valor("GetValesExisteConsolidado", "NroVale", Numero, "CodTransaccion", "2", "IDSucursal", "K17"))
+
+        Assert.Equal("UNSUCCESSFULL", Servicio.Valor("UpdateValesEnviadoASAPConsolidado", "NroVale", Numero, "CodTransaccion", 2))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdateValesEnviadoASAPConsolidado", "NroVale", Numero, "CodTransaccion", 1))
+        Assert.Empty(Servicio.Tablas("GetTablasValesByCodigoConsolidado", "NroVale", Numero, "CodTransaccion", 1, "EnviadoASAP", False).Tables("HDR").Rows)
+    End Sub
+
+    <Theory>
+    <InlineData("GetMovimientoBovedaCorrelativo", "CreateUpdate_MovimientoBoveda", "GetTablasMovimientoBovedaByCodigoConsolidado", "UpdateMovimientoBovedaEnviadoASAPConsolidado")>
+    <InlineData("GetMovimientoBovedaCorrelativoIngresos", "CreateUpdate_MovimientoBovedaIngresos", "GetTablasMovimientoBovedaIngresosByCodigoConsolidado", "UpdateMovimientoBovedaIngresosEnviadoASAPConsolidado")>
+    Public Sub UnMovimientoDeBovedaSeLeeParaLaCentralHastaQueSeEnvia(Correlativo As String, Crear As String, Leer As String, Marcar As String)
+        Dim Numero As String = Servicio.Valor(Correlativo)
+        Dim Mov As DataSet = Servicio.Tablas(Leer, "NroTransaccion", "-", "EnviadoASAP", False).Clone()
+        Servicio.Fila(Mov.Tables(0), "NroTransaccion", Numero, "Monto", 70D)
+        Servicio.Fila(Mov.Tables(1), "NroTransaccion", Numero, "NroLinea", 1, "Monto", 70D)
+        Assert.Equal("SUCCESSFULL", Servicio.Valor(Crear, "datos", Mov))
+        Assert.Single(Servicio.Tablas(Leer, "NroTransaccion", Numero, "EnviadoASAP", False).Tables("LINE").Rows)
+        Assert.Equal("SUCCESSFULL", Servicio.Valor(Marcar, "NroTransaccion", Numero))
+        Assert.Empty(Servicio.Tablas(Leer, "NroTransaccion", Numero, "EnviadoASAP", False).Tables("HDR").Rows)
+        Assert.Single(Servicio.Tablas(Leer, "NroTransaccion", Numero, "EnviadoASAP", True).Tables("LINE").Rows)
+    End Sub
+
+    <Fact>
+    Public Sub UnTrasladoConsolidadoSeLeeEnLaCentralYQuedaEnviadoASap()
+        Dim Numero As String = Nuevo("KT")
+        Dim Traslado As DataSet = Servicio.Tablas("GetTablasTrasladoBySucursalCons", "NDocumento", "-").Clone()
+        Servicio.Fila(Traslado.Tables(0), "NDocumento", Numero, "CodAlmOrigen", "KA1", "CodAlDestino", "KA2", "CodSucursalOrigen", "K17", "CodSucursalDestino", "K18")
+        Servicio.Fila(Traslado.Tables(1), "NDocumento", Numero, "CodArticulo", "K-ART", "Cantidad", 3D)
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateTrasladosConsolidado", "Datos", Traslado, "Ndocumento", Numero))
+        Assert.Contains(Numero, Columna(Servicio.Tablas("GetTrasladosPorEnviarCons"), "NDocumento"))
+        Dim Leido As DataSet = Servicio.Tablas("GetTablasTrasladoBySucursalCons", "NDocumento", Numero)
+        Assert.Equal("K18", Leido.Tables("HDR").Rows(0)("CodSucursalDestino"))
+        Assert.Equal(3D, CDec(Leido.Tables("LINE").Rows(0)("Cantidad")))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdateTrasladoSAPEnviadoCons", "NDocumento", Numero))
+        Assert.DoesNotContain(Numero, Columna(Servicio.Tablas("GetTrasladosPorEnviarCons"), "NDocumento"))
     End Sub
 
     <Fact>
@@ -80,7 +116,7 @@ Public Class ConsolidacionTests
         Dim Articulo As String = Nuevo("KE")
         Servicio.EnCatalogo("SAP", "INSERT INTO IGN1 (DocEntry, LineNum, ItemCode, Quantity, WhsCode, DocDate) VALUES (1, 0, @p0, 3, 'K1', @p1)", Articulo, New Date(2026, 12, 15))
         Dim Entrada As DataRow = Servicio.Tablas("GetConsultaEntradaPorAlmacenDataset", "ItemCode", Articulo, "Almacen", "K1").Tables(0).Rows(0)
-        Assert.Equal("3", Entrada("Quantity"))
+        Assert.Equal("3,000000", Entrada("Quantity"))
         Assert.StartsWith("15/12/2026", CStr(Entrada("DocDate")))
     End Sub
 

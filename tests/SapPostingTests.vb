@@ -127,4 +127,15 @@ Public Class SapPostingTests
         Assert.Contains("not an open invoice", Fila("CrearCobrosSAP", "Cobro", Pago, "CodSucursal", 1)("Descripcion").ToString())
     End Sub
 
+    <Fact>
+    Public Sub UnaEntradaDeSapPasaALaPdaSinNadaEnviado()
+        Dim Doc As Decimal = DateTime.Now.Ticks Mod 100000000L
+        Dim Entrada As DataSet = Tabla(New DataSet, "DocEntry DocNum DocCur BPLId BPLName WhsCode DocStatus CrtUserId CodeBars LineNum ItemCode LineStatus Quantity Price Currency Dscription UomCode UomEntry BaseQty TaxCode BinAbs",
+            New Object() {Doc, Doc, "VES", "1", "Sede", "01", "O", "PDA", "750", 0D, "SP-ART", "O", 4D, 5D, "VES", "Cuaderno", "UND", 1D, 1D, "SP16", 0D})
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("SincronizarEntradaPDA", "Documento", Doc, "Sucursal", "1", "Datos", Entrada))
+        Dim Linea As DataRow = Servicio.Tablas("GetEntregaSap_PDAPorIntegrarEstructura", "Documento", Doc).Tables(1).Rows(0)
+        Assert.Equal(4D, CDec(Linea("Quantity")))
+        Assert.Equal(0D, CDec(Linea("CantEnviada")))
+    End Sub
+
 End Class

@@ -17,9 +17,9 @@ UPDATE NORVALOR_ENTRADAPDA_LINE SET CodeBars = @CodeBars, ItemCode = @ItemCode, 
     BaseQty = @BaseQty, TaxCode = @TaxCode, BinAbs = @BinAbs
 WHERE DocEntry = @DocEntry AND LineNum = @LineNum;
 INSERT INTO NORVALOR_ENTRADAPDA_LINE (DocEntry, CrtUserId, LineNum, CodeBars, ItemCode, Dscription, LineStatus, Quantity, OpenQty,
-    CountQuantity, LeftOverQty, Price, Currency, UomCode, WhsCode, ArtNoPedido, UomEntry, BaseQty, TaxCode, BinAbs)
+    CountQuantity, LeftOverQty, Price, Currency, UomCode, WhsCode, ArtNoPedido, UomEntry, BaseQty, TaxCode, BinAbs, CantEnviada)
 SELECT @DocEntry, @CrtUserId, @LineNum, @CodeBars, @ItemCode, @Dscription, @LineStatus, @Quantity, @OpenQty,
-    @CountQuantity, @LeftOverQty, @Price, @Currency, @UomCode, @WhsCode, @ArtNoPedido, @UomEntry, @BaseQty, @TaxCode, @BinAbs
+    @CountQuantity, @LeftOverQty, @Price, @Currency, @UomCode, @WhsCode, @ArtNoPedido, @UomEntry, @BaseQty, @TaxCode, @BinAbs, @CantEnviada
 WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_ENTRADAPDA_LINE WHERE DocEntry = @DocEntry AND LineNum = @LineNum)
 GO
 CREATE PROCEDURE NORVALOR_POS_InsertOrUpdateTransaccionalHDR @NrodocumentoSap NVARCHAR(50), @Fecha DATE, @TipoDocumento NVARCHAR(50),

@@ -75,6 +75,7 @@ CREATE PROCEDURE sp_NORVALOR_VALESHDR_Consolidado AS
 SELECT * FROM NORVALOR_VALESHDR WHERE ISNULL(EnviadoConsolidado, 0) = 0 ORDER BY FechaTransaccion, NroVale
 GO
 CREATE PROCEDURE sp_NORVALOR_VALES_SelectRowConsolidado @NroVale NVARCHAR(250), @CodTransaccion INT, @EnviadoASAP BIT AS
-SELECT *, @CodTransaccion AS CodTransaccion FROM NORVALOR_VALESHDR WHERE NroVale = @NroVale;
-SELECT * FROM NORVALOR_VALESLINE WHERE NroVale = @NroVale AND CodTransaccion = @CodTransaccion ORDER BY NroLinea
+SELECT *, @CodTransaccion AS CodTransaccion FROM NORVALOR_VALESHDR WHERE NroVale = @NroVale AND ISNULL(EnviadoConsolidado, 0) = @EnviadoASAP;
+SELECT * FROM NORVALOR_VALESLINE WHERE NroVale = @NroVale AND CodTransaccion = @CodTransaccion AND EXISTS (SELECT 1 FROM NORVALOR_VALESHDR
+    WHERE NroVale = @NroVale AND ISNULL(EnviadoConsolidado, 0) = @EnviadoASAP) ORDER BY NroLinea
 GO

@@ -36,8 +36,21 @@ WHERE EXISTS (SELECT 1 FROM NORVALOR_ORDENLINE l WHERE l.Id_Transaccion = h.Id_T
 ORDER BY Id_Transaccion
 GO
 CREATE PROCEDURE sp_NORVALOR_TRASLADO_SelectDoc @NDocumento NVARCHAR(50) AS
-SELECT * FROM NORVALOR_TRASLADOHDR WHERE NDocumento = @NDocumento;
-SELECT * FROM NORVALOR_TRASLADOLINE WHERE NDocumento = @NDocumento ORDER BY NroLinea
+SELECT NDocumento, CodSucursalOrigen, CodAlmOrigen, NomAlmOrigen, CodSucursalDestino, CodAlDestino, NomAlmDestino, Fecha,
+    TotalCostoBs, TotalCostoOM, Enviado, Recibido, EnviadoASAP, NoDocVista, Periodo, CorreoEnviado, LogError, Observacion
+FROM NORVALOR_TRASLADOHDR WHERE NDocumento = @NDocumento
+UNION ALL
+SELECT NDocumento, CodSucursalOrigen, CodAlmOrigen, NomAlmOrigen, CodSucursalDestino, CodAlDestino, NomAlmDestino, Fecha,
+    TotalCostoBs, TotalCostoOM, Enviado, Recibido, NULL, NULL, NULL, NULL, NULL, NULL
+FROM NORVALOR_TRASLADOHDR_CONS WHERE NDocumento = @NDocumento
+AND NOT EXISTS (SELECT 1 FROM NORVALOR_TRASLADOHDR WHERE NDocumento = @NDocumento);
+SELECT NDocumento, NroLinea, CodArticulo, NomArticulo, Cantidad, Precio, Estado, Lote, Clase, Categoria, Serial, Imei, CodAlterArticulo
+FROM NORVALOR_TRASLADOLINE WHERE NDocumento = @NDocumento
+UNION ALL
+SELECT NDocumento, NroLinea, CodArticulo, NomArticulo, Cantidad, Precio, Estado, Lote, NULL, NULL, NULL, NULL, NULL
+FROM NORVALOR_TRASLADOLINE_CONS WHERE NDocumento = @NDocumento
+AND NOT EXISTS (SELECT 1 FROM NORVALOR_TRASLADOHDR WHERE NDocumento = @NDocumento)
+ORDER BY NroLinea
 GO
 CREATE PROCEDURE NORVALOR_INSERT_TRASLADO_HDR_CONS
     @NDocumento NVARCHAR(50), @CodAlmOrigen NVARCHAR(50), @NomAlmOrigen NVARCHAR(100), @CodAlDestino NVARCHAR(50),

@@ -8,7 +8,7 @@ SELECT @NroTransaccion, @NroLinea, @Monto, @TipoMoneda, @FechaTransaccion, @CodS
 GO
 CREATE PROCEDURE NORVALOR_MOVIMIENTOS_BOVEDAINGRESOSHDR_Update_TransaccionAnulada @NReferencia NVARCHAR(250), @NroTransaccion NVARCHAR(250), @FechaTransaccion DATE, @FechaAnulacion DATETIME AS
 UPDATE NORVALOR_MOVIMIENTOS_BOVEDAINGRESOSHDR SET Anulado = '1', NReferencia = @NReferencia, FechaAnulacion = @FechaAnulacion
-WHERE NroTransaccion = @NroTransaccion
+WHERE NroTransaccion = @NroTransaccion AND FechaTransaccion = @FechaTransaccion
 GO
 CREATE PROCEDURE sp_NORVALOR_VALES_SelectAll AS
 SELECT * FROM NORVALOR_VALESHDR ORDER BY NroVale
@@ -20,8 +20,8 @@ CREATE PROCEDURE sp_NORVALOR_VALESHDR_SelectRow @NroVale NVARCHAR(250) AS
 SELECT * FROM NORVALOR_VALESHDR WHERE NroVale = @NroVale
 GO
 CREATE PROCEDURE sp_VALES_SelectAll @NroVale INT, @FechaTransaccion DATE AS
-SELECT * FROM NORVALOR_VALESHDR WHERE CAST(NroVale AS INT) = @NroVale;
-SELECT * FROM NORVALOR_VALESLINE WHERE CAST(NroVale AS INT) = @NroVale ORDER BY NroLinea
+SELECT * FROM NORVALOR_VALESHDR WHERE CAST(NroVale AS INT) = @NroVale AND FechaTransaccion = @FechaTransaccion;
+SELECT * FROM NORVALOR_VALESLINE WHERE CAST(NroVale AS INT) = @NroVale AND FechaTransaccion = @FechaTransaccion ORDER BY NroLinea
 GO
 CREATE PROCEDURE NORVALOR_VALES_CORRELATIVO AS
 SELECT MAX(NroVale) AS NroVale FROM NORVALOR_VALESHDR
