@@ -65,7 +65,7 @@ Partial Public Class Service1
             sqlComm.Parameters.Add("@Racionamiento", SqlDbType.Bit).Value = DatosParametrizacion.Tables("Principal").Rows(0)("Racionamiento")
             sqlComm.Parameters.Add("@FiltrarCedula", SqlDbType.Bit).Value = DatosParametrizacion.Tables("Principal").Rows(0)("FiltrarCedula")
             sqlComm.Parameters.Add("@BeneficioPagoE", SqlDbType.Bit).Value = DatosParametrizacion.Tables("Principal").Rows(0)("BeneficioPagoE")
-            sqlComm.Parameters.Add("@MontoMaxBeneficioPagoE", SqlDbType.Decimal).Value = DatosParametrizacion.Tables("Principal").Rows(0)("TasaDolar")
+            sqlComm.Parameters.Add("@MontoMaxBeneficioPagoE", SqlDbType.Decimal).Value = DatosParametrizacion.Tables("Principal").Rows(0)("MontoMaxBeneficioPagoE")
             sqlComm.Parameters.Add("@CodigoImpuestoPagoE", SqlDbType.NVarChar).Value = DatosParametrizacion.Tables("Principal").Rows(0)("CodigoImpuestoPagoE")
             sqlComm.Parameters.Add("@NombreImpuestoPagoE", SqlDbType.NVarChar).Value = DatosParametrizacion.Tables("Principal").Rows(0)("NombreImpuestoPagoE")
             sqlComm.Parameters.Add("@PorcImpuestoPagoE", SqlDbType.Decimal).Value = DatosParametrizacion.Tables("Principal").Rows(0)("PorcImpuestoPagoE")

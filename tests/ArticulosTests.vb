@@ -44,13 +44,22 @@ Public Class ArticulosTests
         Assert.Equal("1", Articulo(Art, "", 10D, "GrpArticulo", Grupo, "NomGrpArticulo", "Grupo", "Marca", Marca, "CodBarra", "B" & Art))
 
         Assert.Equal(Grupo, Tabla("GetMaestroArticuloByCodigo", "CodArticulo", Art, "CodListaPrecio", "").Rows(0)("GrpArticulo"))
+        Assert.Equal(1, Tabla("GetArticuloTodosBusquedaArticulo", "Cadena", Art, "Cadena1", "", "Cadena2", "", "Cadena3", "").Rows.Count)
+        Assert.Single(Tabla("GetArticulosAllCotizacion").Select("CodArticulo = '" & Art & "'"))
+        Assert.Single(Tabla("GetArticuloValeFacturasTodos").Select("CodArticulo = '" & Art & "'"))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateArticulos", "CodArticulo", Art, "NomArticulo", "Otro " & Art, "GrpArticulo", Grupo, "ListaPrecio", "",
+            "CodBarra", "B" & Art, "Existencia", 0D, "Precio", 10D, "Estatus", False, "FechaCreacion", Date.Today, "FechaModificacion", Date.Today, "Usuario", "T", "Exento", False))
+        Dim Guardado As DataRow = Tabla("GetArticuloSapArticulosCodigo", "Codigo", Art).Rows(0)
+        Assert.Equal("Otro " & Art, Guardado("NomArticulo"))
+        Assert.Equal(Marca, Guardado("Marca"))
+        Assert.Equal(1D, CDec(Guardado("PrecioUsd")))
         Assert.Equal(1, Tabla("GetListaArticuloByMarca", "Marca", Marca).Rows.Count)
         Dim Barras As DataTable = Tabla("GetCodBarrasByCodArticulo", "CodArticulo", Art)
         Barras.Rows.Add(Art, "C" & Art)
         Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateBarras", "Datos", Barras.DataSet))
         Assert.Equal(Art, Tabla("GetItemCodeByCodeBarPOS_SAP_Articulo", "CodBarra", "C" & Art).Rows(0)("CodArticulo"))
         Assert.Equal(2, Tabla("GetCodBarrasByCodArticulo", "CodArticulo", Art).Rows.Count)
-        Assert.Equal("Articulo " & Art, Tabla("GetArticuloConsultaEtiquetas", "CodigoBarra", "C" & Art, "CodListaPrecio", "").Rows(0)("NomArticulo"))
+        Assert.Equal("Otro " & Art, Tabla("GetArticuloConsultaEtiquetas", "CodigoBarra", "C" & Art, "CodListaPrecio", "").Rows(0)("NomArticulo"))
 
         Assert.Equal("SUCCESSFULL", Servicio.Valor("DeleteArticulos", "CodArticulo", Art))
         Assert.Equal(0, Tabla("GetItemCodeByCodeBarPOS_SAP_Articulo", "CodBarra", "C" & Art).Rows.Count)
@@ -99,6 +108,8 @@ Public Class ArticulosTests
         Dim Maestro As DataRow = Tabla("GetMaestroArticuloByCodigo", "CodArticulo", Art, "CodListaPrecio", Derivada).Rows(0)
         Assert.Equal(12D, CDec(Maestro("Precio")))
         Assert.Equal(18D, CDec(Maestro("PrecioBs")))
+        Assert.Equal(CDec(Tabla("GetArticulosPreciosByListaPrecio", "CodListaPrecio", Derivada).Rows(0)("PrecioUSD")), CDec(Maestro("PrecioUSD")))
+        Assert.False(Maestro.Table.Columns.Contains("PrecioUSD1"))
         Servicio.Valor("DeleteArticulos", "CodArticulo", Art)
     End Sub
 
@@ -154,15 +165,16 @@ Public Class ArticulosTests
         Dim Art As String = "A9" & K, Almacen As String = "V" & K
         Assert.Equal("1", Articulo(Art, "", 1D))
         Assert.Equal("1", Servicio.Valor("CreateUpdateAlmacen", "CodigoAlmacen", Almacen, "NombreAlmacen", "Nuevo", "CodSucursal", "S1", "User", "T"))
-        Assert.Equal(1, Tabla("CreateExistenciasAlmacen", "CodigoAlmacen", Almacen, "Usuario", "T").Select("CodArticulo = '" & Art & "'").Length)
+        Assert.Equal("T", Tabla("CreateExistenciasAlmacen", "CodigoAlmacen", Almacen, "Usuario", "T").Select("CodArticulo = '" & Art & "'").Single()("Usuario"))
         Assert.Equal("true", Servicio.Valor("VerificaExistenciaCero", "CodArticulo", Art))
 
         Dim Conteo As New DataSet
         Conteo.Tables.Add().Columns.Add("DocEntry")
         Conteo.Tables(0).Rows.Add("1")
         Conteo.Tables.Add().Columns.AddRange({New DataColumn("itemcode"), New DataColumn("whscode"), New DataColumn("CountQuantity", GetType(Decimal)), New DataColumn("CrtUserId")})
-        Conteo.Tables(1).Rows.Add(Art, Almacen, 7D, "T")
+        Conteo.Tables(1).Rows.Add(Art, Almacen, 7D, "PDA")
         Assert.Equal("0", Servicio.Valor("InsertOrUpdateExistenciasPDA", "Datos", Conteo))
+        Assert.Equal("PDA", Tabla("CreateExistenciasAlmacen", "CodigoAlmacen", Almacen, "Usuario", "T").Select("CodArticulo = '" & Art & "'")(0)("Usuario"))
         Assert.Equal("false", Servicio.Valor("VerificaExistenciaCero", "CodArticulo", Art))
         Assert.Equal(7D, CDec(Tabla("SeleccionarPrecioExistenciaPDA", "Busqueda", Art).Rows(0)("Existencia")))
         Servicio.Valor("DeleteArticulos", "CodArticulo", Art)

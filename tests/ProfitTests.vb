@@ -62,9 +62,13 @@ Public Class ProfitTests
 
         Dim Articulos As DataSet = Servicio.Tablas("ProfitGetArticulosAll2K8Transaccional", "DiasAnteriores", -1)
         Assert.Equal(16D, CDec(Articulos.Tables(0).Select("co_art = 'P7-ART'")(0)("porc_vent")))
+        Servicio.Valor("DeleteGrupoUndMedida", "CodGrpUndMed", "P7-ART")
         Assert.Equal("SUCCESSFULL", Servicio.Valor("ProfitSincronizarArticulos2K8", "Datos", Articulos, "CodigoAlmacen", "P7A", "CodListaPrecio", "01"))
-        Assert.Equal("SUCCESSFULL", Servicio.Valor("ProfitSincronizarUnidadesConsolidado", "Datos", Articulos))
-        Assert.NotEmpty(Servicio.Tablas("GetGrupoUndMedidaMaestroByCodigo", "CodGrpUM", "P7-ART").Tables(1).Select("Id_UndMd = 'P7-ART-CAJ'"))
+        Assert.Equal(12D, CDec(Servicio.Tablas("GetUnidadesMedidaByGrupoUM", "CodGrpUM", "P7-ART").Tables(0).Select("Id_UndMd = 'P7-ART-CAJ'")(0)("FactorUndMd")))
+        For Each Vez As Integer In {1, 2}
+            Assert.Equal("SUCCESSFULL", Servicio.Valor("ProfitSincronizarUnidadesConsolidado", "Datos", Articulos))
+        Next
+        Assert.Single(Servicio.Tablas("GetGrupoUndMedidaMaestroByCodigo", "CodGrpUM", "P7-ART").Tables(1).Select("Id_UndMd = 'P7-ART-CAJ'"))
 
         Ajustes()
         Assert.Equal("SUCCESSFULL", Servicio.Valor("ProfitSincronizarPrecios2K8", "Datos", Servicio.Tablas("ProfitGetPrecios2K8Transaccional", "DiasAnteriores", -1)))

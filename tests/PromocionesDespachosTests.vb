@@ -56,7 +56,13 @@ Public Class PromocionesDespachosTests
     <Fact>
     Public Sub UnaFacturaSeDespachaPorLineaConSerialYSeImprimePorUbicacion()
         Dim Numero As String = "F" & K, Art As String = "E" & K
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateArticulos", "CodArticulo", Art, "NomArticulo", "Despacho", "GrpArticulo", "G" & K, "ListaPrecio", "", "CodBarra", Art,
+            "Existencia", 0D, "Precio", 1D, "Estatus", False, "FechaCreacion", Date.Today, "FechaModificacion", Date.Today, "Usuario", "T", "Exento", False))
         Assert.Equal("SUCCESSFULL", Factura(Numero, Art, "W15"))
+        Dim Vendidas As DataTable = Servicio.Tablas("GetArticulosVendidosCategoria", "FechaInicio", Date.Today, "FechaFinal", Date.Today).Tables(0)
+        Assert.Equal(1D, CDec(Vendidas.Select("CodGrpArt = 'G" & K & "'")(0)("Cantidad")))
+        Dim Igtf = Function(Dia As Date) Servicio.Tablas("GetComparativoIGTF", "NumNota", "", "CodCaja", "", "FechaNota", Dia, "NFactura", Numero, "CodCaja1", "D15", "FechaFactura", Dia).Tables(1).Rows.Count
+        Assert.Equal({1, 0}, {Igtf(Date.Today), Igtf(Date.Today.AddDays(-1))})
         Assert.Equal(1, CInt(Servicio.Tablas("GetByFacturaEntregaEstatus", "NFactura", Numero).Tables(0).Rows(0)("LineasPorDespachar")))
         Assert.Equal("UNSUCCESSFULL", Servicio.Valor("SetByFacturaEntregaSerializado", "NumFactura", Numero, "CodCaja", "D15", "CodApertura", "1"))
         Assert.Equal("SUCCESSFULL", Servicio.Valor("EntregaMercanciaPorLineaSerial", "NumFactura", Numero, "CodCaja", "D15", "CodArticulo", Art, "Almacen", "W15",
@@ -118,8 +124,10 @@ Public Class PromocionesDespachosTests
         Assert.Equal(2, Leido.Tables(1).Rows.Count)
         Assert.Equal("C" & K, Servicio.Tablas("GetComboGrupoReemplazo", "CodCombo", Combo, "CodArticulo", "A" & K, "CodListaArtAlt", "L" & K).Tables(0).Rows(0)("CodArtAlt"))
         Assert.Equal(100000D, CDec(Servicio.Tablas("GetExistenciasSucursales", "CodArticulo", Combo).Tables(0).Rows(0)("Existencia")))
+        Assert.Equal("USD", Servicio.Tablas("GetArticuloSapArticulosCodigo", "Codigo", Combo).Tables(0).Rows(0)("CodMoneda"))
         Assert.Equal("SUCCESSFULL", Servicio.Valor("InsertOrUpdateExistenciaCombo", "CodCombo", Combo, "Cantidad", 7D, "Usuario", "T"))
         Assert.Equal(7D, CDec(Servicio.Tablas("GetExistenciasSucursales", "CodArticulo", Combo).Tables(0).Rows(0)("Existencia")))
+        Assert.Equal("T", Servicio.Tablas("CreateExistenciasAlmacen", "CodigoAlmacen", Bodega, "Usuario", "T").Tables(0).Select("CodArticulo = '" & Combo & "'")(0)("Usuario"))
 
         Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdatePreciosCombo", "TasaUSD", 40D))
         Assert.Equal(100D, CDec(Servicio.Tablas("ConsultarLineaCodigo", "Codigo", Combo).Tables(0).Rows(0)("PrecioComboBolivares")))

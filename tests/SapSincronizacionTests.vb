@@ -51,6 +51,8 @@ Public Class SapSincronizacionTests
         Dim Maestro As DataRow = Servicio.Tablas("GetMaestroArticuloByCodigo", "CodArticulo", Articulo, "CodListaPrecio", "").Tables(0).Rows(0)
         Assert.Equal("Tornillo S5", Maestro("NomArticulo"))
         Assert.Equal("Grupo S5", Maestro("NomGrpArticulo"))
+        Assert.Equal("USD", Maestro("CodMoneda"))
+        Assert.False(CBool(Maestro("PrecioFijo")))
 
         Dim DeSap As DataSet = Servicio.Tablas("GetItemCodeByCodeBar", "BarCode", Barra)
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("SincronizarBarrasSAPB1All", "TipoConexion", "", "UrlERP", "", "Datos", DeSap).Value)
@@ -108,7 +110,7 @@ Public Class SapSincronizacionTests
         Servicio.EnCatalogo("SAP", "INSERT INTO OITM (ItemCode, CreateDate, UpdateDate) VALUES (@p0, @p1, @p1)", Articulo, Date.Today)
         Servicio.EnCatalogo("SAP", "INSERT INTO ITM1 (ItemCode, PriceList, Price) VALUES (@p0, 951, 10), (@p0, 952, 12.5)", Articulo)
         Dim Precios As String = Servicio.Llamar("GetPreciosArticulosSAPB1integrador", "CodArticulo", Articulo, "CodListaPrecio", "951,952").Value
-        Assert.Contains("""951"":10.0,""952"":12.5", Precios)
+        Assert.Contains("""PorcImpueto"":16.000000,""951"":10.000000,""952"":12.500000", Precios)
         Dim Recientes As String = Servicio.Llamar("GetPreciosArticulosSAPAllNew", "CodListaPrecio", "951,952", "IntervaloFecha", -1).Value
         Assert.Contains(Articulo, Recientes)
     End Sub
@@ -122,7 +124,7 @@ Public Class SapSincronizacionTests
         Servicio.EnCatalogo("SAP", "INSERT INTO IGN1 (DocEntry, LineNum, ItemCode, Dscription, Quantity, WhsCode, UomCode, NumPerMsr) VALUES (@p0, 0, @p1, 'Art', 3, 'S5W', 'PZA', 1)", n, Articulo)
         Dim Entrada As String = Servicio.Llamar("GetEntradasPorInventraioIntegrador", "CodAlm", "'S5W'", "DocNum", n).Value
         Assert.Contains("""ItemCode"":""" & Articulo & """", Entrada)
-        Assert.Contains("""InQty"":""3"",", Entrada)
+        Assert.Contains("""InQty"":""3,000000000000"",", Entrada)
         Assert.Contains("""ItmsGrpNam"":""Grupo S5""", Entrada)
     End Sub
 

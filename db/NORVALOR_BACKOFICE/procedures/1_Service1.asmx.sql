@@ -133,6 +133,13 @@ WHERE h.Fecha >= @FechaDesde AND h.Fecha < DATEADD(day, 1, @FechaHasta)
 ORDER BY h.NDocumento, l.NroLinea
 GO
 CREATE PROCEDURE sp_NORVALOR_APERTURACAJA_SelectAllListadoTodas @FechaInicio DATETIME, @FechaFin DATETIME, @Moneda NVARCHAR(50) = NULL AS
-SELECT * FROM NORVALOR_APERTURACAJA WHERE FechaApertura >= @FechaInicio AND FechaApertura < DATEADD(day, 1, @FechaFin)
-ORDER BY CodCaja, FechaApertura
+SELECT c.NroCierre, c.CodCaja, c.CodApertura, a.FechaApertura, c.FechaCierre, c.NcorteZ, c.CodVendedorPOS,
+    CASE WHEN @Moneda = 'USD' THEN ISNULL(c.dolares, 0) + ISNULL(c.transferenciaUSD, 0) + ISNULL(c.tarjetaUSD, 0)
+        WHEN @Moneda = 'EUR' THEN ISNULL(c.euros, 0) + ISNULL(c.transferenciaEuros, 0) + ISNULL(c.tarjetaEuros, 0)
+        WHEN @Moneda = 'COP' THEN ISNULL(c.Pesos, 0) + ISNULL(c.transferenciaPesos, 0) + ISNULL(c.tarjetaPesos, 0)
+        ELSE ISNULL(c.Total, 0) END AS Total,
+    c.Egresos, c.Sobrante
+FROM NORVALOR_CIERRE c LEFT JOIN NORVALOR_APERTURACAJA a ON a.CodApertura = c.CodApertura
+WHERE c.FechaCierre >= @FechaInicio AND c.FechaCierre < DATEADD(day, 1, @FechaFin)
+ORDER BY c.CodCaja, c.FechaCierre, c.NroCierre
 GO

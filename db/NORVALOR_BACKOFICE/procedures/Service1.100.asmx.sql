@@ -17,7 +17,7 @@ SELECT * FROM NORVALOR_VALESHDR
 WHERE ISNULL(Cerrado, 0) = 0 AND NroVale IN (SELECT NroVale FROM NORVALOR_VALES_FACTURAS) ORDER BY NroVale
 GO
 CREATE PROCEDURE NORVALOR_ARTICULO_SERVICIO_Vale_Facturas_SelectAll AS
-SELECT CodArticulo, NomArticulo FROM NORVALOR_ARTICULO ORDER BY CodArticulo
+SELECT CodArticulo, NomArticulo FROM NORVALOR_SAP_ARTICULO ORDER BY CodArticulo
 GO
 CREATE PROCEDURE NORVALOR_INSERTAR_VALES_FACTURAS @NroVale NVARCHAR(250), @CodTransaccion INT, @NroLinea INT, @Fecha DATE, @CodProveedor NVARCHAR(250), @Proveedor NVARCHAR(250), @NroFactura NVARCHAR(250), @FechaFactura DATE, @Monto DECIMAL(18,4), @CodCtaSAP NVARCHAR(250), @EnviadoASAP BIT, @TasaUSD DECIMAL(18,4), @TasaEUR DECIMAL(18,4), @MontoUsd DECIMAL(18,4), @Estatus BIT, @CodArticulo NVARCHAR(250), @NomArticulo NVARCHAR(250), @Cantidad DECIMAL(18,4), @PrecioUnitario DECIMAL(18,4), @Iva DECIMAL(18,4), @TotalLinea DECIMAL(18,4), @Registrado BIT AS
 INSERT INTO NORVALOR_VALES_FACTURAS (NroVale, CodTransaccion, NroLinea, Fecha, CodProveedor, Proveedor, NroFactura, FechaFactura, Monto, CodCtaSAP, EnviadoASAP, TasaUSD, TasaEUR, MontoUsd, Estatus, CodArticulo, NomArticulo, Cantidad, PrecioUnitario, Iva, TotalLinea, Registrado)

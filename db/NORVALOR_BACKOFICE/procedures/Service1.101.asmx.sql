@@ -58,7 +58,7 @@ UNION ALL
 SELECT CodCombo, NombreCombo, 'COMBO' FROM NORVALOR_COMBOHDR WHERE ISNULL(Inactivo, 0) = 0
 GO
 CREATE PROCEDURE NORVALOR_ARTICULO_SelectAllBusquedaArticulo @Cadena NVARCHAR(250), @Cadena1 NVARCHAR(250), @Cadena2 NVARCHAR(250), @Cadena3 NVARCHAR(250) AS
-SELECT * FROM NORVALOR_ARTICULO
+SELECT * FROM NORVALOR_SAP_ARTICULO
 WHERE NomArticulo LIKE '%' + @Cadena + '%' AND NomArticulo LIKE '%' + @Cadena1 + '%'
 AND NomArticulo LIKE '%' + @Cadena2 + '%' AND NomArticulo LIKE '%' + @Cadena3 + '%'
 ORDER BY CodArticulo

@@ -47,7 +47,7 @@ CREATE PROCEDURE NORVALOR_POS_InsertOrUpdateArticulosCOMBO @CodArticulo NVARCHAR
 UPDATE NORVALOR_SAP_ARTICULO SET NomArticulo = @NomArticulo, GrpArticulo = @GrpArticulo, ListaPrecio = @ListaPrecio,
     CodBarra = @CodBarra, CodigoAlmacenDefault = @CodigoAlmacenDefault, Exento = @Exento, Impuesto = @Impuesto,
     Estatus = @Estatus, UMVenta = @UMVenta, FactorUM = @FactorUM, Precio = @Precio, PrecioUsd = @PrecioUsd,
-    FechaModificacion = @FechaModificacion, Usuario = @Usuario, ArtVent = @ArtVent, Bloqueado = @Bloqueado
+    FechaModificacion = @FechaModificacion, Usuario = @Usuario, ArtVent = @ArtVent, Bloqueado = @Bloqueado, CodMoneda = @CodMoneda
 WHERE CodArticulo = @CodArticulo;
 INSERT INTO NORVALOR_SAP_ARTICULO (CodArticulo, NomArticulo, GrpArticulo, ListaPrecio, CodBarra, CodigoAlmacenDefault,
     Existencia, Estatus, Impuesto, Exento, UMVenta, FactorUM, Pesable, TIPO_DIST, CANTVENT_AUT, Precio, PrecioUsd,
@@ -55,22 +55,22 @@ INSERT INTO NORVALOR_SAP_ARTICULO (CodArticulo, NomArticulo, GrpArticulo, ListaP
     ArtCompra, Bloqueado, Cod_Categoria, Cod_Clase, Categoria, Tipo, Composicion, FormGeom, Textura, DescAdicional, Color,
     Medida, UndMedida, CBM, IdSubgrupo, Departamento, Marca, Perecedero, Lote, FechaExpiracion, CostoUSD, CostoBs,
     AlicuotaTransporte, AlicuotaImpuesto, AlicuotaOtros, CostoUnitarioTotalBs, CostoUnitarioTotalOM, IDGrpUndMedida,
-    UMCompra, FactorUMCompra)
+    UMCompra, FactorUMCompra, CodMoneda)
 SELECT @CodArticulo, @NomArticulo, @GrpArticulo, @ListaPrecio, @CodBarra, @CodigoAlmacenDefault,
     @Existencia, @Estatus, @Impuesto, @Exento, @UMVenta, @FactorUM, @Pesable, @TIPO_DIST, @CANTVENT_AUT, @Precio, @PrecioUsd,
     @FechaCreacion, @FechaModificacion, @Usuario, @Disponible, @Serial, @HasIMEI, @NomGrpArticulo, @PorcDescAuto, @ArtInv, @ArtVent,
     @ArtCompra, @Bloqueado, @Cod_Categoria, @Cod_Clase, @Categoria, @Tipo, @Composicion, @FormGeom, @Textura, @DescAdicional, @Color,
     @Medida, @UndMedida, @CBM, @IdSubgrupo, @Departamento, @Marca, @Perecedero, @Lote, @FechaExpiracion, @CostoUSD, @CostoBs,
     @AlicuotaTransporte, @AlicuotaImpuesto, @AlicuotaOtros, @CostoUnitarioTotalBs, @CostoUnitarioTotalOM, @IDGrpUndMedida,
-    @UMCompra, @FactorUMCompra
+    @UMCompra, @FactorUMCompra, @CodMoneda
 WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_SAP_ARTICULO WHERE CodArticulo = @CodArticulo)
 GO
 CREATE PROCEDURE NORVALOR_POS_UpdateArticulo_ExistenciaCOMBO @CodArticulo NVARCHAR(50), @CodigoAlmacen NVARCHAR(50),
     @Existencia DECIMAL(18,4), @FechaCreacion DATETIME, @FechaModificacion DATETIME, @Usuario NVARCHAR(50), @PorExistencia BIT AS
-UPDATE NORVALOR_EXISTENCIA SET Existencia = @Existencia, FechaModificacion = @FechaModificacion
+UPDATE NORVALOR_EXISTENCIA SET Existencia = @Existencia, FechaModificacion = @FechaModificacion, Usuario = @Usuario
 WHERE CodArticulo = @CodArticulo AND CodigoAlmacen = @CodigoAlmacen;
-INSERT INTO NORVALOR_EXISTENCIA (CodArticulo, CodigoAlmacen, Existencia, FechaCreacion, FechaModificacion)
-SELECT @CodArticulo, @CodigoAlmacen, @Existencia, @FechaCreacion, @FechaModificacion
+INSERT INTO NORVALOR_EXISTENCIA (CodArticulo, CodigoAlmacen, Existencia, FechaCreacion, FechaModificacion, Usuario)
+SELECT @CodArticulo, @CodigoAlmacen, @Existencia, @FechaCreacion, @FechaModificacion, @Usuario
 WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_EXISTENCIA WHERE CodArticulo = @CodArticulo AND CodigoAlmacen = @CodigoAlmacen)
 GO
 CREATE PROCEDURE sp_NORVALOR_COMBO_SELECT_ALL @Codigo NVARCHAR(50) AS

@@ -1,9 +1,9 @@
 CREATE PROCEDURE NORVALOR_SAP_EXISTENCIA_InsertOrUpdateExistenciaCombo @CodCombo NVARCHAR(50), @Cantidad DECIMAL(18,4),
     @Usuario NVARCHAR(50), @FechaModificacion DATETIME AS
-UPDATE NORVALOR_EXISTENCIA SET Existencia = @Cantidad, FechaModificacion = @FechaModificacion
+UPDATE NORVALOR_EXISTENCIA SET Existencia = @Cantidad, FechaModificacion = @FechaModificacion, Usuario = @Usuario
 WHERE CodArticulo = @CodCombo;
-INSERT INTO NORVALOR_EXISTENCIA (CodArticulo, CodigoAlmacen, Existencia, FechaCreacion, FechaModificacion)
-SELECT @CodCombo, CodigoAlmacenDefault, @Cantidad, @FechaModificacion, @FechaModificacion FROM NORVALOR_SAP_ARTICULO
+INSERT INTO NORVALOR_EXISTENCIA (CodArticulo, CodigoAlmacen, Existencia, FechaCreacion, FechaModificacion, Usuario)
+SELECT @CodCombo, CodigoAlmacenDefault, @Cantidad, @FechaModificacion, @FechaModificacion, @Usuario FROM NORVALOR_SAP_ARTICULO
 WHERE CodArticulo = @CodCombo AND NOT EXISTS (SELECT 1 FROM NORVALOR_EXISTENCIA WHERE CodArticulo = @CodCombo)
 GO
 CREATE PROCEDURE NORVALOR_ARTICULOALT_SelectAllCombo AS

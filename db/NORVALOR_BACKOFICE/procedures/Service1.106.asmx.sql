@@ -22,10 +22,10 @@ SELECT ISNULL(NomGrpArticulo, '') AS NomGrpArticulo, GrpArticulo FROM NORVALOR_S
 GO
 CREATE PROCEDURE NORVALOR_POS_InsertOrUpdateExistenciaPDA @CodArticulo NVARCHAR(50), @CodigoAlmacen NVARCHAR(50), @Existencia DECIMAL(18,4),
     @FechaCreacion DATE, @FechaModificacion DATE, @Usuario NVARCHAR(50) AS
-UPDATE NORVALOR_EXISTENCIA SET Existencia = @Existencia, FechaModificacion = @FechaModificacion
+UPDATE NORVALOR_EXISTENCIA SET Existencia = @Existencia, FechaModificacion = @FechaModificacion, Usuario = @Usuario
 WHERE CodArticulo = @CodArticulo AND CodigoAlmacen = @CodigoAlmacen;
-INSERT INTO NORVALOR_EXISTENCIA (CodArticulo, CodigoAlmacen, Existencia, FechaCreacion, FechaModificacion)
-SELECT @CodArticulo, @CodigoAlmacen, @Existencia, @FechaCreacion, @FechaModificacion
+INSERT INTO NORVALOR_EXISTENCIA (CodArticulo, CodigoAlmacen, Existencia, FechaCreacion, FechaModificacion, Usuario)
+SELECT @CodArticulo, @CodigoAlmacen, @Existencia, @FechaCreacion, @FechaModificacion, @Usuario
 WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_EXISTENCIA WHERE CodArticulo = @CodArticulo AND CodigoAlmacen = @CodigoAlmacen)
 GO
 CREATE PROCEDURE NORVALOR_AUDITORIA_PDA_Insert @DocEntry NVARCHAR(50), @ItemCode NVARCHAR(50), @OpenQty DECIMAL(18,4), @LeftOverQty DECIMAL(18,4),

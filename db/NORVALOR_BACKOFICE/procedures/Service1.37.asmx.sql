@@ -46,5 +46,41 @@ SELECT @CodArticulo, @NomArticulo, @GrpArticulo, @CodBarra, @CodigoAlmacenDefaul
     @Departamento, @Marca, @NomMarca, @Perecedero, @Lote, @FechaExpiracion, @CostoUSD, @CostoBs, @AlicuotaTransporte,
     @AlicuotaImpuesto, @AlicuotaOtros, @CostoUnitarioTotalBs, @CostoUnitarioTotalOM, @IDGrpUndMedida, @UMCompra,
     @FactorUMCompra, @CodMoneda, @Precio, @PrecioUsd
-WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_SAP_ARTICULO WHERE CodArticulo = @CodArticulo)
+WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_SAP_ARTICULO WHERE CodArticulo = @CodArticulo);
+UPDATE NORVALOR_GRUPO_UNIDADMEDIDAHDR SET NombreGrpUndMedida = @NombreGrpUndMedida, FechaModificacion = @FechaModificacion,
+    Usuario = @Usuario
+WHERE Id_GrpUndMd = @Id_GrpUndMd;
+INSERT INTO NORVALOR_GRUPO_UNIDADMEDIDAHDR (Id_GrpUndMd, NombreGrpUndMedida, FechaCreacion, FechaModificacion, Usuario)
+SELECT @Id_GrpUndMd, @NombreGrpUndMedida, @FechaCreacion, @FechaModificacion, @Usuario
+WHERE @Id_GrpUndMd <> '' AND NOT EXISTS (SELECT 1 FROM NORVALOR_GRUPO_UNIDADMEDIDAHDR WHERE Id_GrpUndMd = @Id_GrpUndMd);
+UPDATE NORVALOR_UNIDADMEDIDA SET NombreUndMedida = @NombreUndMedida1, FactorUndMd = @FactorUndMd1,
+    FechaModificacion = @FechaModificacion, Usuario = @Usuario
+WHERE Id_UndMd = @Id_UndMd1;
+INSERT INTO NORVALOR_UNIDADMEDIDA (Id_UndMd, NombreUndMedida, FactorUndMd, FechaCreacion, FechaModificacion, Usuario)
+SELECT @Id_UndMd1, @NombreUndMedida1, @FactorUndMd1, @FechaCreacion, @FechaModificacion, @Usuario
+WHERE @Id_UndMd1 <> '' AND NOT EXISTS (SELECT 1 FROM NORVALOR_UNIDADMEDIDA WHERE Id_UndMd = @Id_UndMd1);
+INSERT INTO NORVALOR_GRUPO_UNIDADMEDIDALINE (Id_GrpUndMd, Id_UndMd, NombreUndMedida)
+SELECT @Id_GrpUndMd, @Id_UndMd1, @NombreUndMedida1
+WHERE @Id_GrpUndMd <> '' AND @Id_UndMd1 <> '' AND NOT EXISTS (SELECT 1 FROM NORVALOR_GRUPO_UNIDADMEDIDALINE
+    WHERE Id_GrpUndMd = @Id_GrpUndMd AND Id_UndMd = @Id_UndMd1);
+UPDATE NORVALOR_UNIDADMEDIDA SET NombreUndMedida = @NombreUndMedida2, FactorUndMd = @FactorUndMd2,
+    FechaModificacion = @FechaModificacion, Usuario = @Usuario
+WHERE Id_UndMd = @Id_UndMd2;
+INSERT INTO NORVALOR_UNIDADMEDIDA (Id_UndMd, NombreUndMedida, FactorUndMd, FechaCreacion, FechaModificacion, Usuario)
+SELECT @Id_UndMd2, @NombreUndMedida2, @FactorUndMd2, @FechaCreacion, @FechaModificacion, @Usuario
+WHERE @Id_UndMd2 <> '' AND NOT EXISTS (SELECT 1 FROM NORVALOR_UNIDADMEDIDA WHERE Id_UndMd = @Id_UndMd2);
+INSERT INTO NORVALOR_GRUPO_UNIDADMEDIDALINE (Id_GrpUndMd, Id_UndMd, NombreUndMedida)
+SELECT @Id_GrpUndMd, @Id_UndMd2, @NombreUndMedida2
+WHERE @Id_GrpUndMd <> '' AND @Id_UndMd2 <> '' AND NOT EXISTS (SELECT 1 FROM NORVALOR_GRUPO_UNIDADMEDIDALINE
+    WHERE Id_GrpUndMd = @Id_GrpUndMd AND Id_UndMd = @Id_UndMd2);
+UPDATE NORVALOR_UNIDADMEDIDA SET NombreUndMedida = @NombreUndMedida3, FactorUndMd = @FactorUndMd3,
+    FechaModificacion = @FechaModificacion, Usuario = @Usuario
+WHERE Id_UndMd = @Id_UndMd3;
+INSERT INTO NORVALOR_UNIDADMEDIDA (Id_UndMd, NombreUndMedida, FactorUndMd, FechaCreacion, FechaModificacion, Usuario)
+SELECT @Id_UndMd3, @NombreUndMedida3, @FactorUndMd3, @FechaCreacion, @FechaModificacion, @Usuario
+WHERE @Id_UndMd3 <> '' AND NOT EXISTS (SELECT 1 FROM NORVALOR_UNIDADMEDIDA WHERE Id_UndMd = @Id_UndMd3);
+INSERT INTO NORVALOR_GRUPO_UNIDADMEDIDALINE (Id_GrpUndMd, Id_UndMd, NombreUndMedida)
+SELECT @Id_GrpUndMd, @Id_UndMd3, @NombreUndMedida3
+WHERE @Id_GrpUndMd <> '' AND @Id_UndMd3 <> '' AND NOT EXISTS (SELECT 1 FROM NORVALOR_GRUPO_UNIDADMEDIDALINE
+    WHERE Id_GrpUndMd = @Id_GrpUndMd AND Id_UndMd = @Id_UndMd3)
 GO

@@ -112,9 +112,9 @@ WHERE CAST(FechaFactura AS DATE) BETWEEN @FechaInicio AND @FechaFinal
 GROUP BY CodArticulo, Descripcion ORDER BY CodArticulo
 GO
 CREATE PROCEDURE UNIDADES_VENDIDAS_POR_GRUPO @FechaInicio DATE, @FechaFinal DATE AS
-SELECT a.CodGrpArt, g.Descripcion, SUM(l.Cantidad) AS Cantidad FROM NORVALOR_FACTURALINE l
-INNER JOIN NORVALOR_ARTICULO a ON a.CodArticulo = l.CodArticulo
-LEFT JOIN NORVALOR_GRUPOARTICULO g ON g.CodGrpArt = a.CodGrpArt
+SELECT a.GrpArticulo AS CodGrpArt, g.Descripcion, SUM(l.Cantidad) AS Cantidad FROM NORVALOR_FACTURALINE l
+INNER JOIN NORVALOR_SAP_ARTICULO a ON a.CodArticulo = l.CodArticulo
+LEFT JOIN NORVALOR_GRUPOARTICULO g ON g.CodGrpArt = a.GrpArticulo
 WHERE CAST(l.FechaFactura AS DATE) BETWEEN @FechaInicio AND @FechaFinal
-GROUP BY a.CodGrpArt, g.Descripcion ORDER BY a.CodGrpArt
+GROUP BY a.GrpArticulo, g.Descripcion ORDER BY a.GrpArticulo
 GO

@@ -59,7 +59,15 @@ CREATE PROCEDURE NORVALOR_TIPOARTICULO_DeleteRow @Codigo NVARCHAR(50) AS
 DELETE FROM NORVALOR_TIPOARTICULO WHERE Codigo = @Codigo
 GO
 CREATE PROCEDURE NORVALOR_SAP_ARTICULO_Select_MaestroArticuloByCodigo @CodArticulo NVARCHAR(50), @CodListaPrecio NVARCHAR(50) AS
-SELECT a.*, p.CodigoListaPrecio, p.PrecioBs, p.PrecioUSD
+SELECT a.CodArticulo, a.NomArticulo, a.GrpArticulo, a.ListaPrecio, a.CodBarra, a.CodigoAlmacenDefault, a.Existencia,
+    a.Estatus, a.Impuesto, a.Exento, a.UMVenta, a.FactorUM, a.Pesable, a.TIPO_DIST, a.CANTVENT_AUT, a.Precio,
+    a.FechaCreacion, a.FechaModificacion, a.Usuario, a.Disponible, a.Serial, a.HasIMEI, a.NomGrpArticulo,
+    a.PorcDescAuto, a.ArtInv, a.ArtVent, a.ArtCompra, a.Bloqueado, a.Cod_Categoria, a.Cod_Clase, a.Categoria, a.Tipo,
+    a.Composicion, a.FormGeom, a.Textura, a.DescAdicional, a.Color, a.Medida, a.UndMedida, a.CBM, a.IdSubgrupo,
+    a.Subgrupo, a.Departamento, a.Marca, a.Perecedero, a.Lote, a.FechaExpiracion, a.CostoUSD, a.CostoBs,
+    a.AlicuotaTransporte, a.AlicuotaImpuesto, a.AlicuotaOtros, a.CostoUnitarioTotalBs, a.CostoUnitarioTotalOM,
+    a.IDGrpUndMedida, a.UMCompra, a.FactorUMCompra, a.NomCategoria, a.NomTipo, a.NomComposicion, a.NomFormGeom,
+    a.NomTextura, a.NomColor, a.NomMarca, a.CodMoneda, a.PrecioFijo, p.CodigoListaPrecio, p.PrecioBs, p.PrecioUSD
 FROM NORVALOR_SAP_ARTICULO a
 LEFT JOIN NORVALOR_SAP_PRECIOS p ON p.CodArticulo = a.CodArticulo AND p.CodigoListaPrecio = @CodListaPrecio
 WHERE a.CodArticulo = @CodArticulo

@@ -4,9 +4,10 @@ WHERE NroCobro = @NroCobro AND CodApertura = @CodApertura AND CodCaja = @CodCaja
 GO
 CREATE PROCEDURE sp_NORVALOR_ComparativoIGTF @NumNota NVARCHAR(50), @CodCaja NVARCHAR(50), @FechaNota DATE, @NFactura NVARCHAR(50),
     @CodCaja1 NVARCHAR(50), @FechaFactura DATE AS
-SELECT NumNota, CodCaja, ISNULL(MontoIGTF, 0) AS MontoIGTF FROM NORVALOR_NCREDITOHDR WHERE NumNota = @NumNota AND CodCaja = @CodCaja;
+SELECT NumNota, CodCaja, ISNULL(MontoIGTF, 0) AS MontoIGTF FROM NORVALOR_NCREDITOHDR
+WHERE NumNota = @NumNota AND CodCaja = @CodCaja AND CAST(FechaNota AS DATE) = @FechaNota;
 SELECT NumFactura, CodCaja, ISNULL(MontoIGTF, 0) AS MontoIGTF, ISNULL(BaseIGTF, 0) AS BaseIGTF FROM NORVALOR_FACTURAHDR
-WHERE NumFactura = @NFactura AND CodCaja = @CodCaja1
+WHERE NumFactura = @NFactura AND CodCaja = @CodCaja1 AND CAST(FechaFactura AS DATE) = @FechaFactura
 GO
 CREATE PROCEDURE NORVALOR_UpdateCierreEnviadoConsolidado @Cierre NVARCHAR(50), @CodCaja NVARCHAR(50), @CodApertura NVARCHAR(50) AS
 UPDATE NORVALOR_CIERRE SET EnviadoConsolidado = 1 WHERE NroCierre = @Cierre AND CodCaja = @CodCaja AND CodApertura = @CodApertura

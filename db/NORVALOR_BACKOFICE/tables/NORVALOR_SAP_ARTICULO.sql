@@ -64,5 +64,6 @@ CREATE TABLE NORVALOR_SAP_ARTICULO (
     NomTextura NVARCHAR(100),
     NomColor NVARCHAR(100),
     NomMarca NVARCHAR(100),
-    CodMoneda NVARCHAR(50)
+    CodMoneda NVARCHAR(50),
+    PrecioFijo BIT
 )

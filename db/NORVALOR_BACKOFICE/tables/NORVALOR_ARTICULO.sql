@@ -1,5 +1,0 @@
-CREATE TABLE NORVALOR_ARTICULO (
-    CodArticulo NVARCHAR(50),
-    NomArticulo NVARCHAR(100),
-    CodGrpArt NVARCHAR(50)
-)
