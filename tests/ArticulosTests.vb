@@ -139,6 +139,8 @@ Public Class ArticulosTests
             Assert.Equal("true", Servicio.Valor("Get" & Maestro & "Asignado", "Codigo", Codigo))
         Next
         Assert.Equal("true", Servicio.Valor("GetUndMedGrpUMAsignadaArticulo", "CodGrpUndMed", Codigo, "CodUndMed", Codigo))
+        Assert.Equal("1", Servicio.Valor("CreateUpdateCategoria", "Codigo", Codigo, "Descripcion", "Categoria " & Codigo, "IDUsuario", "T"))
+        Assert.Equal("Categoria " & Codigo, Tabla("GetCategoriaArticuloByCodigo", "Codigo", Codigo).Rows(0)("Descripcion"))
 
         Assert.Equal("1", Servicio.Valor("UpdateDepartamentoEnNORVALOR_SAP_ARTICULO", "Departamento", Codigo, "DepartamentoNew", "N" & Codigo))
         Assert.Equal(0, Tabla("GetListaArticuloByDepartamento", "Departamento", Codigo).Rows.Count)

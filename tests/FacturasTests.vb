@@ -68,6 +68,7 @@ Public Class FacturasTests
         Dim Leida As DataSet = Servicio.Tablas("GetTablasFacturasByCodigo", "NDocumento", Numero, "CodCaja", "F1")
         Assert.Equal(2, Leida.Tables("LINE").Rows.Count)
         Assert.Equal(4.8D, CDec(Leida.Tables("IMPUESTO").Rows(0)("MontoImpuesto")))
+        Assert.Equal({1, 0}, {Date.Today, Date.Today.AddDays(1)}.Select(Function(d) Servicio.Tablas("GetDatosFacturaIGTF", "CodCliente", "J-F1", "NumFactura", Numero, "FechaFactura", d).Tables(0).Rows.Count).ToArray())
         Dim Copia As DataSet = Servicio.Tablas("GetTablasFacturasByCodigoReimprimir", "NDocumento", Numero, "CodCaja", "F1", "CodApertura", "APF1")
         Assert.Equal(34.8D, CDec(Copia.Tables("HDR").Rows(0)("Total")))
         Assert.Equal({False, True}, Copia.Tables("LINE").Rows.Cast(Of DataRow).Select(Function(r) CBool(r("AplicoDescuentoEspecial"))).ToArray())
@@ -133,10 +134,11 @@ Public Class FacturasTests
         Vacio.Tables.Add("T").Columns.Add("CodFPago")
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateCaja", "CodCaja", "F6", "NomCaja", "Caja F6", "FechaCreacion", Date.Today, "FechaModificacion", Date.Today,
             "IGTF", False, "Merchant", False, "BalanzaConectada", False, "RFID", False, "DatosAlmacenes", Vacio, "DatosFormaPago", Vacio, "DatosFormaReintegro", Vacio).Value)
-        Assert.Equal("SUCCESSFULL", Servicio.Llamar("UpdateCorrelativoCajaFacturaNew", "CodCaja", "F6", "NumActualFactPOS", "F6-0001-99999999", "NumActualFactFiscal", "00000009", "Manual", False).Value)
+        Assert.Equal("SUCCESSFULL", Servicio.Llamar("UpdateCorrelativoCajaFacturaNew", "CodCaja", "F6", "NumActualFactPOS", "F6-0001-99999999", "NumActualFactFiscal", "00000009", "Manual", True).Value)
         Dim Caja As DataRow = Servicio.Tablas("GetCajaSelectCorrelativos", "CodCaja", "F6").Tables(0).Rows(0)
         Assert.Equal("F6-0002-00000001", Caja("NumActualFactPOS"))
         Assert.Equal("00000010", Caja("NumActualFact"))
+        Assert.True(CBool(Caja("FactManual")))
     End Sub
 
     <Fact>

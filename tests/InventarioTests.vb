@@ -82,6 +82,18 @@ Public Class InventarioTests
     End Sub
 
     <Fact>
+    Public Sub UnTrasladoLocalGuardaDestinoSucursalesYLineasNumeradas()
+        Dim Numero As String = Nuevo()
+        Dim Datos As DataSet = Lineas("CodArticulo NomArticulo Cantidad Precio Disponible Serializado Imei Serial", New Object() {"A1", "Art", 1, 2D, True, True, "IM1", "S1"}, New Object() {"A2", "Art", 2, 2D, True, False, "", "S2"})
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateTrasladoHdrLineLocal", "NDocumento", Numero, "CodAlmOrigen", "O", "NbmAlmOrigen", "O", "CodAlDestino", "D", "NbmAlDestino", "Destino",
+            "Fecha", Date.Today.ToString("yyyy-MM-dd"), "CodSucOrigen", "S1", "CodSucDestino", "S2", "Datos", Datos))
+        Dim Traslado As DataSet = Servicio.Tablas("GetTablasTrasladoBySucursal", "NDocumento", Numero)
+        Dim Hdr As DataRow = Traslado.Tables("HDR").Rows(0)
+        Assert.Equal({"Destino", "S1", "S2", "True"}, {CStr(Hdr("NomAlmDestino")), CStr(Hdr("CodSucursalOrigen")), CStr(Hdr("CodSucursalDestino")), CStr(Hdr("Recibido"))})
+        Assert.Equal({"1 S1", "2 S2"}, Traslado.Tables("LINE").Rows.Cast(Of DataRow).Select(Function(r) r("NroLinea") & " " & r("Serial")).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub LaAuditoriaDeStockLlevaElSaldoYElListadoLaExistencia()
         Dim Articulo As String = Nuevo(), Almacen As String = Nuevo()
         For Each Movimiento As Decimal() In {New Decimal() {5D, 0D}, New Decimal() {0D, 2D}}

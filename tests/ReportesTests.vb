@@ -13,15 +13,20 @@ Public Class ReportesTests
 
     ''' <summary>
     ''' Saves a paid invoice of the register as the till does (tables taken from the service's own read
-    ''' methods): 2 units of A-REP at 100 plus 16 % tax, rate 40 Bs/USD, paid in cash dollars unless on credit.
+    ''' methods): 2 units of A-REP at 100 plus 16 % tax, rate 40 Bs/USD, paid in cash dollars unless on credit or on hold.
     ''' </summary>
-    Private Shared Sub Vender(Numero As String, Caja As String, Rif As String, Optional Credito As Boolean = False)
+    Private Shared Sub Vender(Numero As String, Caja As String, Rif As String, Optional Credito As Boolean = False, Optional EnEspera As Boolean = False)
         Dim Factura As DataSet = Servicio.Tablas("GetTablasFacturasByCodigo", "NDocumento", "-", "CodCaja", "-")
         Servicio.Fila(Factura.Tables(0), "NumFactura", Numero, "CodCaja", Caja, "CodApertura", "AP" & Caja, "CodCliente", Rif, "Rif", Rif, "CodigoVendedorPOS", "V" & Caja,
              "SubTotal", 200D, "MontoImpuesto", 32D, "Total", 232D, "TasaUSD", 40D, "FacturaACredito", Credito, "MontoSinAplicar", If(Credito, 232D, 0D))
         Servicio.Fila(Factura.Tables(1), "NumFactura", Numero, "CodCaja", Caja, "CodApertura", "AP" & Caja, "NumLineas", 1, "CodArticulo", "A-REP", "Cantidad", 2D,
              "Precio", 100D, "TotalLinea", 200D, "MontoImpuesto", 32D, "CostoBs", 60D, "TasaUSD", 40D, "AplicoDescuentoEspecial", False)
         Servicio.Fila(Factura.Tables(2), "NumFactura", Numero, "CodCaja", Caja, "CodImpuesto", "IVA", "PorcImpuesto", 16D, "MontoImpuesto", 32D)
+        If EnEspera Then
+            Factura.Tables(0).Rows(0)("EnEspera") = True
+            Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateFacturaenEsperaTrans", "Factura", Factura))
+            Return
+        End If
         Dim Enlace As New DataSet
         Enlace.Tables.Add("T0").Columns.AddRange({New DataColumn("NumFactura"), New DataColumn("CodCaja"), New DataColumn("CodCliente"), New DataColumn("Orden", GetType(Integer)), New DataColumn("NCobro"), New DataColumn("DocEntry", GetType(Integer)), New DataColumn("Total", GetType(Decimal))})
         Servicio.Fila(Enlace.Tables(0), "NumFactura", Numero, "CodCaja", Caja, "CodCliente", Rif, "NCobro", "C" & Numero, "Total", 232D)
@@ -32,16 +37,6 @@ Public Class ReportesTests
         End If
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateFacturaTrans", "Factura", Factura, "Cobro", Cobro, "Facturacobro", Enlace,
                                                     "TipoFactura", If(Credito, "CREDITO", "CONTADO"), "Efectivo2", New DataSet, "EfectivoVueltosOM", New DataSet).Value)
-    End Sub
-
-    ''' <summary>
-    ''' A sale in the branch catalog that the portal reads: the branch's own till fills it, no method of this
-    ''' service does, so the test plays that till.
-    ''' </summary>
-    Private Shared Sub VentaSucursal(Caja As String, Numero As String, Articulo As String, Cantidad As Decimal, Total As Decimal, EnEspera As Boolean)
-        Servicio.EnCatalogo("NORVALOR_SUCURSAL", "INSERT INTO NORVALOR_FACTURAHDR (NumFactura, CodCaja, FechaFactura, Total, TasaUSD, EnEspera, Anulado) VALUES (@p0, @p1, @p2, @p3, 40, @p4, 0);" &
-                   "INSERT INTO NORVALOR_FACTURALINE (NumFactura, CodCaja, NumLineas, CodArticulo, Cantidad, TotalLinea) VALUES (@p0, @p1, 1, @p5, @p6, @p3)",
-                   Numero, Caja, Hoy, Total, EnEspera, Articulo, Cantidad)
     End Sub
 
     <Fact>
@@ -64,19 +59,35 @@ Public Class ReportesTests
     End Sub
 
     <Fact>
-    Public Sub ElPortalSumaLasVentasDeLaSucursalPorCajaSinLasEnEspera()
-        Dim Sucursal As String = Nuevo("S"), Caja As String = Sucursal & "C"
-        Servicio.EnCatalogo("NORVALOR_SUCURSAL", "INSERT INTO NORVALOR_CAJA_CONSOLIDADO (CodCaja, NomCaja, IDSucursal, Sucursal) VALUES (@p0, 'Caja', @p1, 'Sucursal')", Caja, Sucursal)
-        VentaSucursal(Caja, "1", "A-P1", 1D, 116D, False)
-        VentaSucursal(Caja, "2", "A-P2", 3D, 232D, False)
-        VentaSucursal(Caja, "3", "A-P1", 9D, 500D, True)
+    Public Sub ElPortalYLosInformesDeLaSucursalSoloLlevanLasCajasDeLaSucursal()
+        Dim Sucursal As String = Nuevo("S"), Caja As String = Sucursal & "C", Otra As String = Sucursal & "X"
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateCajaConsolidado", "CodCaja", Caja, "NomCaja", "Caja", "IDScursal", Sucursal, "Sucursal", "Sucursal"))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateCajaConsolidado", "CodCaja", Otra, "NomCaja", "Otra", "IDScursal", Otra, "Sucursal", "Otra"))
+        Vender(Caja & "-1", Caja, "J-" & Caja)
+        Vender(Caja & "-2", Caja, "J-" & Caja)
+        Vender(Otra & "-1", Otra, "J-" & Otra)
+        Vender(Otra & "-2", Otra, "J-" & Otra, EnEspera:=True)
+        Servicio.Ajustes()
+        Dim Articulo As DataSet = Servicio.Tablas("GetArticulosSapSelectAll").Clone()
+        Servicio.Fila(Articulo.Tables(0), "CodArticulo", "A-REP", "NomArticulo", "Articulo REP", "GrpArticulo", "G-REP")
+        Assert.Equal("1", Servicio.Valor("CreateUpdateArticulosKLKPOS", "DatosArticulo", Articulo))
+        Servicio.Valor("CreateUpdateExistencia", "CodArticulo", "A-REP", "CodigoAlmacen", "AL-REP", "Existencia", 1D, "FechaCreacion", Hoy, "FechaModificacion", Hoy)
 
-        Assert.Equal(348D, CDec(Servicio.Tablas("GetTotalBolivaresPorCaja", "CodigoCaja", Caja, "FechaInicial", Hoy, "FechaFinal", Hoy).Tables(0).Rows(0)(0)))
-        Assert.Equal(2, CInt(Servicio.Tablas("GetCantidadFacturasPorCaja", "FechaInicio", Hoy, "FechaFinal", Hoy, "CodigoCaja", Caja).Tables(0).Rows(0)(0)))
+        Dim Diaria As DataRow = Servicio.Tablas("GetVentasDiariasSucursal", "FechaInicio", Hoy, "FechaFinal", Hoy).Tables(0).Select("IDSucursal = '" & Sucursal & "'").Single()
+        Assert.Equal({2D, 464D}, {CDec(Diaria("Facturas")), CDec(Diaria("TotalBs"))})
+        Assert.Equal(232D, CDec(Servicio.Tablas("GetTotalBolivaresPorCaja", "CodigoCaja", Otra, "FechaInicial", Hoy, "FechaFinal", Hoy).Tables(0).Rows(0)(0)))
         Dim PorCaja As DataRow = Servicio.Tablas("GetTotalVentasGlobalesOMPorSucursal", "fechaInicio", Hoy, "fechafinal", Hoy, "IdSucursal", Sucursal).Tables(0).Rows.Cast(Of DataRow).Single()
-        Assert.Equal({Caja, "8.7"}, {CStr(PorCaja("CodCaja")), CDec(PorCaja("TotalOM")).ToString("0.0", Globalization.CultureInfo.InvariantCulture)})
-        Assert.Equal({"A-P2", "A-P1"}, Servicio.Tablas("GetTotalArticuloMasVendidoTienda", "FechaInicio", Hoy, "FechaFinal", Hoy, "IdSucursal", Sucursal).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("CodArticulo"))).ToArray())
-        Assert.Equal(0, Servicio.Tablas("GetTotalVentasGlobalesBsPorSucursal", "fechaInicio", Hoy.AddDays(1), "fechafinal", Hoy.AddDays(2), "IdSucursal", Sucursal).Tables(0).Rows.Count)
+        Assert.Equal({Caja, "11.6"}, {CStr(PorCaja("CodCaja")), CDec(PorCaja("TotalOM")).ToString("0.0", Globalization.CultureInfo.InvariantCulture)})
+        Dim Cantidad = Function(Datos As DataSet) Datos.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("CodArticulo")) & " " & CDec(r("Cantidad")).ToString("0")).ToArray()
+        Assert.Equal({"A-REP 4"}, Cantidad(Servicio.Tablas("GetTopVentas", "FechaInicio", Hoy, "FechaFin", Hoy, "IdSucursal", Sucursal, "Rango", "1", "Orden", "DESC")))
+        Assert.Equal({"A-REP 4"}, Cantidad(Servicio.Tablas("GetAllInterfazInventarioPorGrupo", "FechaInicio", Hoy, "FechaFinal", Hoy, "IdSucursal", Sucursal, "IdGrupo", "G-REP", "Rango", 5)))
+        Assert.Equal("Articulo REP", Servicio.Tablas("GetUnidadesDisponiblesPorSucursal", "Rango", "A-REP").Tables(0).Rows(0)("NomArticulo"))
+        Dim Inicio = Function(HoraFinal As String) CInt(Servicio.Tablas("GetAllInterfazInicioPorSucursal", "FechaInicio", Hoy, "FechaFinal", Hoy, "ComentarioUSD", "", "IDSucursal", Sucursal, "HoraInicio", "00:00", "HoraFinal", HoraFinal).Tables(0).Rows(0)("CantidadFacturas"))
+        Assert.Equal({2, 0}, {Inicio("23:59:59"), Inicio("00:00")})
+
+        Dim Generales As DataTable = Servicio.Tablas("ConsultarVentasGeneralesSucursales", "FechaDesde", Hoy, "FechaHasta", Hoy, "CodigoCaja", "", "IDSucursal", Sucursal).Tables(0)
+        Assert.Equal({Caja & " 2"}, Generales.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("CodCaja")) & " " & CStr(r("Facturas"))).ToArray())
+        Assert.Equal(2, Servicio.Tablas("ConsultarPagosFormaPagoSucursal", "CodCaja", "", "FechaDesde", Hoy, "FechaHasta", Hoy, "Idsucursal", Sucursal).Tables("Encabezado").Rows.Count)
     End Sub
 
     <Fact>

@@ -136,6 +136,9 @@ Public Class SapPostingTests
         Dim Linea As DataRow = Servicio.Tablas("GetEntregaSap_PDAPorIntegrarEstructura", "Documento", Doc).Tables(1).Rows(0)
         Assert.Equal(4D, CDec(Linea("Quantity")))
         Assert.Equal(0D, CDec(Linea("CantEnviada")))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("SincronizarSerialesTransaccional", "documento", Doc, "Datos", Tabla(New DataSet, "itemcode DistNumber LocCode", New Object() {"SP-ART", "SN" & Doc, "01"})))
+        Dim Serie As DataRow = Servicio.Tablas("Get_EntregasSapSerial", "CodigoArticulo", "SP-ART", "NroDoc", Doc).Tables(0).Rows(0)
+        Assert.Equal({"SN" & Doc, CStr(Doc), "01"}, {CStr(Serie("Serial")), CStr(Serie("StatusDocumento")), CStr(Serie("Almacen"))})
     End Sub
 
 End Class

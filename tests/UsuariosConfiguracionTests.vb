@@ -46,6 +46,17 @@ Public Class UsuariosConfiguracionTests
         Assert.Equal("U1NIVEL", Filas("Login", "Pass", "U1clave")(0)("Nivel"))
         Assert.Equal(2, Filas("GetUserSecurityBackOffice", "UserID", "U1NIVEL").Count)
         Assert.Equal("true", Servicio.Llamar("GetNivelUsuariosAsignado", "Id_Usuario", "U1NIVEL").Value)
+        Servicio.Llamar("SaveUserSecurityNivel", "Cambios", Tabla("UserID WindowName Mark", {"U1NIVEL", "U1Caja", True}, {"U1NIVEL", "U1Precios", False}))
+        Dim Roles = Function(Ventana As String, Caso As Integer) Filas("Roles_Buscar_Todos", "CodigoRol", "", "Tipo", Ventana, "Caso", Caso).Cast(Of DataRow).Count(Function(r) CStr(r("Id_Usuario")) = "U1NIVEL")
+        Assert.Equal({1, 0, 1}, {Roles("U1Caja", 1), Roles("U1Precios", 1), Roles("U1Precios", 0)})
+    End Sub
+
+    <Fact>
+    Public Sub LosGruposDeArticulosDeUnCargoSeGuardanYSeLeen()
+        Dim Grupos As DataSet = Tabla("CodigoGrupo NombreGrupo", {"U4G1", "Grupo 1"}, {"U4G2", "Grupo 2"})
+        Grupos.Tables(0).TableName = "DatosServicio"
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateGrupoCargos", "Id_Cargo", "U4C", "Cargo", "Cajero", "DatosServicio", Grupos, "ActivarComision", True, "PorcComision", 2.5D))
+        Assert.Equal({"U4G1", "U4G2"}, Filas("GetGrupoArticulosCargos", "Id_Cargo", "U4C").Cast(Of DataRow).Select(Function(r) CStr(r("CodigoGrupo"))).ToArray())
     End Sub
 
     <Fact>

@@ -54,7 +54,8 @@ WHERE s.UserID IN (SELECT Nivel FROM NORVALOR_USUARIOS WHERE Id_Usuario = @pCodi
 ORDER BY s.WindowName
 GO
 CREATE PROCEDURE PA_Roles_NORVALOR_Sel_all @pCodigoRol NVARCHAR(50), @pTipo NVARCHAR(50), @pCaso NVARCHAR(50) AS
-SELECT * FROM NORVALOR_SEGURIDAD_NIVEL WHERE Id_Usuario = @pCodigoRol OR ISNULL(@pCodigoRol, '') = ''
+SELECT * FROM NORVALOR_SEGURIDAD_NIVEL n WHERE (n.Id_Usuario = @pCodigoRol OR ISNULL(@pCodigoRol, '') = '')
+    AND (ISNULL(@pTipo, '') = '' OR EXISTS (SELECT 1 FROM NORVALOR_SEGURIDAD s WHERE s.UserID = n.Id_Usuario AND s.WindowName = @pTipo AND s.Mark = @pCaso))
 ORDER BY Jerarquia, Id_Usuario
 GO
 CREATE PROCEDURE NORVALOR_ENTRADAPDA_HDR_selectStatusOpen AS

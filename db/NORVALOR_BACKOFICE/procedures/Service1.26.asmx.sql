@@ -48,8 +48,9 @@ WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_TRANSACCIONALLINE WHERE NrodocumentoSap
 GO
 CREATE PROCEDURE NORVALOR_POS_InsertOrUpdateSerialesTransaccional @Documento NVARCHAR(50), @Linea INT, @CodArticulo NVARCHAR(50),
     @Serial NVARCHAR(100), @Disponible BIT, @Usuario NVARCHAR(50) = NULL, @Almacen NVARCHAR(50), @StatusDocumento NVARCHAR(50) = NULL AS
-UPDATE NORVALOR_SAP_SERIALES SET Almacen = @Almacen, Disponible = @Disponible WHERE CodArticulo = @CodArticulo AND Serial = @Serial;
-INSERT INTO NORVALOR_SAP_SERIALES (Codigo, CodArticulo, Serial, Almacen, Disponible, Serializado, HasImei, Descripcion)
-SELECT @CodArticulo, @CodArticulo, @Serial, @Almacen, @Disponible, 1, 0, @Documento
-WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_SAP_SERIALES WHERE CodArticulo = @CodArticulo AND Serial = @Serial)
+UPDATE NORVALOR_TRANSACCIONAL_ENTREGA_SERIAL SET NumLineas = @Linea, StatusDocumento = @StatusDocumento, Usuario = @Usuario, Almacen = @Almacen
+WHERE Documento = @Documento AND CodArticulo = @CodArticulo AND Serial = @Serial;
+INSERT INTO NORVALOR_TRANSACCIONAL_ENTREGA_SERIAL (Documento, CodArticulo, Serial, NumLineas, StatusDocumento, Usuario, Almacen)
+SELECT @Documento, @CodArticulo, @Serial, @Linea, @StatusDocumento, @Usuario, @Almacen
+WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_TRANSACCIONAL_ENTREGA_SERIAL WHERE Documento = @Documento AND CodArticulo = @CodArticulo AND Serial = @Serial)
 GO

@@ -30,12 +30,13 @@ CREATE PROCEDURE PORTAL_UNIDADES_VENDIDAS_POR_CATEGORIA @FechaInicio DATE, @Fech
 SELECT a.GrpArticulo, SUM(l.Cantidad) AS Cantidad, SUM(l.TotalLinea) AS Total
 FROM NORVALOR_FACTURALINE l JOIN NORVALOR_SAP_ARTICULO a ON a.CodArticulo = l.CodArticulo
 WHERE l.FechaFactura BETWEEN @FechaInicio AND @FechaFinal AND (@GrpArticulo = '' OR a.GrpArticulo = @GrpArticulo)
+    AND l.CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IdSucursal)
 GROUP BY a.GrpArticulo ORDER BY a.GrpArticulo
 GO
-CREATE PROCEDURE PORTAL_TOPVENTAS @FechaInicio DATE, @FechaFin DATE, @IdSucursal NVARCHAR(50), @Rango NVARCHAR(50), @Orden NVARCHAR(10) AS
-SELECT l.CodArticulo, MAX(l.Descripcion) AS Descripcion, SUM(l.Cantidad) AS Cantidad, SUM(l.TotalLinea) AS Total
+CREATE PROCEDURE PORTAL_TOPVENTAS @FechaInicio DATE, @FechaFin DATE, @IdSucursal NVARCHAR(50), @Rango INT, @Orden NVARCHAR(10) AS
+SELECT TOP (@Rango) l.CodArticulo, MAX(l.Descripcion) AS Descripcion, SUM(l.Cantidad) AS Cantidad, SUM(l.TotalLinea) AS Total
 FROM NORVALOR_FACTURALINE l
-WHERE l.FechaFactura BETWEEN @FechaInicio AND @FechaFin AND l.CodArticulo LIKE @Rango + '%'
+WHERE l.FechaFactura BETWEEN @FechaInicio AND @FechaFin AND l.CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IdSucursal)
 GROUP BY l.CodArticulo
 ORDER BY CASE WHEN @Orden = 'ASC' THEN SUM(l.Cantidad) ELSE -SUM(l.Cantidad) END, l.CodArticulo
 GO

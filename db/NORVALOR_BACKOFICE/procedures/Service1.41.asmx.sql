@@ -49,7 +49,7 @@ GO
 CREATE PROCEDURE PORTAL_EGRESO @FechaInicio DATE, @FechaFinal DATE, @DescripMoneda NVARCHAR(50) AS
 SELECT e.CodTipoEgreso, e.TipoEgreso, COUNT(*) AS Egresos, SUM(e.Monto) AS Monto
 FROM NORVALOR_ARQUEOCAJA_EGRESOS e JOIN NORVALOR_APERTURACAJA a ON a.CodApertura = e.CodApertura
-WHERE a.FechaApertura >= @FechaInicio AND a.FechaApertura < DATEADD(day, 1, @FechaFinal)
+WHERE e.TipoMoneda = @DescripMoneda AND a.FechaApertura >= @FechaInicio AND a.FechaApertura < DATEADD(day, 1, @FechaFinal)
 GROUP BY e.CodTipoEgreso, e.TipoEgreso ORDER BY e.CodTipoEgreso
 GO
 CREATE PROCEDURE PORTAL_EGRESO_POR_SUCURSAL @FechaInicio DATE, @FechaFinal DATE, @DescripMoneda NVARCHAR(50), @IdSucursal NVARCHAR(50) AS
@@ -62,7 +62,7 @@ GO
 CREATE PROCEDURE PORTAL_EGRESO_POR_CAJA @FechaInicio DATE, @FechaFinal DATE, @DescripMoneda NVARCHAR(50), @IdSucursal NVARCHAR(50), @CodCaja NVARCHAR(50) AS
 SELECT e.CodCaja, e.CodApertura, e.CodTipoEgreso, e.TipoEgreso, e.Monto, e.NombreUsuario, e.Comentario, a.FechaApertura
 FROM NORVALOR_ARQUEOCAJA_EGRESOS e JOIN NORVALOR_APERTURACAJA a ON a.CodApertura = e.CodApertura
-WHERE e.CodCaja = @CodCaja AND a.FechaApertura >= @FechaInicio AND a.FechaApertura < DATEADD(day, 1, @FechaFinal)
+WHERE e.CodCaja = @CodCaja AND e.TipoMoneda = @DescripMoneda AND a.FechaApertura >= @FechaInicio AND a.FechaApertura < DATEADD(day, 1, @FechaFinal)
     AND (ISNULL(@IdSucursal, '') = '' OR EXISTS (SELECT 1 FROM NORVALOR_CAJA_CONSOLIDADO c WHERE c.CodCaja = e.CodCaja AND c.IDSucursal = @IdSucursal))
 ORDER BY a.FechaApertura, e.CodEgreso
 GO

@@ -7,6 +7,7 @@ CREATE PROCEDURE PORTAL_SALDODISPONIBLE_SUCURSALES @FechaInicio DATE, @FechaFina
 SELECT @IDSucursal AS IDSucursal, CodCaja, @DescripMoneda AS DescripMoneda, SUM(Monto) AS Monto, SUM(MontoUSD) AS MontoUSD
 FROM NORVALOR_COBROSLINE
 WHERE Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal) AND FormadePago LIKE '%' + @DescripMoneda + '%'
+    AND CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IDSucursal)
 GROUP BY CodCaja ORDER BY CodCaja
 GO
 CREATE PROCEDURE PORTAL_INSERT_UPDATE_PERFIL
@@ -59,28 +60,28 @@ WHERE u.Usuario = @NombreUsuario AND u.Password = @Password
 GO
 CREATE PROCEDURE PORTAL_DOLARES_BY_GLOBAL @FechaInicio DATE, @FechaFinal DATE, @IDSucursal NVARCHAR(50) AS
 SELECT @IDSucursal AS IDSucursal, CodCaja, FormadePago, SUM(MontoUSD) AS MontoUSD FROM NORVALOR_COBROSLINE
-WHERE Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal) AND MontoUSD <> 0
+WHERE Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal) AND MontoUSD <> 0 AND CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IDSucursal)
 GROUP BY CodCaja, FormadePago ORDER BY CodCaja, FormadePago
 GO
 CREATE PROCEDURE PORTAL_TOTALDOLARES_GLOBAL @FechaInicio DATE, @FechaFinal DATE, @IDSucursal NVARCHAR(50) AS
 SELECT @IDSucursal AS IDSucursal, ISNULL(SUM(MontoUSD), 0) AS TotalDolares FROM NORVALOR_COBROSLINE
-WHERE Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal)
+WHERE Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal) AND CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IDSucursal)
 GO
 CREATE PROCEDURE PORTAL_EXISTENCIA_ARTICULO_TODOS_ALMACENES2 @Rango NVARCHAR(50), @CodAlmacen NVARCHAR(50) AS
 SELECT e.CodArticulo, a.NomArticulo, e.CodigoAlmacen, e.Existencia
-FROM NORVALOR_EXISTENCIA e LEFT JOIN NORVALOR_ARTICULO a ON a.CodArticulo = e.CodArticulo
+FROM NORVALOR_EXISTENCIA e LEFT JOIN NORVALOR_SAP_ARTICULO a ON a.CodArticulo = e.CodArticulo
 WHERE e.CodigoAlmacen = @CodAlmacen AND e.CodArticulo LIKE ISNULL(@Rango, '') + '%'
 ORDER BY e.CodArticulo
 GO
 CREATE PROCEDURE PORTAL_EXISTENCIA_ARTICULO_TODOS_ALMACENES @Rango NVARCHAR(50) AS
 SELECT e.CodArticulo, a.NomArticulo, e.CodigoAlmacen, e.Existencia
-FROM NORVALOR_EXISTENCIA e LEFT JOIN NORVALOR_ARTICULO a ON a.CodArticulo = e.CodArticulo
+FROM NORVALOR_EXISTENCIA e LEFT JOIN NORVALOR_SAP_ARTICULO a ON a.CodArticulo = e.CodArticulo
 WHERE e.CodArticulo LIKE ISNULL(@Rango, '') + '%'
 ORDER BY e.CodArticulo, e.CodigoAlmacen
 GO
 CREATE PROCEDURE PORTAL_TOTALDOLARES_POR_SUCURSAL @FechaInicio DATE, @FechaFinal DATE, @IDSucursal NVARCHAR(50), @ComentarioUSD NVARCHAR(250) AS
 SELECT @IDSucursal AS IDSucursal, ISNULL(SUM(MontoUSD), 0) AS TotalDolares FROM NORVALOR_COBROSLINE
-WHERE Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal) AND ComentarioUSD = @ComentarioUSD
+WHERE Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal) AND ComentarioUSD = @ComentarioUSD AND CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IDSucursal)
 GO
 CREATE PROCEDURE sp_NORVALOR_BOVEDA_SelectRowConsolidado @NroTransaccion NVARCHAR(50), @EnviadoASAP BIT AS
 SELECT * FROM NORVALOR_BOVEDAHDR WHERE NroPase = @NroTransaccion AND ISNULL(Contabilizado, 0) = @EnviadoASAP;
@@ -98,12 +99,15 @@ GO
 CREATE PROCEDURE PORTAL_INTERFAZ_INICIO_POR_SUCURSAL @FechaInicio DATETIME, @FechaFinal DATETIME, @ComentarioUSD NVARCHAR(250),
     @IDSucursal NVARCHAR(50), @HoraInicio NVARCHAR(20), @HoraFinal NVARCHAR(20) AS
 SELECT @IDSucursal AS IDSucursal, COUNT(*) AS CantidadFacturas, ISNULL(SUM(Total), 0) AS TotalVentas FROM NORVALOR_FACTURAHDR
-WHERE FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFinal);
-SELECT CodFPago, FormadePago, SUM(Monto) AS Monto, SUM(MontoUSD) AS MontoUSD FROM NORVALOR_COBROSLINE
-WHERE Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal)
+WHERE FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFinal) AND CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IDSucursal)
+    AND Hora BETWEEN @HoraInicio AND @HoraFinal;
+SELECT CodFPago, FormadePago, SUM(Monto) AS Monto, SUM(MontoUSD) AS MontoUSD FROM NORVALOR_COBROSLINE l
+WHERE Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal) AND CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IDSucursal)
+    AND EXISTS (SELECT 1 FROM NORVALOR_COBROSHDR h WHERE h.NroCobro = l.NroCobro AND h.CodCaja = l.CodCaja AND h.Hora BETWEEN @HoraInicio AND @HoraFinal)
 GROUP BY CodFPago, FormadePago ORDER BY CodFPago;
-SELECT ISNULL(SUM(MontoUSD), 0) AS TotalDolares FROM NORVALOR_COBROSLINE
-WHERE Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal) AND ComentarioUSD = @ComentarioUSD
+SELECT ISNULL(SUM(MontoUSD), 0) AS TotalDolares FROM NORVALOR_COBROSLINE l
+WHERE Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal) AND ComentarioUSD = @ComentarioUSD AND CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IDSucursal)
+    AND EXISTS (SELECT 1 FROM NORVALOR_COBROSHDR h WHERE h.NroCobro = l.NroCobro AND h.CodCaja = l.CodCaja AND h.Hora BETWEEN @HoraInicio AND @HoraFinal)
 GO
 CREATE PROCEDURE PORTAL_INTERFAZ_INVENTARIO @FechaInicio DATETIME, @FechaFinal DATETIME AS
 SELECT CodArticulo, Descripcion, SUM(Cantidad) AS Cantidad FROM NORVALOR_FACTURALINE
@@ -113,16 +117,19 @@ GO
 CREATE PROCEDURE PORTAL_INTERFAZ_INVENTARIO_POR_GRUPO @FechaInicio DATETIME, @FechaFinal DATETIME, @IdSucursal NVARCHAR(50),
     @IdGrupo NVARCHAR(50), @Rango INT AS
 SELECT TOP (@Rango) l.CodArticulo, l.Descripcion, SUM(l.Cantidad) AS Cantidad
-FROM NORVALOR_FACTURALINE l JOIN NORVALOR_ARTICULO a ON a.CodArticulo = l.CodArticulo
-WHERE l.FechaFactura >= @FechaInicio AND l.FechaFactura < DATEADD(day, 1, @FechaFinal) AND a.CodGrpArt = @IdGrupo
+FROM NORVALOR_FACTURALINE l JOIN NORVALOR_SAP_ARTICULO a ON a.CodArticulo = l.CodArticulo
+WHERE l.FechaFactura >= @FechaInicio AND l.FechaFactura < DATEADD(day, 1, @FechaFinal) AND a.GrpArticulo = @IdGrupo
+    AND l.CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IdSucursal)
 GROUP BY l.CodArticulo, l.Descripcion ORDER BY SUM(l.Cantidad) DESC, l.CodArticulo
 GO
 CREATE PROCEDURE PORTAL_INTERFAZ_INICIO_POR_CAJA @FechaInicio DATETIME, @FechaFinal DATETIME, @CodigoCaja NVARCHAR(50),
     @IDSucursal NVARCHAR(50), @HoraInicio NVARCHAR(20), @HoraFinal NVARCHAR(20) AS
 SELECT CodCaja, COUNT(*) AS CantidadFacturas, ISNULL(SUM(Total), 0) AS TotalVentas FROM NORVALOR_FACTURAHDR
-WHERE CodCaja = @CodigoCaja AND FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFinal)
+WHERE CodCaja = @CodigoCaja AND FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFinal) AND CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IDSucursal)
+    AND Hora BETWEEN @HoraInicio AND @HoraFinal
 GROUP BY CodCaja;
-SELECT CodFPago, FormadePago, SUM(Monto) AS Monto, SUM(MontoUSD) AS MontoUSD FROM NORVALOR_COBROSLINE
-WHERE CodCaja = @CodigoCaja AND Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal)
+SELECT CodFPago, FormadePago, SUM(Monto) AS Monto, SUM(MontoUSD) AS MontoUSD FROM NORVALOR_COBROSLINE l
+WHERE CodCaja = @CodigoCaja AND Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal) AND CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IDSucursal)
+    AND EXISTS (SELECT 1 FROM NORVALOR_COBROSHDR h WHERE h.NroCobro = l.NroCobro AND h.CodCaja = l.CodCaja AND h.Hora BETWEEN @HoraInicio AND @HoraFinal)
 GROUP BY CodFPago, FormadePago ORDER BY CodFPago
 GO

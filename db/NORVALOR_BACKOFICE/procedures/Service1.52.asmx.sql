@@ -110,5 +110,5 @@ WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_ENTRADAPDA_LINE_CONS WHERE DocEntry = @
 GO
 CREATE PROCEDURE sp_NORVALOR_GetDatosFacturaIGTF @NumFactura NVARCHAR(250), @FechaFactura DATE, @CodCliente NVARCHAR(250) AS
 SELECT NumFactura, CodCaja, CodApertura, CodCliente, FechaFactura, BaseIGTF, MontoIGTF, TasaUSD, Total FROM NORVALOR_FACTURAHDR
-WHERE NumFactura = @NumFactura AND CodCliente = @CodCliente
+WHERE NumFactura = @NumFactura AND CodCliente = @CodCliente AND FechaFactura >= @FechaFactura AND FechaFactura < DATEADD(day, 1, @FechaFactura)
 GO

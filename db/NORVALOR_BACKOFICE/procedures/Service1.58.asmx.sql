@@ -8,11 +8,11 @@ GO
 CREATE PROCEDURE PA_LISTADO_COBRO_FORMA_PAGO_SUCURSAL @FechaDesde DATETIME, @FechaHasta DATETIME, @CodCaja NVARCHAR(250), @IdSucursal NVARCHAR(250) AS
 SELECT NroCobro, Fecha, NFactura, CodCaja, SUM(Monto) AS Monto, SUM(MontoUSD) AS MontoUSD
 FROM NORVALOR_COBROSLINE
-WHERE Fecha >= @FechaDesde AND Fecha <= @FechaHasta AND (@CodCaja = '' OR CodCaja = @CodCaja)
+WHERE Fecha >= @FechaDesde AND Fecha <= @FechaHasta AND (@CodCaja = '' OR CodCaja = @CodCaja) AND CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IdSucursal)
 GROUP BY NroCobro, Fecha, NFactura, CodCaja ORDER BY NroCobro;
 SELECT FormadePago, TipoCobro, COUNT(*) AS Cantidad, SUM(Monto) AS Monto, SUM(MontoUSD) AS MontoUSD
 FROM NORVALOR_COBROSLINE
-WHERE Fecha >= @FechaDesde AND Fecha <= @FechaHasta AND (@CodCaja = '' OR CodCaja = @CodCaja)
+WHERE Fecha >= @FechaDesde AND Fecha <= @FechaHasta AND (@CodCaja = '' OR CodCaja = @CodCaja) AND CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IdSucursal)
 GROUP BY FormadePago, TipoCobro ORDER BY FormadePago
 GO
 CREATE PROCEDURE sp_NORVALOR_INFORME_VentasGeneralesSucursal @FechaDesde DATETIME, @FechaHasta DATETIME, @CodCaja NVARCHAR(250), @IdSucursal NVARCHAR(250) AS
@@ -20,11 +20,12 @@ SELECT CodCaja, FechaFactura, COUNT(*) AS Facturas, SUM(SubTotal) AS SubTotal, S
 SUM(Exento) AS Exento, SUM(Total) AS Total
 FROM NORVALOR_FACTURAHDR
 WHERE FechaFactura >= @FechaDesde AND FechaFactura <= @FechaHasta AND (@CodCaja = '' OR CodCaja = @CodCaja) AND ISNULL(EnEspera, 0) = 0
+    AND CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IdSucursal)
 GROUP BY CodCaja, FechaFactura ORDER BY CodCaja, FechaFactura
 GO
 CREATE PROCEDURE NORVALOR_FACTURAS_POR_CLIENTE_LINE1 @NumFactura NVARCHAR(250), @FechaInicio DATETIME, @FechaFin DATETIME, @CodCaja NVARCHAR(250), @CodApertura NVARCHAR(250) AS
 SELECT * FROM NORVALOR_FACTURALINE
-WHERE NumFactura = @NumFactura AND CodCaja = @CodCaja AND CodApertura = @CodApertura
+WHERE NumFactura = @NumFactura AND CodCaja = @CodCaja AND CodApertura = @CodApertura AND FechaFactura >= @FechaInicio AND FechaFactura <= @FechaFin
 ORDER BY NumLineas
 GO
 CREATE PROCEDURE NORVALOR_ARQUEOCAJA_VerifyAddUser @CodApertura NVARCHAR(250) AS

@@ -14,13 +14,13 @@ GO
 CREATE PROCEDURE NORVALOR_UpdateCorrelativoCajaFacturaNew @CodCaja NVARCHAR(50), @NumActualFactFiscal NVARCHAR(50),
     @NumSeriePos NVARCHAR(50) = NULL, @NumFactPos NVARCHAR(50) = NULL, @NumActualFactPOS NVARCHAR(50), @FactManual BIT AS
 UPDATE NORVALOR_CAJA SET NumActualFact = @NumActualFactFiscal, NumSerieFactPOS = ISNULL(@NumSeriePos, NumSerieFactPOS),
-    NumFactPOS = ISNULL(@NumFactPos, NumFactPOS), NumActualFactPOS = @NumActualFactPOS
+    NumFactPOS = ISNULL(@NumFactPos, NumFactPOS), NumActualFactPOS = @NumActualFactPOS, FactManual = @FactManual
 WHERE CodCaja = @CodCaja
 GO
 CREATE PROCEDURE NORVALOR_UpdateCorrelativoCajaNotaEntrega @CodCaja NVARCHAR(50), @NumFacturaNF NVARCHAR(50),
     @NumSeriePos NVARCHAR(50) = NULL, @NumFactPos NVARCHAR(50) = NULL, @NumActualFactPOS NVARCHAR(50), @FactManual BIT AS
 UPDATE NORVALOR_CAJA SET NumFacturaNF = @NumFacturaNF, NumSerieFactPOS = ISNULL(@NumSeriePos, NumSerieFactPOS),
-    NumFactPOS = ISNULL(@NumFactPos, NumFactPOS), NumActualFactPOS = @NumActualFactPOS
+    NumFactPOS = ISNULL(@NumFactPos, NumFactPOS), NumActualFactPOS = @NumActualFactPOS, FactManual = @FactManual
 WHERE CodCaja = @CodCaja
 GO
 CREATE PROCEDURE NORVALOR_FACTURACOBRO_SelectAll AS

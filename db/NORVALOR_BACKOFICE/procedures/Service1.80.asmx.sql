@@ -5,6 +5,7 @@ GO
 CREATE PROCEDURE sp_NORVALOR_FACTURAHDR_Update_X @CodCaja NVARCHAR(250), @CodApertura NVARCHAR(250), @NCorteX NVARCHAR(250), @FechaFactura DATE AS
 UPDATE NORVALOR_FACTURAHDR SET NCorteX = @NCorteX
 WHERE CodCaja = @CodCaja AND CodApertura = @CodApertura AND ISNULL(NCorteX, '') = '' AND ISNULL(EnEspera, 0) = 0
+    AND FechaFactura >= @FechaFactura AND FechaFactura < DATEADD(day, 1, @FechaFactura)
 GO
 CREATE PROCEDURE sp_NORVALOR_CAJA_Update_CorrelativoCorteX @Numero NVARCHAR(250), @CodCaja NVARCHAR(250) AS
 UPDATE NORVALOR_CAJA SET CorrelativoCorteX = @Numero WHERE CodCaja = @CodCaja

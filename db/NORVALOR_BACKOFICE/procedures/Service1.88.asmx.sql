@@ -87,26 +87,29 @@ UPDATE NORVALOR_TRASLADOHDR SET Enviado = 1 WHERE NDocumento = @NDocumento
 GO
 CREATE PROCEDURE NORVALOR_INSERT_TRASLADO_HDR
     @NDocumento NVARCHAR(50), @CodAlmOrigen NVARCHAR(50), @NomAlmOrigen NVARCHAR(100),
-    @CodAlDestino NVARCHAR(50) = NULL, @CodAlmDestino NVARCHAR(50) = NULL, @NomAlmDestino NVARCHAR(100),
-    @Fecha DATE, @CodSucursalOrigen NVARCHAR(50), @CodSucursalDestino NVARCHAR(50),
-    @TotalCostoBs DECIMAL(18,4) = 0, @TotalCostoOM DECIMAL(18,4) = 0 AS
+    @CodAlDestino NVARCHAR(50) = NULL, @CodAlmDestino NVARCHAR(50) = NULL, @NomAlmDestino NVARCHAR(100) = NULL, @NomDestino NVARCHAR(100) = NULL,
+    @Fecha DATE, @CodSucursalOrigen NVARCHAR(50) = NULL, @CodSucOrigen NVARCHAR(50) = NULL, @CodSucursalDestino NVARCHAR(50) = NULL,
+    @CodSucDestino NVARCHAR(50) = NULL, @TotalCostoBs DECIMAL(18,4) = 0, @TotalCostoOM DECIMAL(18,4) = 0, @Enviado BIT = NULL, @Recibido BIT = NULL AS
 UPDATE NORVALOR_TRASLADOHDR SET CodAlmOrigen = @CodAlmOrigen, NomAlmOrigen = @NomAlmOrigen,
-    CodAlDestino = ISNULL(@CodAlmDestino, @CodAlDestino), NomAlmDestino = @NomAlmDestino, Fecha = @Fecha,
-    CodSucursalOrigen = @CodSucursalOrigen, CodSucursalDestino = @CodSucursalDestino,
-    TotalCostoBs = @TotalCostoBs, TotalCostoOM = @TotalCostoOM
+    CodAlDestino = ISNULL(@CodAlmDestino, @CodAlDestino), NomAlmDestino = ISNULL(@NomAlmDestino, @NomDestino), Fecha = @Fecha,
+    CodSucursalOrigen = ISNULL(@CodSucursalOrigen, @CodSucOrigen), CodSucursalDestino = ISNULL(@CodSucursalDestino, @CodSucDestino),
+    TotalCostoBs = @TotalCostoBs, TotalCostoOM = @TotalCostoOM, Enviado = ISNULL(@Enviado, Enviado), Recibido = ISNULL(@Recibido, Recibido)
 WHERE NDocumento = @NDocumento;
 INSERT INTO NORVALOR_TRASLADOHDR (NDocumento, CodAlmOrigen, NomAlmOrigen, CodAlDestino, NomAlmDestino, Fecha,
     CodSucursalOrigen, CodSucursalDestino, TotalCostoBs, TotalCostoOM, Enviado, Recibido)
-SELECT @NDocumento, @CodAlmOrigen, @NomAlmOrigen, ISNULL(@CodAlmDestino, @CodAlDestino), @NomAlmDestino, @Fecha,
-    @CodSucursalOrigen, @CodSucursalDestino, @TotalCostoBs, @TotalCostoOM, 0, 0
+SELECT @NDocumento, @CodAlmOrigen, @NomAlmOrigen, ISNULL(@CodAlmDestino, @CodAlDestino), ISNULL(@NomAlmDestino, @NomDestino), @Fecha,
+    ISNULL(@CodSucursalOrigen, @CodSucOrigen), ISNULL(@CodSucursalDestino, @CodSucDestino), @TotalCostoBs, @TotalCostoOM, ISNULL(@Enviado, 0), ISNULL(@Recibido, 0)
 WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_TRASLADOHDR WHERE NDocumento = @NDocumento)
 GO
 CREATE PROCEDURE NORVALOR_INSERT_TRASLADO_LINE
     @NDocumento NVARCHAR(50), @CodArticulo NVARCHAR(50), @NomArticulo NVARCHAR(250), @Cantidad DECIMAL(18,4),
-    @Precio DECIMAL(18,4), @Estado BIT, @NroLinea INT = NULL, @Lote NVARCHAR(50) = NULL, @NumLinea INT = NULL AS
+    @Precio DECIMAL(18,4), @Estado BIT, @NroLinea INT = NULL, @Lote NVARCHAR(50) = NULL, @NumLinea INT = NULL,
+    @Disponible BIT = NULL, @Serializado BIT = NULL, @Imei NVARCHAR(50) = NULL, @Serial NVARCHAR(50) = NULL,
+    @EstadoOrigen BIT = NULL, @EstadoDestino BIT = NULL AS
 DELETE FROM NORVALOR_TRASLADOLINE WHERE NDocumento = @NDocumento AND NroLinea = ISNULL(@NumLinea, @NroLinea);
-INSERT INTO NORVALOR_TRASLADOLINE (NDocumento, NroLinea, CodArticulo, NomArticulo, Cantidad, Precio, Estado, Lote)
-VALUES (@NDocumento, ISNULL(@NumLinea, @NroLinea), @CodArticulo, @NomArticulo, @Cantidad, @Precio, @Estado, @Lote)
+INSERT INTO NORVALOR_TRASLADOLINE (NDocumento, NroLinea, CodArticulo, NomArticulo, Cantidad, Precio, Estado, Lote, Serial, Imei)
+SELECT @NDocumento, COALESCE(@NumLinea, @NroLinea, (SELECT MAX(NroLinea) + 1 FROM NORVALOR_TRASLADOLINE WHERE NDocumento = @NDocumento), 1),
+    @CodArticulo, @NomArticulo, @Cantidad, @Precio, @Estado, @Lote, @Serial, @Imei
 GO
 CREATE PROCEDURE sp_NORVALOR_ARTICULOS_ALM_ORIGEN @CodAlmacen NVARCHAR(50) AS
 SELECT e.CodArticulo, a.NomArticulo, e.CodigoAlmacen, e.Existencia

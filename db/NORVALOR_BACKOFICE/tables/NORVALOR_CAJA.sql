@@ -46,5 +46,6 @@ CREATE TABLE NORVALOR_CAJA (
     CorrelativoCorteX NVARCHAR(100),
     CorrelativoCorteZ NVARCHAR(100),
     CorrelativoPaseBoveda NVARCHAR(100),
-    NumFacturaNF NVARCHAR(50)
+    NumFacturaNF NVARCHAR(50),
+    FactManual BIT
 )
