@@ -95,19 +95,19 @@ Public Class ArticulosTests
 
     <Fact>
     Public Sub UnaListaDerivadaTomaYSigueLosPreciosDeSuBase()
-        Dim Art As String = "A6" & K, Base As String = Lista("", 1D), Derivada As String = Lista(Base, 1.5D)
-        Assert.Equal("1", Articulo(Art, Base, 10D))
-        Assert.Equal("0", Servicio.Valor("CreatePreciosArticulosByListaBase", "CodListaPrecio", Derivada, "CodListaPrecioBase", Base, "Factor", 1.5D))
-        Assert.Equal(15D, CDec(Tabla("GetArticulosPreciosByListaPrecio", "CodListaPrecio", Derivada).Rows(0)("PrecioBs")))
+        Dim Art As String = "A6" & K, Base As String = Lista("", 1D), Derivada As String = Lista(Base, 0.8D)
+        Assert.Equal("1", Articulo(Art, Base, 72.4D))
+        Assert.Equal("0", Servicio.Valor("CreatePreciosArticulosByListaBase", "CodListaPrecio", Derivada, "CodListaPrecioBase", Base, "Factor", 0.8D))
+        Assert.Contains("<Precio>57.9200</Precio>", Servicio.Llamar("GetArticuloConsultaEtiquetas", "CodigoBarra", Art, "CodListaPrecio", Derivada).ToString())
 
         Dim Precios As DataTable = Tabla("GetArticulosPreciosByListaPrecio", "CodListaPrecio", Base)
         Precios.Rows(0)("PrecioBsNuevo") = 12D
         Assert.Equal("0", Servicio.Valor("Update_Precios", "Datos", Precios.DataSet))
         Assert.Equal("0", Servicio.Valor("Update_PreciosSAPARTICULOS", "Datos", Precios.DataSet))
-        Assert.Equal("0", Servicio.Valor("UpdatePreciosArticulosByListaBase", "CodListaPrecio", Derivada, "CodListaPrecioBase", Base, "Factor", 1.5D))
+        Assert.Equal("0", Servicio.Valor("UpdatePreciosArticulosByListaBase", "CodListaPrecio", Derivada, "CodListaPrecioBase", Base, "Factor", 0.8D))
         Dim Maestro As DataRow = Tabla("GetMaestroArticuloByCodigo", "CodArticulo", Art, "CodListaPrecio", Derivada).Rows(0)
         Assert.Equal(12D, CDec(Maestro("Precio")))
-        Assert.Equal(18D, CDec(Maestro("PrecioBs")))
+        Assert.Equal(9.6D, CDec(Maestro("PrecioBs")))
         Assert.Equal(CDec(Tabla("GetArticulosPreciosByListaPrecio", "CodListaPrecio", Derivada).Rows(0)("PrecioUSD")), CDec(Maestro("PrecioUSD")))
         Assert.False(Maestro.Table.Columns.Contains("PrecioUSD1"))
         Servicio.Valor("DeleteArticulos", "CodArticulo", Art)
@@ -121,6 +121,7 @@ Public Class ArticulosTests
         Assert.Equal("false", Servicio.Valor("GetuserlevelboolPrecios", "userid", Usuario))
 
         Dim Permisos As DataTable = Tabla("GetUserSecurityPrecios", "UserID", Usuario)
+        Assert.Equal(GetType(Boolean), Permisos.Columns("Mark").DataType)
         Permisos.Select("CodigoListaPrecio = '" & Otra & "'")(0)("Mark") = True
         Assert.Equal("1", Servicio.Valor("SaveUserSecurityPrecios", "Cambios", Permisos.DataSet))
         Assert.Equal("true", Servicio.Valor("GetuserlevelboolPrecios", "userid", Usuario))

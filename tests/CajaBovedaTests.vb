@@ -235,18 +235,22 @@ Public Class CajaBovedaTests
     Public Sub LasFacturasDeLaAperturaSeTotalizanYSeMarcanConElCorteX()
         Dim Ap As String = Unico("CBF"), Fac As New DataSet, Cobro As New DataSet
         Abrir(Ap)
-        Tabla(Fac, "HDR", Factura, "NumFactura", Ap, "CodCaja", "CB", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "Orden", 1, "Total", 116D, "FacturaACredito", True, "EnEspera", False, "Cobrada", False)
+        Tabla(Fac, "HDR", Factura, "NumFactura", Ap, "CodCaja", "CB", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "Orden", 1, "Total", 60.76D, "FacturaACredito", True, "EnEspera", False, "Cobrada", False)
         Fac.Tables.Add("LINE") : Fac.Tables.Add("IMPUESTOS")
         Tabla(Cobro, "FC", "NumFactura CodCaja CodCliente Orden NCobro DocEntry Total", "NumFactura", Ap, "CodCaja", "CB", "Total", 116D)
-        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateFacturaTrans", "Factura", Fac, "Cobro", New DataSet, "Facturacobro", Cobro, "TipoFactura", "CREDITO", "Efectivo2", New DataSet, "EfectivoVueltosOM", New DataSet))
+        For Each Total As Decimal In {60.76D, 10D}
+            Fac.Tables("HDR").Rows(0)("NumFactura") = Ap & Total : Fac.Tables("HDR").Rows(0)("Total") = Total
+            Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateFacturaTrans", "Factura", Fac, "Cobro", New DataSet, "Facturacobro", Cobro, "TipoFactura", "CREDITO", "Efectivo2", New DataSet, "EfectivoVueltosOM", New DataSet))
+        Next
 
-        Assert.Equal("116", Servicio.Valor("GetTotalFacturadoImpresora", "CodCaja", "CB", "CodApertura", Ap, "Cobrada", False))
-        Assert.Equal(116D, CDec(Servicio.Tablas("GetArqueoCaja_FacturaCredito", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "TipoReporte", "X").Tables(0).Rows(0)("Total")))
+        Assert.Equal("70.76", Servicio.Valor("GetTotalFacturadoImpresora", "CodCaja", "CB", "CodApertura", Ap, "Cobrada", False))
+        Assert.Contains("<TotalFacturado>70.7600</TotalFacturado>", Servicio.Llamar("GetCajas_TotalesyEstatus", "Fecha", Date.Today).ToString())
+        Assert.Equal(70.76D, CDec(Servicio.Tablas("GetArqueoCaja_FacturaCredito", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "TipoReporte", "X").Tables(0).Rows(0)("Total")))
         Assert.Equal("false", Servicio.Valor("NORVALOR_CIERRE_Z_VerificaCantCierresX", "CodApertura", Ap, "CodCaja", "CB"))
         Assert.Equal("SUCCESSFULL", Servicio.Valor("NORVALOR_FACTURAHDR_Update_X", "CodCaja", "CB", "CodApertura", Ap, "NCorteX", "X1", "FechaFactura", Date.Today))
         Assert.Equal("true", Servicio.Valor("NORVALOR_CIERRE_Z_VerificaCantCierresX", "CodApertura", Ap, "CodCaja", "CB"))
         Assert.Equal("UNSUCCESSFULL", Servicio.Valor("NORVALOR_FACTURAHDR_Update_X", "CodCaja", "CB", "CodApertura", Ap, "NCorteX", "X2", "FechaFactura", Date.Today))
-        Assert.Equal(1, CInt(Servicio.Tablas("GetCierre_Z_MovimientosCaja", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "Orden", 1).Tables("Contadores").Rows(0)("Facturas")))
+        Assert.Equal(2, CInt(Servicio.Tablas("GetCierre_Z_MovimientosCaja", "CodApertura", Ap, "CodigoVendedorPOS", "V1", "Orden", 1).Tables("Contadores").Rows(0)("Facturas")))
     End Sub
 
 End Class

@@ -135,22 +135,14 @@ Class Types
         Return r
     End Function
 
-    Private Function Expr(scope As List(Of Source)) As Col
-        Dim l = Term(scope)
-        While Tok() = "+" OrElse Tok() = "-" OrElse Tok() = "||"
+    ''' Arithmetic, by precedence: + - || (level 0) below * / % (level 1).
+    Private Function Expr(scope As List(Of Source), Optional level As Integer = 0) As Col
+        Dim ops = If(level = 0, {"+", "-", "||"}, {"*", "/", "%"})
+        Dim l = If(level = 0, Expr(scope, 1), Unary(scope))
+        While ops.Contains(Tok())
             Dim op = Tok()
             P += 1
-            l = Arith(op, l, Term(scope))
-        End While
-        Return l
-    End Function
-
-    Private Function Term(scope As List(Of Source)) As Col
-        Dim l = Unary(scope)
-        While Tok() = "*" OrElse Tok() = "/" OrElse Tok() = "%"
-            Dim op = Tok()
-            P += 1
-            l = Arith(op, l, Unary(scope))
+            l = Arith(op, l, If(level = 0, Expr(scope, 1), Unary(scope)))
         End While
         Return l
     End Function
