@@ -100,6 +100,7 @@ Public Class ProfitTests
         Assert.Equal(3D, CDec(Movimientos.Select("DocNum = '" & Tras & "'")(0)("Inqty")))
         Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdateTrasladoProfit2K8", "TrasNum", Tras, "TipoAlmacen", "destino"))
         Assert.Empty(Servicio.Tablas("ProfitGetTraslados2K8", "ListaAlmacenesOrigen", "P7Y", "ListaAlmacenesDestino", "P7A").Tables(0).Select("tras_num = " & Tras))
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("UpdateTrasladoProfit2K8", "TrasNum", Tras, "TipoAlmacen", "Origen"))
         Assert.Equal("UNSUCCESSFULL", Servicio.Valor("UpdateTrasladoProfit2K8", "TrasNum", -Tras, "TipoAlmacen", "ORIGEN"))
     End Sub
 

@@ -187,7 +187,12 @@ Class Session
             End If
             For i = 0 To args.Count - 1
                 If args(i).Name = "" AndAlso i < p.Params.Count Then args(i).Name = p.Params(i).Name
-                values(args(i).Name) = args(i).Value
+                Dim given = args(i).Name
+                If Not p.Params.Any(Function(d) d.Name.Equals(given, StringComparison.OrdinalIgnoreCase)) Then ' as SQL Server, which runs nothing
+                    Fail(o, If(given = "", 8144, 8145), If(given = "", "Procedure or function " & p.Name & " has too many arguments specified.", given & " is not a parameter for procedure " & p.Name & "."))
+                    o.Done(&HFE, 2, 0, 0) : Return
+                End If
+                values(given) = args(i).Value
             Next
             For Each d In p.Params
                 Dim v As Object = Nothing

@@ -9,18 +9,31 @@ CREATE PROCEDURE NORVALOR_INTEGRAR_NOTA_CREDITO @fact_num INT, @contrib BIT, @no
     @revisado NVARCHAR(100), @trasnfe NVARCHAR(100), @numcon NVARCHAR(100), @co_sucu NVARCHAR(100),
     @num_cob INT, @mov_caj INT, @mov_ban INT, @num_turno INT, @aux02 NVARCHAR(100),
     @salestax NVARCHAR(100), @origen NVARCHAR(100), @origen_d NVARCHAR(100), @sta_prod NVARCHAR(100),
-    @telefono NVARCHAR(100) AS
+    @telefono NVARCHAR(100),
+    @saldo DECIMAL(18,4), @fec_emis DATETIME, @fec_venc DATETIME, @tot_bruto DECIMAL(18,4),
+    @tot_neto DECIMAL(18,4), @glob_desc DECIMAL(18,4), @tot_reca DECIMAL(18,4), @total_uc DECIMAL(18,4),
+    @total_cp DECIMAL(18,4), @tot_flete DECIMAL(18,4), @monto_dev DECIMAL(18,4), @totklu DECIMAL(18,4),
+    @iva DECIMAL(18,4), @iva_dev DECIMAL(18,4), @feccom DATETIME, @tasa DECIMAL(18,4),
+    @tasag DECIMAL(18,4), @tasag10 DECIMAL(18,4), @tasag20 DECIMAL(18,4), @fe_us_in DATETIME,
+    @fe_us_mo DATETIME, @fe_us_el DATETIME, @mon_ilc DECIMAL(18,4), @otros1 DECIMAL(18,4),
+    @otros2 DECIMAL(18,4), @otros3 DECIMAL(18,4), @saldoNCR DECIMAL(18,4), @aux01 DECIMAL(18,4) AS
 INSERT INTO nota_credito (fact_num, contrib, nombre, rif, nit, num_control, status, comentario, descrip, co_cli, co_ven,
     co_tran, dir_ent, forma_pag, porc_gdesc, porc_reca, anulada, impresa, numcom, moneda, dis_cen,
     nc_num, seriales, campo1, campo2, campo3, campo4, campo5, campo6, campo7, campo8, co_us_in,
     co_us_mo, co_us_el, revisado, trasnfe, numcon, co_sucu, num_cob, mov_caj, mov_ban, num_turno,
-    aux02, salestax, origen, origen_d, sta_prod, telefono)
+    aux02, salestax, origen, origen_d, sta_prod, telefono,
+    saldo, fec_emis, fec_venc, tot_bruto, tot_neto, glob_desc, tot_reca, total_uc, total_cp, tot_flete,
+    monto_dev, totklu, iva, iva_dev, feccom, tasa, tasag, tasag10, tasag20, fe_us_in, fe_us_mo,
+    fe_us_el, mon_ilc, otros1, otros2, otros3, saldoNCR, aux01)
 VALUES (@fact_num, @contrib, @nombre, @rif, @nit, @num_control, @status, @comentario, @descrip, @co_cli,
     @co_ven, @co_tran, @dir_ent, @forma_pag, @porc_gdesc, @porc_reca, @anulada, @impresa, @numcom,
     @moneda, @dis_cen, @nc_num, @seriales, @campo1, @campo2, @campo3, @campo4, @campo5, @campo6,
     @campo7, @campo8, @co_us_in, @co_us_mo, @co_us_el, @revisado, @trasnfe, @numcon, @co_sucu,
     @num_cob, @mov_caj, @mov_ban, @num_turno, @aux02, @salestax, @origen, @origen_d, @sta_prod,
-    @telefono)
+    @telefono,
+    @saldo, @fec_emis, @fec_venc, @tot_bruto, @tot_neto, @glob_desc, @tot_reca, @total_uc, @total_cp,
+    @tot_flete, @monto_dev, @totklu, @iva, @iva_dev, @feccom, @tasa, @tasag, @tasag10, @tasag20,
+    @fe_us_in, @fe_us_mo, @fe_us_el, @mon_ilc, @otros1, @otros2, @otros3, @saldoNCR, @aux01)
 GO
 CREATE PROCEDURE NORVALOR_INTEGRAR_NOTA_CREDITO_RENG @fact_num INT, @reng_num INT, @dis_cen NVARCHAR(250), @tipo_doc NVARCHAR(100), @reng_doc INT,
     @num_doc INT, @co_art NVARCHAR(100), @co_alma NVARCHAR(100), @total_art DECIMAL(18,4),

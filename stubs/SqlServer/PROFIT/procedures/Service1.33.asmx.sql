@@ -15,14 +15,17 @@ CREATE PROCEDURE NORVALOR_INTEGRAR_DOCUM_CC @tipo_doc NVARCHAR(100), @nro_doc IN
     @comis5 DECIMAL(18,4), @comis6 DECIMAL(18,4), @aux01 DECIMAL(18,4), @aux02 NVARCHAR(100),
     @salestax NVARCHAR(100), @origen NVARCHAR(100), @origen_d NVARCHAR(100), @fec_reg DATETIME,
     @prov_ter NVARCHAR(100), @reng_ter INT, @impfis NVARCHAR(100), @impfisfac NVARCHAR(100),
-    @imp_nro_z NVARCHAR(100), @ven_ter BIT, @fcomproban DATETIME, @PtoVta BIT AS
+    @imp_nro_z NVARCHAR(100), @ven_ter BIT, @fcomproban DATETIME, @PtoVta BIT,
+    @campo1 NVARCHAR(100), @campo2 NVARCHAR(100), @campo3 NVARCHAR(100), @campo4 NVARCHAR(100),
+    @campo5 NVARCHAR(100), @campo6 NVARCHAR(100), @campo7 NVARCHAR(100), @campo8 NVARCHAR(100) AS
 INSERT INTO docum_cc (tipo_doc, nro_doc, anulado, movi, aut, num_control, co_cli, contrib, fec_emis, fec_venc, observa,
     doc_orig, nro_orig, co_ban, nro_che, co_ven, tipo, tasa, moneda, monto_imp, monto_gen, monto_a1,
     monto_a2, monto_bru, descuentos, monto_des, recargo, monto_rec, monto_otr, monto_net, saldo,
     feccom, numcom, dis_cen, comis1, comis2, comis3, comis4, adicional, co_us_in, fe_us_in, co_us_mo,
     fe_us_mo, co_us_el, fe_us_el, revisado, trasnfe, numcon, co_sucu, mon_ilc, otros1, otros2,
     otros3, reng_si, comis5, comis6, aux01, aux02, salestax, origen, origen_d, fec_reg, prov_ter,
-    reng_ter, impfis, impfisfac, imp_nro_z, ven_ter, fcomproban, PtoVta)
+    reng_ter, impfis, impfisfac, imp_nro_z, ven_ter, fcomproban, PtoVta,
+    campo1, campo2, campo3, campo4, campo5, campo6, campo7, campo8)
 VALUES (@tipo_doc, @nro_doc, @anulado, @movi, @aut, @num_control, @co_cli, @contrib, @fec_emis, @fec_venc,
     @observa, @doc_orig, @nro_orig, @co_ban, @nro_che, @co_ven, @tipo, @tasa, @moneda, @monto_imp,
     @monto_gen, @monto_a1, @monto_a2, @monto_bru, @descuentos, @monto_des, @recargo, @monto_rec,
@@ -30,7 +33,8 @@ VALUES (@tipo_doc, @nro_doc, @anulado, @movi, @aut, @num_control, @co_cli, @cont
     @adicional, @co_us_in, @fe_us_in, @co_us_mo, @fe_us_mo, @co_us_el, @fe_us_el, @revisado,
     @trasnfe, @numcon, @co_sucu, @mon_ilc, @otros1, @otros2, @otros3, @reng_si, @comis5, @comis6,
     @aux01, @aux02, @salestax, @origen, @origen_d, @fec_reg, @prov_ter, @reng_ter, @impfis,
-    @impfisfac, @imp_nro_z, @ven_ter, @fcomproban, @PtoVta)
+    @impfisfac, @imp_nro_z, @ven_ter, @fcomproban, @PtoVta,
+    @campo1, @campo2, @campo3, @campo4, @campo5, @campo6, @campo7, @campo8)
 GO
 CREATE PROCEDURE NORVALOR_INTEGRAR_CLIENTE @co_cli NVARCHAR(100), @tipo NVARCHAR(100), @cli_des NVARCHAR(100), @direc1 NVARCHAR(250),
     @direc2 NVARCHAR(100), @telefonos NVARCHAR(100), @fax NVARCHAR(100), @inactivo BIT,

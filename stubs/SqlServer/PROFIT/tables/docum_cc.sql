@@ -68,5 +68,13 @@ CREATE TABLE docum_cc (
     imp_nro_z NVARCHAR(100),
     ven_ter BIT,
     fcomproban DATETIME,
-    PtoVta BIT
+    PtoVta BIT,
+    campo1 NVARCHAR(100),
+    campo2 NVARCHAR(100),
+    campo3 NVARCHAR(100),
+    campo4 NVARCHAR(100),
+    campo5 NVARCHAR(100),
+    campo6 NVARCHAR(100),
+    campo7 NVARCHAR(100),
+    campo8 NVARCHAR(100)
 )
