@@ -7,7 +7,7 @@ Class Stmt
 End Class
 
 Class ProcParam
-    Public Name As String, Type As String, [Default] As Object = DBNull.Value
+    Public Name As String, Type As String, [Default] As Object = DBNull.Value, HasDefault As Boolean
 End Class
 
 Class Proc
@@ -311,6 +311,7 @@ Module Sql
             Dim a = Regex.Match(item.Trim(), "^(@\w+)\s+(\w+(?:\s*\([^)]*\))?)(?:\s*=\s*(.*?))?(?:\s+(?:OUT|OUTPUT|READONLY))*$", RegexOptions.Singleline Or IC)
             If Not a.Success Then Continue For
             Dim pp As New ProcParam With {.Name = a.Groups(1).Value, .Type = a.Groups(2).Value}
+            pp.HasDefault = a.Groups(3).Success
             If a.Groups(3).Success Then
                 Dim d = Unmask(a.Groups(3).Value.Trim(), lits)
                 If d.StartsWith("'") Then

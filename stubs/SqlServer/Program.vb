@@ -196,6 +196,10 @@ Class Session
             Next
             For Each d In p.Params
                 Dim v As Object = Nothing
+                If Not d.HasDefault AndAlso Not values.ContainsKey(d.Name) Then
+                    Fail(o, 201, "Procedure or function '" & p.Name & "' expects parameter '" & d.Name & "', which was not supplied.")
+                    o.Done(&HFE, 2, 0, 0) : Return
+                End If
                 values(d.Name) = If(values.TryGetValue(d.Name, v), Coerce(v, d.Type), d.Default)
                 types(d.Name) = Col.FromDecl(d.Type)
             Next

@@ -1,9 +1,9 @@
 CREATE PROCEDURE NORVALOR_POS_InsertOrUpdateCuentaBanco @CodigoBanco NVARCHAR(100), @NombreBanco NVARCHAR(100), @CodigoPais NVARCHAR(100),
     @FechaCreacion DATE, @FechaModificacion DATE, @Usuario NVARCHAR(100),
-    @CodigoMoneda NVARCHAR(100), @CodigoBancoInt NVARCHAR(100) AS
+    @CodigoMoneda NVARCHAR(100), @CodigoBancoInt NVARCHAR(100) = NULL AS
 UPDATE NORVALOR_SAP_CUENTABANCO SET NombreBanco = @NombreBanco, CodigoPais = @CodigoPais, FechaCreacion = @FechaCreacion,
     FechaModificacion = @FechaModificacion, Usuario = @Usuario, CodigoMoneda = @CodigoMoneda,
-    CodigoBancoInt = @CodigoBancoInt
+    CodigoBancoInt = COALESCE(@CodigoBancoInt, CodigoBancoInt)
 WHERE CodigoBanco = @CodigoBanco;
 INSERT INTO NORVALOR_SAP_CUENTABANCO (CodigoBanco, NombreBanco, CodigoPais, FechaCreacion, FechaModificacion, Usuario, CodigoMoneda,
     CodigoBancoInt)
