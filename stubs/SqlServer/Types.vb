@@ -226,7 +226,7 @@ Class Types
         P += 1 : Limit = close
         If [Is]("DISTINCT") Then P += 1
         While P < close AndAlso Tok() <> "*"
-            Dim first = P, c = Expr(scope)
+            Dim c = Expr(scope)
             While P < close AndAlso Tok() <> ","
                 c = Nothing : P = If(Tok() = "(", Closing(P), P) + 1
             End While
