@@ -63,6 +63,9 @@ Public Class ReportesTests
         Dim Sucursal As String = Nuevo("S"), Caja As String = Sucursal & "C", Otra As String = Sucursal & "X"
         Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateCajaConsolidado", "CodCaja", Caja, "NomCaja", "Caja", "IDScursal", Sucursal, "Sucursal", "Sucursal"))
         Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateCajaConsolidado", "CodCaja", Otra, "NomCaja", "Otra", "IDScursal", Otra, "Sucursal", "Otra"))
+        Dim Ventas = Function() New Decimal() {Servicio.Tablas("GetTotalVentas", "FechaInicio", Hoy, "FechaFinal", Hoy).Tables(0).Rows.Cast(Of DataRow).Sum(Function(r) CDec(r("Total"))),
+                                               CDec(Servicio.Tablas("GetAllInterfazInicio", "FechaInicio", Hoy, "FechaFinal", Hoy, "ComentarioUSD", "").Tables(0).Rows(0)("TotalVentas"))}
+        Dim Antes As Decimal() = Ventas()
         Vender(Caja & "-1", Caja, "J-" & Caja)
         Vender(Caja & "-2", Caja, "J-" & Caja)
         Vender(Otra & "-1", Otra, "J-" & Otra)
@@ -73,6 +76,9 @@ Public Class ReportesTests
         Assert.Equal("1", Servicio.Valor("CreateUpdateArticulosKLKPOS", "DatosArticulo", Articulo))
         Servicio.Valor("CreateUpdateExistencia", "CodArticulo", "A-REP", "CodigoAlmacen", "AL-REP", "Existencia", 1D, "FechaCreacion", Hoy, "FechaModificacion", Hoy)
 
+        Assert.Equal({Antes(0) + 696D, Antes(1) + 696D}, Ventas())
+        Dim DiariaCaja As DataRow = Servicio.Tablas("GetVentasDiarias", "FechaInicio", Hoy, "FechaFin", Hoy).Tables(0).Select("CodCaja = '" & Otra & "'").Single()
+        Assert.Equal({1D, 232D}, {CDec(DiariaCaja("Facturas")), CDec(DiariaCaja("Total"))})
         Dim Diaria As DataRow = Servicio.Tablas("GetVentasDiariasSucursal", "FechaInicio", Hoy, "FechaFinal", Hoy).Tables(0).Select("IDSucursal = '" & Sucursal & "'").Single()
         Assert.Equal({2D, 464D}, {CDec(Diaria("Facturas")), CDec(Diaria("TotalBs"))})
         Assert.Equal(232D, CDec(Servicio.Tablas("GetTotalBolivaresPorCaja", "CodigoCaja", Otra, "FechaInicial", Hoy, "FechaFinal", Hoy).Tables(0).Rows(0)(0)))

@@ -44,7 +44,7 @@ SELECT a.GrpArticulo, MAX(a.NomGrpArticulo) AS NomGrpArticulo, SUM(l.Cantidad) A
 FROM NORVALOR_FACTURALINE l LEFT JOIN NORVALOR_SAP_ARTICULO a ON a.CodArticulo = l.CodArticulo
 WHERE l.FechaFactura >= @FechaInicio AND l.FechaFactura < DATEADD(day, 1, @FechaFin)
     AND (ISNULL(@CodCaja, '') = '' OR l.CodCaja = @CodCaja) AND (ISNULL(@Articulo, '') = '' OR l.CodArticulo = @Articulo)
-    AND (ISNULL(@GrpArticulo, '') = '' OR a.GrpArticulo = @GrpArticulo) AND (ISNULL(@Categoria, '') = '' OR a.Categoria = @Categoria)
+    AND (ISNULL(@GrpArticulo, '') = '' OR a.GrpArticulo = @GrpArticulo) AND (ISNULL(@Categoria, '') = '' OR a.Categoria = @Categoria) AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)
 GROUP BY a.GrpArticulo ORDER BY a.GrpArticulo
 GO
 CREATE PROCEDURE sp_NORVALOR_FACTURAHDR_SelectArticuloTodas_New @CodCaja NVARCHAR(50) = NULL, @FechaInicio DATETIME, @FechaFin DATETIME,
@@ -54,7 +54,7 @@ SELECT l.NumFactura, l.FechaFactura, l.CodCaja, l.CodArticulo, l.Descripcion, a.
 FROM NORVALOR_FACTURALINE l LEFT JOIN NORVALOR_SAP_ARTICULO a ON a.CodArticulo = l.CodArticulo
 WHERE l.FechaFactura >= @FechaInicio AND l.FechaFactura < DATEADD(day, 1, @FechaFin)
     AND (ISNULL(@CodCaja, '') = '' OR l.CodCaja = @CodCaja) AND (ISNULL(@Articulo, '') = '' OR l.CodArticulo = @Articulo)
-    AND (ISNULL(@GrpArticulo, '') = '' OR a.GrpArticulo = @GrpArticulo) AND (ISNULL(@Categoria, '') = '' OR a.Categoria = @Categoria)
+    AND (ISNULL(@GrpArticulo, '') = '' OR a.GrpArticulo = @GrpArticulo) AND (ISNULL(@Categoria, '') = '' OR a.Categoria = @Categoria) AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)
 ORDER BY l.CodArticulo, l.FechaFactura, l.NumFactura
 GO
 CREATE PROCEDURE NORVALOR_INSUFICIENCIAS_INVENTARIO @FechaInicio DATETIME, @FechaFin DATETIME AS
@@ -116,7 +116,7 @@ ORDER BY e.CodArticulo, e.CodigoAlmacen
 GO
 CREATE PROCEDURE Reporte_Mas_O_Menos_Vendidos @Orden NVARCHAR(50) = NULL, @Top INT, @FechaDesde DATE, @FechaHasta DATE AS
 SELECT TOP (@Top) CodArticulo, MAX(Descripcion) AS Descripcion, SUM(Cantidad) AS Cantidad, SUM(TotalLinea) AS Total
-FROM NORVALOR_FACTURALINE WHERE FechaFactura >= @FechaDesde AND FechaFactura < DATEADD(day, 1, @FechaHasta)
+FROM NORVALOR_FACTURALINE l WHERE FechaFactura >= @FechaDesde AND FechaFactura < DATEADD(day, 1, @FechaHasta) AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)
 GROUP BY CodArticulo
 ORDER BY CASE WHEN @Orden = 'ASC' THEN SUM(Cantidad) ELSE 0 - SUM(Cantidad) END, CodArticulo
 GO

@@ -1,8 +1,8 @@
 CREATE PROCEDURE REPORTE_VentasPorArticulo @FechaI DATE, @FechaF DATE, @Moneda NVARCHAR(50) = NULL AS
 SELECT CodArticulo, MAX(Descripcion) AS Descripcion, SUM(Cantidad) AS Cantidad,
     SUM(CASE WHEN @Moneda = 'USD' THEN TotalLineaUSD ELSE TotalLinea END) AS Total
-FROM NORVALOR_FACTURALINE
-WHERE FechaFactura >= @FechaI AND FechaFactura < DATEADD(day, 1, @FechaF)
+FROM NORVALOR_FACTURALINE l
+WHERE FechaFactura >= @FechaI AND FechaFactura < DATEADD(day, 1, @FechaF) AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)
 GROUP BY CodArticulo ORDER BY CodArticulo
 GO
 CREATE PROCEDURE REPORTE_CuadreCaja @FechaI DATE, @FechaF DATE, @CodCaja NVARCHAR(50) = NULL AS

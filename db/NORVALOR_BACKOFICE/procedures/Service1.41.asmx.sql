@@ -1,5 +1,5 @@
 CREATE PROCEDURE NORVALOR_GetDiferenciaFecha @Articulo NVARCHAR(50) AS
-SELECT MAX(FechaFactura) AS UltimaVenta FROM NORVALOR_FACTURALINE WHERE CodArticulo = @Articulo
+SELECT MAX(FechaFactura) AS UltimaVenta FROM NORVALOR_FACTURALINE l WHERE CodArticulo = @Articulo AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)
 GO
 CREATE PROCEDURE NORVALOR_GetDiferenciaFechaReposicion @Articulo NVARCHAR(50) AS
 SELECT MAX(FechaReposicion) AS UltimaReposicion FROM NORVALOR_REPOSICION WHERE Codigo = @Articulo

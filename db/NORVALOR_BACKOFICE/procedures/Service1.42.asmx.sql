@@ -89,7 +89,7 @@ SELECT * FROM NORVALOR_BOVEDALINE WHERE NroPase = @NroTransaccion ORDER BY NroLi
 GO
 CREATE PROCEDURE PORTAL_INTERFAZ_INICIO @FechaInicio DATETIME, @FechaFinal DATETIME, @ComentarioUSD NVARCHAR(250) AS
 SELECT COUNT(*) AS CantidadFacturas, ISNULL(SUM(Total), 0) AS TotalVentas FROM NORVALOR_FACTURAHDR
-WHERE FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFinal);
+WHERE FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFinal) AND ISNULL(EnEspera, 0) = 0 AND ISNULL(Anulado, 0) = 0;
 SELECT CodFPago, FormadePago, SUM(Monto) AS Monto, SUM(MontoUSD) AS MontoUSD FROM NORVALOR_COBROSLINE
 WHERE Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal)
 GROUP BY CodFPago, FormadePago ORDER BY CodFPago;
@@ -100,7 +100,7 @@ CREATE PROCEDURE PORTAL_INTERFAZ_INICIO_POR_SUCURSAL @FechaInicio DATETIME, @Fec
     @IDSucursal NVARCHAR(50), @HoraInicio NVARCHAR(20), @HoraFinal NVARCHAR(20) AS
 SELECT @IDSucursal AS IDSucursal, COUNT(*) AS CantidadFacturas, ISNULL(SUM(Total), 0) AS TotalVentas FROM NORVALOR_FACTURAHDR
 WHERE FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFinal) AND CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IDSucursal)
-    AND Hora BETWEEN @HoraInicio AND @HoraFinal;
+    AND Hora BETWEEN @HoraInicio AND @HoraFinal AND ISNULL(EnEspera, 0) = 0 AND ISNULL(Anulado, 0) = 0;
 SELECT CodFPago, FormadePago, SUM(Monto) AS Monto, SUM(MontoUSD) AS MontoUSD FROM NORVALOR_COBROSLINE l
 WHERE Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal) AND CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IDSucursal)
     AND EXISTS (SELECT 1 FROM NORVALOR_COBROSHDR h WHERE h.NroCobro = l.NroCobro AND h.CodCaja = l.CodCaja AND h.Hora BETWEEN @HoraInicio AND @HoraFinal)
@@ -110,8 +110,8 @@ WHERE Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal) AND Comenta
     AND EXISTS (SELECT 1 FROM NORVALOR_COBROSHDR h WHERE h.NroCobro = l.NroCobro AND h.CodCaja = l.CodCaja AND h.Hora BETWEEN @HoraInicio AND @HoraFinal)
 GO
 CREATE PROCEDURE PORTAL_INTERFAZ_INVENTARIO @FechaInicio DATETIME, @FechaFinal DATETIME AS
-SELECT CodArticulo, Descripcion, SUM(Cantidad) AS Cantidad FROM NORVALOR_FACTURALINE
-WHERE FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFinal)
+SELECT CodArticulo, Descripcion, SUM(Cantidad) AS Cantidad FROM NORVALOR_FACTURALINE l
+WHERE FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFinal) AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)
 GROUP BY CodArticulo, Descripcion ORDER BY SUM(Cantidad) DESC, CodArticulo
 GO
 CREATE PROCEDURE PORTAL_INTERFAZ_INVENTARIO_POR_GRUPO @FechaInicio DATETIME, @FechaFinal DATETIME, @IdSucursal NVARCHAR(50),
@@ -119,14 +119,14 @@ CREATE PROCEDURE PORTAL_INTERFAZ_INVENTARIO_POR_GRUPO @FechaInicio DATETIME, @Fe
 SELECT TOP (@Rango) l.CodArticulo, l.Descripcion, SUM(l.Cantidad) AS Cantidad
 FROM NORVALOR_FACTURALINE l JOIN NORVALOR_SAP_ARTICULO a ON a.CodArticulo = l.CodArticulo
 WHERE l.FechaFactura >= @FechaInicio AND l.FechaFactura < DATEADD(day, 1, @FechaFinal) AND a.GrpArticulo = @IdGrupo
-    AND l.CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IdSucursal)
+    AND l.CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IdSucursal) AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)
 GROUP BY l.CodArticulo, l.Descripcion ORDER BY SUM(l.Cantidad) DESC, l.CodArticulo
 GO
 CREATE PROCEDURE PORTAL_INTERFAZ_INICIO_POR_CAJA @FechaInicio DATETIME, @FechaFinal DATETIME, @CodigoCaja NVARCHAR(50),
     @IDSucursal NVARCHAR(50), @HoraInicio NVARCHAR(20), @HoraFinal NVARCHAR(20) AS
 SELECT CodCaja, COUNT(*) AS CantidadFacturas, ISNULL(SUM(Total), 0) AS TotalVentas FROM NORVALOR_FACTURAHDR
 WHERE CodCaja = @CodigoCaja AND FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFinal) AND CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IDSucursal)
-    AND Hora BETWEEN @HoraInicio AND @HoraFinal
+    AND Hora BETWEEN @HoraInicio AND @HoraFinal AND ISNULL(EnEspera, 0) = 0 AND ISNULL(Anulado, 0) = 0
 GROUP BY CodCaja;
 SELECT CodFPago, FormadePago, SUM(Monto) AS Monto, SUM(MontoUSD) AS MontoUSD FROM NORVALOR_COBROSLINE l
 WHERE CodCaja = @CodigoCaja AND Fecha >= @FechaInicio AND Fecha < DATEADD(day, 1, @FechaFinal) AND CodCaja IN (SELECT CodCaja FROM NORVALOR_CAJA_CONSOLIDADO WHERE IDSucursal = @IDSucursal)

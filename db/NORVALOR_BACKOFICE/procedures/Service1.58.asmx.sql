@@ -84,8 +84,8 @@ UPDATE NORVALOR_FACTURAHDR SET Comprobante = @Comprobante WHERE NumFactura = @Nu
 GO
 CREATE PROCEDURE NORVALOR_GetListadoMovimientosServicios @FechaInicio DATE, @FechaFin DATE AS
 SELECT NumFactura, FechaFactura, CodCaja, CodArticulo, Descripcion, Cantidad, Precio, TotalLinea, CodTecnico, NomTecnico
-FROM NORVALOR_FACTURALINE
-WHERE FechaFactura >= @FechaInicio AND FechaFactura <= @FechaFin AND ISNULL(CodTecnico, 0) <> 0
+FROM NORVALOR_FACTURALINE l
+WHERE FechaFactura >= @FechaInicio AND FechaFactura <= @FechaFin AND ISNULL(CodTecnico, 0) <> 0 AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)
 ORDER BY FechaFactura, NumFactura, NumLineas
 GO
 CREATE PROCEDURE NORVALOR_GRUPO_ARTICULO_SelectAllBusqueda AS

@@ -57,7 +57,7 @@ GROUP BY NombreBanco, FormadePago ORDER BY NombreBanco, FormadePago
 GO
 CREATE PROCEDURE sp_NORVALOR_VentasDiarias @FechaInicio DATETIME, @FechaFin DATETIME AS
 SELECT CodCaja, COUNT(*) AS Facturas, SUM(Total) AS Total FROM NORVALOR_FACTURAHDR
-WHERE FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFin)
+WHERE FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFin) AND ISNULL(EnEspera, 0) = 0
 GROUP BY CodCaja ORDER BY CodCaja
 GO
 CREATE PROCEDURE sp_NORVALOR_GetExistenciaPOS @CodArticulo NVARCHAR(50), @CodigoAlmacen NVARCHAR(50) AS

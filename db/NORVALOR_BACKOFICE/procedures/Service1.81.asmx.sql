@@ -88,7 +88,7 @@ CREATE PROCEDURE VENTASGLOBALPORTIENDA @FechaInicio DATE, @FechaFinal DATE AS
 SELECT COUNT(*) AS CantidadFacturas, ISNULL(SUM(SubTotal), 0) AS SubTotal, ISNULL(SUM(MontoImpuesto), 0) AS MontoImpuesto,
     ISNULL(SUM(Total), 0) AS Total
 FROM NORVALOR_FACTURAHDR
-WHERE CAST(FechaFactura AS DATE) BETWEEN @FechaInicio AND @FechaFinal AND ISNULL(Anulado, 0) = 0
+WHERE CAST(FechaFactura AS DATE) BETWEEN @FechaInicio AND @FechaFinal AND ISNULL(Anulado, 0) = 0 AND ISNULL(EnEspera, 0) = 0
 GO
 CREATE PROCEDURE VENTAS_GLOBAL_POR_FORMAPAGO @FechaInicio DATE, @FechaFinal DATE AS
 SELECT CodFPago, FormadePago, SUM(Monto) AS Monto, SUM(MontoUSD) AS MontoUSD FROM NORVALOR_COBROSLINE
@@ -97,24 +97,24 @@ GROUP BY CodFPago, FormadePago ORDER BY CodFPago
 GO
 CREATE PROCEDURE VENTAS_GLOBALES_BS_POR_CAJA @FechaInicio DATE, @FechaFinal DATE AS
 SELECT CodCaja, COUNT(*) AS CantidadFacturas, SUM(Total) AS Total FROM NORVALOR_FACTURAHDR
-WHERE CAST(FechaFactura AS DATE) BETWEEN @FechaInicio AND @FechaFinal AND ISNULL(Anulado, 0) = 0
+WHERE CAST(FechaFactura AS DATE) BETWEEN @FechaInicio AND @FechaFinal AND ISNULL(Anulado, 0) = 0 AND ISNULL(EnEspera, 0) = 0
 GROUP BY CodCaja ORDER BY CodCaja
 GO
 CREATE PROCEDURE VENTAS_GLOBALES_USD_POR_CAJA @FechaInicio DATE, @FechaFinal DATE AS
 SELECT CodCaja, COUNT(*) AS CantidadFacturas, SUM(CASE WHEN TasaUSD > 0 THEN Total / TasaUSD ELSE 0 END) AS TotalUSD
 FROM NORVALOR_FACTURAHDR
-WHERE CAST(FechaFactura AS DATE) BETWEEN @FechaInicio AND @FechaFinal AND ISNULL(Anulado, 0) = 0
+WHERE CAST(FechaFactura AS DATE) BETWEEN @FechaInicio AND @FechaFinal AND ISNULL(Anulado, 0) = 0 AND ISNULL(EnEspera, 0) = 0
 GROUP BY CodCaja ORDER BY CodCaja
 GO
 CREATE PROCEDURE CANTIDAD_ARTIC_VENDIDOS_GLOBAL @FechaInicio DATE, @FechaFinal DATE AS
-SELECT CodArticulo, Descripcion, SUM(Cantidad) AS Cantidad, SUM(TotalLinea) AS Total FROM NORVALOR_FACTURALINE
-WHERE CAST(FechaFactura AS DATE) BETWEEN @FechaInicio AND @FechaFinal
+SELECT CodArticulo, Descripcion, SUM(Cantidad) AS Cantidad, SUM(TotalLinea) AS Total FROM NORVALOR_FACTURALINE l
+WHERE CAST(FechaFactura AS DATE) BETWEEN @FechaInicio AND @FechaFinal AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)
 GROUP BY CodArticulo, Descripcion ORDER BY CodArticulo
 GO
 CREATE PROCEDURE UNIDADES_VENDIDAS_POR_GRUPO @FechaInicio DATE, @FechaFinal DATE AS
 SELECT a.GrpArticulo AS CodGrpArt, g.Descripcion, SUM(l.Cantidad) AS Cantidad FROM NORVALOR_FACTURALINE l
 INNER JOIN NORVALOR_SAP_ARTICULO a ON a.CodArticulo = l.CodArticulo
 LEFT JOIN NORVALOR_GRUPOARTICULO g ON g.CodGrpArt = a.GrpArticulo
-WHERE CAST(l.FechaFactura AS DATE) BETWEEN @FechaInicio AND @FechaFinal
+WHERE CAST(l.FechaFactura AS DATE) BETWEEN @FechaInicio AND @FechaFinal AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)
 GROUP BY a.GrpArticulo, g.Descripcion ORDER BY a.GrpArticulo
 GO

@@ -3,7 +3,7 @@ SELECT a.Categoria AS CodCategoria, c.Descripcion AS Categoria, SUM(l.Cantidad) 
 FROM NORVALOR_FACTURALINE l
 INNER JOIN NORVALOR_SAP_ARTICULO a ON a.CodArticulo = l.CodArticulo
 LEFT JOIN NORVALOR_CATEGORIAS c ON c.Codigo = a.Categoria
-WHERE ISNULL(l.Devolucion, 0) = 0 AND CAST(l.FechaFactura AS DATE) BETWEEN @FechaInicio AND @FechaFinal
+WHERE ISNULL(l.Devolucion, 0) = 0 AND CAST(l.FechaFactura AS DATE) BETWEEN @FechaInicio AND @FechaFinal AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)
 GROUP BY a.Categoria, c.Descripcion
 ORDER BY a.Categoria
 GO
@@ -13,7 +13,7 @@ SELECT l.CodArticulo, a.NomArticulo,
     SUM(CASE WHEN l.Devolucion = 1 THEN l.Cantidad ELSE 0 END) AS Devueltas
 FROM NORVALOR_FACTURALINE l
 LEFT JOIN NORVALOR_SAP_ARTICULO a ON a.CodArticulo = l.CodArticulo
-WHERE CAST(l.FechaFactura AS DATE) BETWEEN @FechaInicio AND @FechaFinal
+WHERE CAST(l.FechaFactura AS DATE) BETWEEN @FechaInicio AND @FechaFinal AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)
 GROUP BY l.CodArticulo, a.NomArticulo
 ORDER BY Vendidas DESC, l.CodArticulo
 GO

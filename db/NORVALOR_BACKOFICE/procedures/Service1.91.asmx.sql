@@ -37,7 +37,7 @@ SELECT 'FACTURA' AS TipoDoc, NumFactura AS NumDocumento, FechaFactura AS Fecha, 
     CASE WHEN @Moneda = 'USD' AND TasaUSD > 0 THEN Total / TasaUSD ELSE Total END AS Total
 FROM NORVALOR_FACTURAHDR
 WHERE FechaFactura >= @FechaDesde AND FechaFactura < DATEADD(day, 1, @FechaHasta)
-    AND (ISNULL(@CodCaja, '') = '' OR CodCaja = @CodCaja) AND ISNULL(@Tipo, '') <> 'NC'
+    AND (ISNULL(@CodCaja, '') = '' OR CodCaja = @CodCaja) AND ISNULL(@Tipo, '') <> 'NC' AND ISNULL(EnEspera, 0) = 0
 UNION ALL
 SELECT 'NC', NumNota, FechaNota, CodCaja, CodApertura, CodCliente, NomCliente,
     0 - CASE WHEN @Moneda = 'USD' AND TasaUSD > 0 THEN SubTotal / TasaUSD ELSE SubTotal END,
@@ -71,7 +71,7 @@ ORDER BY l.NumLineas
 GO
 CREATE PROCEDURE sp_NORVALOR_FACTURA_LISTADODESCUENTO @CodCaja NVARCHAR(50) = NULL, @FechaInicio DATETIME, @FechaFin DATETIME AS
 SELECT CodCaja, COUNT(*) AS Facturas, SUM(MontoDescuento) AS MontoDescuento, SUM(Total) AS Total FROM NORVALOR_FACTURAHDR
-WHERE FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFin) AND MontoDescuento > 0
+WHERE FechaFactura >= @FechaInicio AND FechaFactura < DATEADD(day, 1, @FechaFin) AND MontoDescuento > 0 AND ISNULL(EnEspera, 0) = 0
     AND (ISNULL(@CodCaja, '') = '' OR CodCaja = @CodCaja)
 GROUP BY CodCaja ORDER BY CodCaja
 GO
@@ -80,7 +80,7 @@ SELECT h.NumFactura, h.FechaFactura, h.CodCaja, h.CodCliente, h.NomCliente, l.Nu
     l.Cantidad, l.Precio, l.MontoDescuento, l.MontoImpuesto, l.TotalLinea
 FROM NORVALOR_FACTURAHDR h JOIN NORVALOR_FACTURALINE l ON l.NumFactura = h.NumFactura AND l.CodCaja = h.CodCaja
 WHERE h.FechaFactura >= @FechaDesde AND h.FechaFactura < DATEADD(day, 1, @FechaHasta)
-    AND (ISNULL(@CodCaja, '') = '' OR h.CodCaja = @CodCaja)
+    AND (ISNULL(@CodCaja, '') = '' OR h.CodCaja = @CodCaja) AND ISNULL(h.EnEspera, 0) = 0
 ORDER BY h.FechaFactura, h.NumFactura, l.NumLineas
 GO
 CREATE PROCEDURE sp_NORVALOR_INFORME_VentasConDescuento @FechaDesde DATETIME, @FechaHasta DATETIME, @CodCaja NVARCHAR(50) = NULL, @TipoDescuento NVARCHAR(50) = NULL, @Moneda NVARCHAR(50) = NULL AS
@@ -88,7 +88,7 @@ SELECT NumFactura, FechaFactura, CodCaja, CodApertura, CodCliente, NomCliente, T
     CASE WHEN @Moneda = 'USD' AND TasaUSD > 0 THEN MontoDescuento / TasaUSD ELSE MontoDescuento END AS MontoDescuento,
     CASE WHEN @Moneda = 'USD' AND TasaUSD > 0 THEN Total / TasaUSD ELSE Total END AS Total
 FROM NORVALOR_FACTURAHDR
-WHERE FechaFactura >= @FechaDesde AND FechaFactura < DATEADD(day, 1, @FechaHasta) AND MontoDescuento > 0
+WHERE FechaFactura >= @FechaDesde AND FechaFactura < DATEADD(day, 1, @FechaHasta) AND MontoDescuento > 0 AND ISNULL(EnEspera, 0) = 0
     AND (ISNULL(@CodCaja, '') = '' OR CodCaja = @CodCaja)
     AND (ISNULL(@TipoDescuento, '') = '' OR TipoDescuento = @TipoDescuento)
 ORDER BY FechaFactura, NumFactura
@@ -104,7 +104,7 @@ SELECT TOP (@Rango) l.CodArticulo, MAX(l.Descripcion) AS Descripcion, SUM(l.Cant
 FROM NORVALOR_FACTURALINE l LEFT JOIN NORVALOR_SAP_ARTICULO a ON a.CodArticulo = l.CodArticulo
 WHERE l.FechaFactura >= @FechaInicio AND l.FechaFactura < DATEADD(day, 1, @FechaFin)
     AND (ISNULL(@GrpArticulo, '') = '' OR a.GrpArticulo = @GrpArticulo)
-    AND (ISNULL(@Categoria, '') = '' OR a.Categoria = @Categoria)
+    AND (ISNULL(@Categoria, '') = '' OR a.Categoria = @Categoria) AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)
 GROUP BY l.CodArticulo
 ORDER BY CASE WHEN @Orden = 'ASC' THEN SUM(l.Cantidad) ELSE 0 - SUM(l.Cantidad) END, l.CodArticulo
 GO

@@ -119,15 +119,15 @@ GO
 CREATE PROCEDURE REPORTE_LibroDeInventario @FechaInicio DATE, @FechaFin DATE, @CodAlmacen NVARCHAR(50) AS
 SELECT e.CodArticulo, a.NomArticulo, e.CodigoAlmacen,
     e.Existencia + ISNULL((SELECT SUM(l.Cantidad) FROM NORVALOR_FACTURALINE l WHERE l.CodArticulo = e.CodArticulo AND l.CodigoAlmacen = e.CodigoAlmacen
-        AND l.FechaFactura >= @FechaInicio), 0)
+        AND l.FechaFactura >= @FechaInicio AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)), 0)
         - ISNULL((SELECT SUM(n.Cantidad) FROM NORVALOR_NCREDITOLINE n WHERE n.CodArticulo = e.CodArticulo AND n.CodigoAlmacen = e.CodigoAlmacen
         AND n.FechaNota >= @FechaInicio), 0) AS ExistenciaInicial,
     ISNULL((SELECT SUM(n.Cantidad) FROM NORVALOR_NCREDITOLINE n WHERE n.CodArticulo = e.CodArticulo AND n.CodigoAlmacen = e.CodigoAlmacen
         AND n.FechaNota >= @FechaInicio AND n.FechaNota < DATEADD(day, 1, @FechaFin)), 0) AS Entradas,
     ISNULL((SELECT SUM(l.Cantidad) FROM NORVALOR_FACTURALINE l WHERE l.CodArticulo = e.CodArticulo AND l.CodigoAlmacen = e.CodigoAlmacen
-        AND l.FechaFactura >= @FechaInicio AND l.FechaFactura < DATEADD(day, 1, @FechaFin)), 0) AS Salidas,
+        AND l.FechaFactura >= @FechaInicio AND l.FechaFactura < DATEADD(day, 1, @FechaFin) AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)), 0) AS Salidas,
     e.Existencia + ISNULL((SELECT SUM(l.Cantidad) FROM NORVALOR_FACTURALINE l WHERE l.CodArticulo = e.CodArticulo AND l.CodigoAlmacen = e.CodigoAlmacen
-        AND l.FechaFactura >= DATEADD(day, 1, @FechaFin)), 0)
+        AND l.FechaFactura >= DATEADD(day, 1, @FechaFin) AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)), 0)
         - ISNULL((SELECT SUM(n.Cantidad) FROM NORVALOR_NCREDITOLINE n WHERE n.CodArticulo = e.CodArticulo AND n.CodigoAlmacen = e.CodigoAlmacen
         AND n.FechaNota >= DATEADD(day, 1, @FechaFin)), 0) AS ExistenciaFinal
 FROM NORVALOR_EXISTENCIA e LEFT JOIN NORVALOR_SAP_ARTICULO a ON a.CodArticulo = e.CodArticulo
@@ -136,7 +136,7 @@ GO
 CREATE PROCEDURE REPORTE_LibroDeInventario_ByFechasSelected @FechaInicio DATE, @FechaFin DATE, @CodAlmacen NVARCHAR(50) AS
 SELECT e.CodArticulo, a.NomArticulo, e.CodigoAlmacen, e.Existencia AS ExistenciaActual,
     ISNULL((SELECT SUM(l.Cantidad) FROM NORVALOR_FACTURALINE l WHERE l.CodArticulo = e.CodArticulo AND l.CodigoAlmacen = e.CodigoAlmacen
-        AND l.FechaFactura >= @FechaInicio AND l.FechaFactura < DATEADD(day, 1, @FechaFin)
+        AND l.FechaFactura >= @FechaInicio AND l.FechaFactura < DATEADD(day, 1, @FechaFin) AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)
         AND EXISTS (SELECT 1 FROM NORVALOR_PARAMETRIZACION_LIBROVENTA p WHERE p.CodCaja = l.CodCaja AND p.Marcado = 1
             AND p.Fecha >= CAST(l.FechaFactura AS DATE) AND p.Fecha < DATEADD(day, 1, CAST(l.FechaFactura AS DATE)))), 0) AS Salidas
 FROM NORVALOR_EXISTENCIA e LEFT JOIN NORVALOR_SAP_ARTICULO a ON a.CodArticulo = e.CodArticulo
@@ -144,17 +144,17 @@ WHERE e.CodigoAlmacen = @CodAlmacen ORDER BY e.CodArticulo
 GO
 CREATE PROCEDURE NORVALOR_SAP_ARTICULOS_Select_ArticulosSinMovimientoEstructura @FechaInicio DATETIME, @FechaFinal DATETIME, @GrpArticulo NVARCHAR(50) AS
 SELECT a.GrpArticulo, a.NomGrpArticulo, a.CodArticulo, a.NomArticulo, a.Existencia,
-    (SELECT MAX(l.FechaFactura) FROM NORVALOR_FACTURALINE l WHERE l.CodArticulo = a.CodArticulo) AS UltimaVenta
+    (SELECT MAX(l.FechaFactura) FROM NORVALOR_FACTURALINE l WHERE l.CodArticulo = a.CodArticulo AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)) AS UltimaVenta
 FROM NORVALOR_SAP_ARTICULO a
 WHERE (ISNULL(@GrpArticulo, '') = '' OR a.GrpArticulo = @GrpArticulo)
-    AND NOT EXISTS (SELECT 1 FROM NORVALOR_FACTURALINE l WHERE l.CodArticulo = a.CodArticulo AND l.FechaFactura >= @FechaInicio AND l.FechaFactura < DATEADD(day, 1, @FechaFinal))
+    AND NOT EXISTS (SELECT 1 FROM NORVALOR_FACTURALINE l WHERE l.CodArticulo = a.CodArticulo AND l.FechaFactura >= @FechaInicio AND l.FechaFactura < DATEADD(day, 1, @FechaFinal) AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0))
 ORDER BY a.GrpArticulo, a.CodArticulo
 GO
 CREATE PROCEDURE NORVALOR_SAP_ARTICULOS_Select_ArticulosSinMovimiento @FechaInicio DATETIME, @FechaFinal DATETIME, @GrpArticulo NVARCHAR(50), @Categoria NVARCHAR(50) AS
 SELECT a.CodArticulo, a.NomArticulo, a.GrpArticulo, a.Categoria, a.Existencia,
-    (SELECT MAX(l.FechaFactura) FROM NORVALOR_FACTURALINE l WHERE l.CodArticulo = a.CodArticulo) AS UltimaVenta
+    (SELECT MAX(l.FechaFactura) FROM NORVALOR_FACTURALINE l WHERE l.CodArticulo = a.CodArticulo AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0)) AS UltimaVenta
 FROM NORVALOR_SAP_ARTICULO a
 WHERE (ISNULL(@GrpArticulo, '') = '' OR a.GrpArticulo = @GrpArticulo) AND (ISNULL(@Categoria, '') = '' OR a.Categoria = @Categoria)
-    AND NOT EXISTS (SELECT 1 FROM NORVALOR_FACTURALINE l WHERE l.CodArticulo = a.CodArticulo AND l.FechaFactura >= @FechaInicio AND l.FechaFactura < DATEADD(day, 1, @FechaFinal))
+    AND NOT EXISTS (SELECT 1 FROM NORVALOR_FACTURALINE l WHERE l.CodArticulo = a.CodArticulo AND l.FechaFactura >= @FechaInicio AND l.FechaFactura < DATEADD(day, 1, @FechaFinal) AND EXISTS (SELECT 1 FROM NORVALOR_FACTURAHDR h WHERE h.NumFactura = l.NumFactura AND h.CodCaja = l.CodCaja AND ISNULL(h.EnEspera, 0) = 0))
 ORDER BY a.CodArticulo
 GO
