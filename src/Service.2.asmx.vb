@@ -194,6 +194,8 @@ Partial Public Class Service1
             ' Inside a Catch block the VB Err object reflects the caught exception. The client
             ' gets its description as the return value instead of a SOAP fault.
             Return Err.Description
+        Finally
+            conNORVALORBackOffice.Close()
         End Try
 
 
@@ -241,6 +243,8 @@ Partial Public Class Service1
             ' Unlike the closing method, this returns ex.Message directly. Both paths yield the
             ' exception text as a plain string.
             Return ex.Message
+        Finally
+            connection.Dispose()
         End Try
 
     End Function
