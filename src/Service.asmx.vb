@@ -18,6 +18,7 @@ Partial Public Class Service1
     ''' </summary>
     <WebMethod(Description:="Envia Nota de credito al POS")>
     Public Function CreateUpdateNotaCreditoConsolidado(NotaCredito As DataSet, IDSucursal As String, Sucursal As String) As String
+        Dim Cnx As New SqlConnection
         Try
 
 
@@ -32,7 +33,6 @@ Partial Public Class Service1
 
             Dim StrSQL As String
 
-            Dim Cnx As New SqlConnection
             Dim Cmm As New SqlCommand
 
             Cnx.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
@@ -392,6 +392,7 @@ Partial Public Class Service1
             ' Err.Description holds the message of the exception caught just above. The caller
             ' receives a plain Exception with that text only; the original exception type and
             ' stack trace are not passed on.
+            Cnx.Dispose()
             Throw New System.Exception(Err.Description)
         End Try
 
