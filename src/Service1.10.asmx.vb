@@ -208,6 +208,7 @@ Partial Public Class Service1
                             sqlcmd1.CommandType = CommandType.StoredProcedure
                             sqlcmd1.ExecuteNonQuery()
                         Catch ex As Exception
+                            Estatus &= "Fila " & item & ": " & ex.Message & vbCrLf
                         End Try
                     Next
                     sqlcmd1.Connection.Close()
@@ -215,9 +216,11 @@ Partial Public Class Service1
                     dts1.Tables.Clear()
 
                 Catch ex As Exception
+                    Estatus &= ex.Message & vbCrLf
                 End Try
             End If
         End If
+        If Estatus <> "" Then Return Estatus
         Return "SUCCESSFULL"
     End Function
 
@@ -264,6 +267,7 @@ Partial Public Class Service1
                 cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
                 sqlCmd.Connection = cn
                 sqlCmd.Connection.Open()
+                Try
                 For item As Decimal = 0 To Datos.Tables(0).Rows.Count - 1
                     sqlCmd.Parameters.Clear()
                     sqlCmd.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(item).Item("itemcode")
@@ -277,6 +281,9 @@ Partial Public Class Service1
                     sqlCmd.ExecuteNonQuery()
 
                 Next
+                Finally
+                    sqlCmd.Connection.Close()
+                End Try
             End If
         End If
         If sqlCmd.Connection IsNot Nothing Then
