@@ -25,6 +25,7 @@ Partial Public Class Service1 : Inherits System.Web.Services.WebService
             SQLComando.Connection = sqlConexion
 
             SQLComando.Connection.Open()
+            SQLComando.Transaction = sqlConexion.BeginTransaction()
 
             SQLComando.Parameters.Add("@NroVale", SqlDbType.NVarChar)
             SQLComando.Parameters.Add("@TipoTransaccion", SqlDbType.NVarChar)
@@ -101,7 +102,7 @@ Partial Public Class Service1 : Inherits System.Web.Services.WebService
                     SQLComando.Parameters("@Monto").Value = datos.Tables("LINE").Rows(i)("Monto")
                     SQLComando.Parameters("@TipoMoneda").Value = datos.Tables("LINE").Rows(i)("TipoMoneda")
                     SQLComando.Parameters("@FechaTransaccion").Value = DateTime.Today
-                    SQLComando.Parameters("@CodCtaSAP").Value = datos.Tables("LINE").Rows(0)("CodCtaSAP")
+                    SQLComando.Parameters("@CodCtaSAP").Value = datos.Tables("LINE").Rows(i)("CodCtaSAP")
                     SQLComando.Parameters("@EnviadoASAP").Value = 0
                     SQLComando.Parameters("@TasaUSD").Value = datos.Tables(0).Rows(0)("TasaUSD")
                     SQLComando.Parameters("@TasaEUR").Value = datos.Tables(0).Rows(0)("TasaEUR")
@@ -112,12 +113,15 @@ Partial Public Class Service1 : Inherits System.Web.Services.WebService
                 End If
             Next
 
+            SQLComando.Transaction.Commit()
             SQLComando.Connection.Close()
             SQLComando.Connection.Dispose()
             existe = "SUCCESSFULL"
 
         Catch ex As Exception
             existe = ex.Message
+        Finally
+            sqlConexion.Dispose()
         End Try
 
         Return existe
@@ -245,7 +249,11 @@ Partial Public Class Service1 : Inherits System.Web.Services.WebService
             SQLComando.CommandType = CommandType.StoredProcedure
             SQLComando.CommandText = "NORVALOR_INSERTAR_VALES_FACTURAS"
 
-            DeleteValesFactura(NroVale)
+            SQLComando.Transaction = sqlConexion.BeginTransaction()
+            Dim cmdBorrar As New SqlCommand("sp_NORVALOR_VALES_FACTURAS_DeleteRow", sqlConexion, SQLComando.Transaction)
+            cmdBorrar.CommandType = CommandType.StoredProcedure
+            cmdBorrar.Parameters.Add("@NroVale", SqlDbType.NVarChar).Value = NroVale
+            cmdBorrar.ExecuteNonQuery()
             For i = 0 To datos.Tables(0).Rows.Count() - 1
                 If datos.Tables(0).Rows(i).RowState <> DataRowState.Deleted Then
                     SQLComando.Parameters("@NroVale").Value = datos.Tables(0).Rows(i)("NroVale")
@@ -274,12 +282,15 @@ Partial Public Class Service1 : Inherits System.Web.Services.WebService
                 End If
             Next
 
+            SQLComando.Transaction.Commit()
             SQLComando.Connection.Close()
             SQLComando.Connection.Dispose()
             existe = "SUCCESSFULL"
 
         Catch ex As Exception
             existe = ex.Message
+        Finally
+            sqlConexion.Dispose()
         End Try
 
         Return existe
@@ -311,6 +322,8 @@ Partial Public Class Service1 : Inherits System.Web.Services.WebService
 
         Catch ex As Exception
             resp = "UNSUCCESSFULL " & ex.ToString()
+        Finally
+            sqlConexion.Dispose()
         End Try
 
         Return resp
@@ -319,9 +332,9 @@ Partial Public Class Service1 : Inherits System.Web.Services.WebService
     <WebMethod(Description:="Elimina un Registro del Dataset de Vales Factura")>
     Public Function DeleteValesFactura(NroVale As String) As String
         Dim respuesta As String
+        Dim sqlConexion As New SqlConnection
 
         Try
-            Dim sqlConexion As New SqlConnection
             Dim sqlComando As New SqlCommand
             sqlConexion.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             sqlComando.Connection = sqlConexion
@@ -345,6 +358,8 @@ Partial Public Class Service1 : Inherits System.Web.Services.WebService
             End If
         Catch ex As Exception
             respuesta = ex.Message
+        Finally
+            sqlConexion.Dispose()
         End Try
         Return respuesta
     End Function
