@@ -22,6 +22,7 @@ Partial Public Class Service1
                                            ByVal idcajaoperativa As String, ByVal nomcajaoperativa As String, ByVal TasaUSD As Decimal, ByVal TasaEUR As Decimal, ByVal TasaCOP As Decimal, ByVal CodigoVendedorPOS As String, ByVal NombreVendedorPOS As String) As String
         Dim _SqlConnection1 As New SqlConnection
         Dim BackofficeCommand As New SqlCommand
+        Dim Transaccion As SqlTransaction = Nothing
         Try
             _SqlConnection1.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             BackofficeCommand.Connection = _SqlConnection1
@@ -29,6 +30,8 @@ Partial Public Class Service1
             BackofficeCommand.CommandType = CommandType.StoredProcedure
 
             BackofficeCommand.Connection.Open()
+            Transaccion = BackofficeCommand.Connection.BeginTransaction()
+            BackofficeCommand.Transaction = Transaccion
 
             BackofficeCommand.Parameters.Add("@NroPase", SqlDbType.NVarChar).Value = Numero
             BackofficeCommand.Parameters.Add("@CodApertura", SqlDbType.NVarChar).Value = CodApertura
@@ -94,15 +97,19 @@ Partial Public Class Service1
                     BackofficeCommand.Parameters("@NombreVendedorPOS").Value = NombreVendedorPOS
                     BackofficeCommand.ExecuteNonQuery()
                 Catch ex As Exception
+                    Transaccion.Rollback()
                     Return "UNSUCCESSFULL"
                 End Try
             Next
+            Transaccion.Commit()
             Return "SUCCESSFULL"
 
 
         Catch ex As Exception
             Return "UNSUCCESSFULL"
         Finally
+            _SqlConnection1.Close()
+            _SqlConnection1.Dispose()
 
 
 
@@ -176,7 +183,8 @@ Partial Public Class Service1
             Return ex.Message
 
         Finally
-
+            _SqlConnection1.Close()
+            _SqlConnection1.Dispose()
 
         End Try
 
@@ -231,7 +239,8 @@ Partial Public Class Service1
             Return ex.Message
 
         Finally
-
+            _SqlConnection1.Close()
+            _SqlConnection1.Dispose()
 
         End Try
 
@@ -289,7 +298,8 @@ Partial Public Class Service1
             Return ex.Message
 
         Finally
-
+            _SqlConnection1.Close()
+            _SqlConnection1.Dispose()
 
         End Try
 
