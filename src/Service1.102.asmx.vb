@@ -35,6 +35,7 @@ Partial Public Class Service1
         Dim DBcodercombo As String
         Try
             DBcodercombo = "borrar lineas"
+            dbcommandPOS.Transaction = dbconnectionPOS.BeginTransaction()
             'borrar lineas
             dbcommandPOS.Parameters.Add("@CodCombo", SqlDbType.NVarChar)
             dbcommandPOS.Parameters("@CodCombo").Value = Combos.Tables(0).Rows(0).Item("CodCombo")
@@ -122,7 +123,7 @@ Partial Public Class Service1
 
             For ia = 0 To Combos.Tables(3).Rows.Count - 1
                 Dim CodListaArtAlt As String
-                CodListaArtAlt = CStr(Combos.Tables(3).Rows(ia).Item("CodListaArtAlt"))
+                CodListaArtAlt = CStr(Combos.Tables(3).Rows(ia).Item("CodListaArtAlt", If(Combos.Tables(3).Rows(ia).RowState = DataRowState.Deleted, DataRowVersion.Original, DataRowVersion.Default)))
 
                 dbcommandPOS.Parameters.Add("@CodListaArtAlt", SqlDbType.NVarChar).Value = CodListaArtAlt
                 dbcommandPOS.CommandText = "NORVALOR_BORRAR_COMBO_ARTICULOSALTERNATIVOS"
@@ -159,6 +160,7 @@ Partial Public Class Service1
             Next
 
 
+            Dim Filas As Integer = 0
             Try
                 dbcommandPOS.Parameters.Clear()
                 DBcodercombo = "Crear articulo cabecera"
@@ -233,7 +235,7 @@ Partial Public Class Service1
                 dbcommandPOS.Parameters.Add("@FactorUMCompra", SqlDbType.Decimal).Value = 1
                 dbcommandPOS.Parameters.Add("@CodMoneda", SqlDbType.NVarChar).Value = "USD"
 
-                dbcommandPOS.ExecuteNonQuery()
+                Filas = dbcommandPOS.ExecuteNonQuery()
             Catch ex As Exception
                 Return ex.Message & " " & DBcodercombo
             End Try
@@ -257,10 +259,11 @@ Partial Public Class Service1
                     dbcommandPOS.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = "SA"
                     dbcommandPOS.Parameters.Add("@PorExistencia", SqlDbType.Bit).Value = Combos.Tables(0).Rows(0).Item("PorExistencia")
 
-                    dbcommandPOS.ExecuteNonQuery()
+                    Filas = dbcommandPOS.ExecuteNonQuery()
                 Next
 
-                If dbcommandPOS.ExecuteNonQuery > 0 Then
+                dbcommandPOS.Transaction.Commit()
+                If Filas > 0 Then
                     Return "SUCCESSFULL"
                 Else
                     Return "UNSUCCESSFULL"
@@ -273,6 +276,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message & " " & DBcodercombo
+        Finally
+            dbconnectionPOS.Close()
+            dbconnectionPOS.Dispose()
         End Try
 
     End Function
@@ -319,6 +325,7 @@ Partial Public Class Service1
 
         dbcommandPOS.Connection.Open()
 
+        Try
         If dbcommandPOS.ExecuteNonQuery > 0 Then
             dbcommandPOS.Connection.Close()
             dbcommandPOS.Connection.Dispose()
@@ -328,6 +335,10 @@ Partial Public Class Service1
             dbcommandPOS.Connection.Dispose()
             Return "UNSUCCESSFULL"
         End If
+        Finally
+            dbcommandPOS.Connection.Close()
+            dbcommandPOS.Connection.Dispose()
+        End Try
 
     End Function
     <WebMethod(Description:="recibe el codigo para devolver la linea")>
