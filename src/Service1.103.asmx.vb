@@ -48,6 +48,7 @@ Partial Public Class Service1
 
 
         Catch ex As Exception
+            cn.Dispose()
             Return ex.Message
         End Try
 
@@ -284,12 +285,15 @@ Partial Public Class Service1
         Dim cn As New SqlConnection
         Dim cmd As New SqlCommand
         Dim mensaje As String
+        Dim tran As SqlTransaction = Nothing
 
         Try
 
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cmd.Connection = cn
             cmd.Connection.Open()
+            tran = cn.BeginTransaction()
+            cmd.Transaction = tran
 
             mensaje = "PROMOCION HDR"
 
@@ -422,12 +426,15 @@ Partial Public Class Service1
                 End If
             End If
 
+            tran.Commit()
             cmd.Connection.Close()
             cmd.Connection.Dispose()
 
 
             Return "SUCCESSFULL"
         Catch ex As Exception
+            If tran IsNot Nothing AndAlso tran.Connection IsNot Nothing Then tran.Rollback()
+            cn.Dispose()
             Return ex.Message & " " & mensaje
         End Try
 
