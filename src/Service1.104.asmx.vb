@@ -176,6 +176,7 @@ Public Function GetGrupoPromocionSelectAllByCodigo(ByVal Codigo As String) As Da
             conn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString      'Aqui Defino El Origen de los Datos SQL
             cmd.Connection = conn                           'Aqui se Ejecuta la Conexion
             cmd.Connection.Open()
+            cmd.Transaction = conn.BeginTransaction()
             Paso = "GRUPOPROMOCION HDR"
             cmd.CommandText = "NORVALOR_GRUPOPROMOCIONHDR_InsertOrUpdate"        'Insert Procedimiento
             cmd.CommandType = CommandType.StoredProcedure
@@ -189,9 +190,8 @@ Public Function GetGrupoPromocionSelectAllByCodigo(ByVal Codigo As String) As Da
             cmd.Parameters.Add("@CodComposicion", SqlDbType.NVarChar).Value = CodComposicion
             ' The Boolean maps to a SQL bit, with True sent as 1 and False as 0.
             cmd.Parameters.Add("@SoloArticuloSelecionados", SqlDbType.Bit).Value = SoloArticuloSelecionados
-            ' Each procedure call commits on its own. If a later step fails, the header update
-            ' stays and the lines keep only what was inserted before the failure, which can be
-            ' none at all.
+            ' All procedure calls run in one transaction. If a later step fails, disposing the
+            ' connection rolls back the header update and the line changes together.
             cmd.ExecuteNonQuery()
             cmd.Parameters.Clear()
             ' The existing lines are deleted and then re-inserted from DatosArtc, so the dataset
@@ -231,10 +231,12 @@ Public Function GetGrupoPromocionSelectAllByCodigo(ByVal Codigo As String) As Da
             End If
             ' This point is reached only when no step threw. Until here the connection stays open
             ' across all the calls above.
+            cmd.Transaction.Commit()
             cmd.Connection.Close()
             cmd.Connection.Dispose()
             Return "SUCCESSFULL"
         Catch ex As Exception
+            conn.Dispose()
             Return ex.Message & " " & Paso
         End Try
     End Function
@@ -338,6 +340,7 @@ Public Function UpdateSolicitudTransferenciaAll(ByVal ds_Solicitud As DataSet) A
 
         'Establecemos la conexion
         cmd.Connection.Open()
+        cmd.Transaction = conn.BeginTransaction()
 
         ' -> STORED PROCEDURE
         cmd.CommandText = "NORVALOR_INSERTAR_SOLICITUD_TRASLADO_ALL"
@@ -360,8 +363,8 @@ Public Function UpdateSolicitudTransferenciaAll(ByVal ds_Solicitud As DataSet) A
 
         ' -> proceso de inserción
         If ds_Solicitud.Tables.Count > 0 Then
-            ' Rows are sent one call at a time with no transaction. The first failing row stops
-            ' the loop, earlier rows stay written, and only "UNSUCCESSFULL" is returned, without
+            ' Rows are sent one call at a time inside one transaction. The first failing row stops
+            ' the loop, earlier rows are rolled back, and only "UNSUCCESSFULL" is returned, without
             ' the error text.
             If ds_Solicitud.Tables(0).Rows.Count <> 0 Then
                 For i As Integer = 0 To ds_Solicitud.Tables(0).Rows.Count - 1
@@ -393,6 +396,7 @@ Public Function UpdateSolicitudTransferenciaAll(ByVal ds_Solicitud As DataSet) A
                 Next
                 ' This point is reached only when every row ran without an exception, so success
                 ' means all rows were sent.
+                cmd.Transaction.Commit()
                 UpdateSolicitudTransferenciaAll = "SUCCESSFULL"
                 cmd.Connection.Close()
                 cmd.Connection.Dispose()
@@ -614,11 +618,16 @@ Public Function GetBusquedaArticuloWithSerial() As DataSet
         cmd.Connection.Open()
         ' ExecuteNonQuery returns the number of rows affected, or -1 when the procedure runs with
         ' SET NOCOUNT ON. In that case this method reports False even after the update ran.
-        If cmd.ExecuteNonQuery > 0 Then
-            Return True
-        Else
-            Return False
-        End If
+        Try
+            If cmd.ExecuteNonQuery > 0 Then
+                Return True
+            Else
+                Return False
+            End If
+        Finally
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
+        End Try
     End Function
 
     ''' <summary>
@@ -643,11 +652,16 @@ Public Function GetBusquedaArticuloWithSerial() As DataSet
         cmd.Connection.Open()
         ' With SET NOCOUNT ON in the procedure the count is -1, so the result is False whatever
         ' was changed.
-        If cmd.ExecuteNonQuery > 0 Then
-            Return True
-        Else
-            Return False
-        End If
+        Try
+            If cmd.ExecuteNonQuery > 0 Then
+                Return True
+            Else
+                Return False
+            End If
+        Finally
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
+        End Try
     End Function
 
 #End Region
