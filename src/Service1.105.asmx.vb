@@ -139,6 +139,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             toReturn = ex.Message
+        Finally
+            sqlConnection.Close()
+            sqlConnection.Dispose()
         End Try
 
         Return toReturn
@@ -180,6 +183,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             strId = ex.Message
+        Finally
+            oConnection.Close()
+            oConnection.Dispose()
         End Try
         Return strId
     End Function
@@ -303,6 +309,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             strId = ex.Message
+        Finally
+            sqlConnection.Close()
+            sqlConnection.Dispose()
         End Try
 
         Return strId
@@ -537,6 +546,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Throw New Exception(String.Format(ex.Message), ex)
+        Finally
+            If con.State <> ConnectionState.Closed Then con.Close()
         End Try
 
         con = Nothing
@@ -613,6 +624,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Throw New Exception(String.Format(ex.Message), ex)
+        Finally
+            If con.State <> ConnectionState.Closed Then con.Close()
         End Try
 
         con = Nothing
