@@ -142,6 +142,8 @@ Partial Public Class Service1
             cmd.Connection.Close()
         Catch ex As Exception
             Throw New Exception(String.Format(ex.Message), ex)
+        Finally
+            If cnn.State Then cnn.Close()
         End Try
 
         cnn = Nothing : cmd = Nothing : Return retorno
@@ -159,9 +161,9 @@ Partial Public Class Service1
                                          ByVal GrupoArticulo As String, ByVal TipoDoc As String, ByVal NumLine As Integer, _
                                          ByVal WhsCodeHome As String, ByVal WhsCodeDest As String, ByVal Balance As Decimal, _
                                          ByVal CodCaja As String, ByVal CodApertura As String) As String
+        Dim cn As New SqlConnection
         Try
 
-            Dim cn As New SqlConnection
             Dim cm As New SqlCommand
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cm.Connection = cn
@@ -224,6 +226,8 @@ Partial Public Class Service1
             ' Never throws. Failures come back as "0 " followed by the exception text, so callers
             ' have to check the leading character.
             Return "0 " & ex.Message
+        Finally
+            If cn.State Then cn.Close()
         End Try
 
     End Function
@@ -285,6 +289,7 @@ Partial Public Class Service1
                 cnn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 cmd.Connection = cnn
                 cmd.Connection.Open()
+                Try
 
                 ' Only the second table's rows are written. The first table must exist and have
                 ' rows, or nothing is written. Each row needs the columns itemcode, whscode,
@@ -308,10 +313,13 @@ Partial Public Class Service1
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.ExecuteNonQuery()
                 Next
+                Finally
+                    cmd.Connection.Close()
+                End Try
             End If
         End If
-        cmd.Connection.Close()
-        cmd.Connection.Dispose()
+        cnn.Close()
+        cnn.Dispose()
 
         ' Returns "0" whenever the method completes, including when no rows were sent.
         Return "0"
@@ -359,6 +367,8 @@ Partial Public Class Service1
             cmd.Connection.Close()
         Catch ex As Exception
             Throw New Exception(String.Format(ex.Message), ex)
+        Finally
+            If cnn.State Then cnn.Close()
         End Try
 
         cnn = Nothing : cmd = Nothing : Return retorno
@@ -545,6 +555,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            If cnn.State Then cnn.Close()
         End Try
 
     End Function
