@@ -85,9 +85,9 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Actualiza los estatus de entrega en la factura de los articulos despachados")>
     Public Function EntregaMercanciaPorLineaSerial(NumFactura As String, CodCaja As String, CodArticulo As String, Almacen As String, Despachado As Boolean, linea As Integer, Serial As String) As String
+        Dim cn As New SqlConnection
 
         Try
-            Dim cn As New SqlConnection
             Dim cm As New SqlCommand
             Dim ada As New SqlDataAdapter
             Dim ds As New DataSet
@@ -123,6 +123,8 @@ Partial Public Class Service1
             ' other than SUCCESSFULL or UNSUCCESSFULL as error text. The exact spelling of those
             ' two values is what callers compare against.
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
 
     End Function
@@ -153,6 +155,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
 
 
@@ -189,6 +193,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnConexion.Dispose()
         End Try
 
     End Function
@@ -247,6 +253,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
 
     End Function
@@ -281,9 +289,9 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Guarda los seriales en la tabla NORVALOR_SAP_SERIALES")>
     Public Function CreateFacturaSerialesDespacho(ByVal DatosDespacho As DataSet) As String
+        Dim cn As New SqlConnection
 
         Try
-            Dim cn As New SqlConnection
             Dim cm As New SqlCommand
 
 
@@ -345,14 +353,16 @@ Partial Public Class Service1
             ' Unlike the other methods, this returns the full exception text with stack trace
             ' rather than only the message.
             Return ex.ToString
+        Finally
+            cn.Dispose()
         End Try
     End Function
 
     <WebMethod(Description:="Actualiza los estatus de entrega en la factura de los articulos despachados")>
     Public Function EntregaMercanciaPorLineaNcSerial(NumNota As String, CodArticulo As String, linea As Integer, Serial As String) As String
+        Dim cn As New SqlConnection
 
         Try
-            Dim cn As New SqlConnection
             Dim cm As New SqlCommand
             Dim ada As New SqlDataAdapter
             Dim ds As New DataSet
@@ -380,6 +390,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
 
     End Function
@@ -457,6 +469,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
     End Function
 
@@ -484,6 +498,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
     End Function
 
@@ -559,6 +575,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
     End Function
 
@@ -585,6 +603,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
     End Function
 
@@ -609,6 +629,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
     End Function
 
