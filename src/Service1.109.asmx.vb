@@ -20,7 +20,7 @@ Partial Public Class Service1
     Public Function CreateUpdateFacturaTransStandAlone(Factura As DataSet) As String
         Dim Tabla As String
         Try
-            Dim MSSQLConexion As New SqlConnection
+            Using MSSQLConexion As New SqlConnection
             Dim MSSQLComando As New SqlCommand
             MSSQLConexion.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
 
@@ -28,6 +28,7 @@ Partial Public Class Service1
             MSSQLComando.Connection = MSSQLConexion
 
             MSSQLComando.Connection.Open()
+            MSSQLComando.Transaction = MSSQLConexion.BeginTransaction()
             MSSQLComando.Parameters.Add("@NumFactura", SqlDbType.NVarChar)
             MSSQLComando.Parameters.Add("@NumTicketFiscal", SqlDbType.NVarChar)
             MSSQLComando.Parameters.Add("@FechaFactura", SqlDbType.Date)
@@ -263,7 +264,7 @@ Partial Public Class Service1
                 MSSQLComando.Parameters("@NumNotaCredito").Value = Factura.Tables(1).Rows(i)("NumNotaCredito")
                 MSSQLComando.Parameters("@FechaFactura").Value = Factura.Tables(0).Rows(0)("FechaFactura")
                 MSSQLComando.Parameters("@CodTecnico").Value = Factura.Tables(1).Rows(i)("CodTecnico")
-                MSSQLComando.Parameters("@NomTecnico").Value = Factura.Tables(1).Rows(i)("CodTecnico")
+                MSSQLComando.Parameters("@NomTecnico").Value = Factura.Tables(1).Rows(i)("NomTecnico")
                 MSSQLComando.Parameters("@TipoFacturacion").Value = Factura.Tables(1).Rows(i)("TipoFacturacion")
                 MSSQLComando.Parameters("@Despachado").Value = Factura.Tables(1).Rows(i)("Despachado")
                 MSSQLComando.Parameters("@CantidadPiezasDevueltas").Value = Factura.Tables(1).Rows(i)("CantidadPiezasDevueltas")
@@ -307,7 +308,7 @@ Partial Public Class Service1
                 MSSQLComando.Parameters("@NumFactFiscal").Value = Factura.Tables(1).Rows(i)("NumFactFiscal")
                 MSSQLComando.Parameters("@CodigoListaPrecio").Value = Factura.Tables(1).Rows(i)("CodigoListaPrecio")
                 MSSQLComando.Parameters("@NoFiscal").Value = Factura.Tables(1).Rows(i)("NoFiscal")
-                MSSQLComando.Parameters("@AplicoDescuentoEspecial").Value = Factura.Tables(1).Rows(0)("AplicoDescuentoEspecial")
+                MSSQLComando.Parameters("@AplicoDescuentoEspecial").Value = Factura.Tables(1).Rows(i)("AplicoDescuentoEspecial")
                 MSSQLComando.Parameters("@PrecioUnt").Value = Factura.Tables(1).Rows(i)("PrecioUnt")
                 MSSQLComando.Parameters("@PrecioUntUSD").Value = Factura.Tables(1).Rows(i)("PrecioUntUSD")
                 MSSQLComando.Parameters("@CodListaArtAlt").Value = Factura.Tables(1).Rows(i)("CodListaArtAlt")
@@ -368,7 +369,9 @@ Partial Public Class Service1
 
             MSSQLComando.Parameters.Clear()
 
+            MSSQLComando.Transaction.Commit()
             Return "SUCCESSFULL"
+            End Using
 
         Catch ex As Exception
             Throw New Exception(Err.Description & " " & Tabla)
