@@ -77,7 +77,11 @@ Partial Public Class Service1
                     cmds.Connection.Close()
                     cmds.Connection.Dispose()
                     dt.Tables.Clear()
-                Catch
+                Catch ex As Exception
+                    Return ex.Message
+                Finally
+                    cmds.Connection.Close()
+                    cmds.Connection.Dispose()
                 End Try
             End If
         End If
@@ -242,6 +246,10 @@ Partial Public Class Service1
                     cmds.Connection.Dispose()
                     dt.Tables.Clear()
                 Catch ex As Exception
+                    Return ex.Message
+                Finally
+                    cmds.Connection.Close()
+                    cmds.Connection.Dispose()
                 End Try
             End If
         End If
@@ -317,6 +325,7 @@ Partial Public Class Service1
 
                 cmds.Connection = Cons
                 cmds.Connection.Open()
+                Try
 
                 For i As Decimal = 0 To Datos.Tables(0).Rows.Count - 1
                     cmds.Parameters.Clear()
@@ -328,9 +337,10 @@ Partial Public Class Service1
                     cmds.ExecuteNonQuery()
                 Next
 
-
+                Finally
                 cmds.Connection.Close()
                 cmds.Connection.Dispose()
+                End Try
 
             End If
 
@@ -351,6 +361,7 @@ Partial Public Class Service1
 
                 cmds.Connection = Cons
                 cmds.Connection.Open()
+                Try
 
                 For i As Decimal = 0 To Datos.Tables(0).Rows.Count - 1
                     cmds.Parameters.Clear()
@@ -362,9 +373,10 @@ Partial Public Class Service1
                     cmds.ExecuteNonQuery()
                 Next
 
-
+                Finally
                 cmds.Connection.Close()
                 cmds.Connection.Dispose()
+                End Try
 
             End If
 
@@ -375,10 +387,10 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Actualiza los codigos de barra de los articulos bloqueados")>
     Public Function UpdateBarraArticulosBloqueados(CodArticulo As String, CodBarra As String) As String
+        Dim Cons As New SqlClient.SqlConnection
+        Dim cmds As New SqlClient.SqlCommand
         Try
 
-            Dim Cons As New SqlClient.SqlConnection
-            Dim cmds As New SqlClient.SqlCommand
             Cons.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cmds.Connection = Cons
 
@@ -387,14 +399,17 @@ Partial Public Class Service1
             cmds.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = CodArticulo
             cmds.Parameters.Add("@CodBarra", SqlDbType.NVarChar).Value = CodBarra
             cmds.Connection.Open()
-            cmds.ExecuteNonQuery()
-            If cmds.ExecuteNonQuery > 0 Then
+            Dim filas As Integer = cmds.ExecuteNonQuery()
+            If filas > 0 Then
                 Return "SUCCESSFULL"
             Else
                 Return "UNSUCCESSFULL"
             End If
-        Catch
-
+        Catch ex As Exception
+            Return ex.Message
+        Finally
+            Cons.Close()
+            Cons.Dispose()
         End Try
     End Function
     <WebMethod(Description:="Devuelve DataSet con Estructura de la Tabla Maestra apertura caja, Recibe como Parametro Id. de la apertura")>
@@ -484,6 +499,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Cons.Close()
+            Cons.Dispose()
         End Try
     End Function
 
