@@ -150,6 +150,9 @@ Partial Public Class Service1
             ' Errors come back as message text instead of being thrown, so callers must compare
             ' the result with "SUCCESSFULL".
             Return ex.Message
+        Finally
+            cn.Close()
+            cn.Dispose()
         End Try
 
     End Function
