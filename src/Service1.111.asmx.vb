@@ -32,10 +32,10 @@ Partial Public Class Service1
         ' Declared outside the Try so the Catch can append the name of the step that was running.
         ' It is Nothing until the header step starts, and concatenating Nothing adds no text.
         Dim Ultimaop As String
+        Dim cn As SqlClient.SqlConnection = Nothing
 
         Try
 
-            Dim cn As SqlClient.SqlConnection
             Dim com As SqlClient.SqlCommand
 
             cn = New SqlClient.SqlConnection
@@ -173,11 +173,13 @@ Partial Public Class Service1
             com.CommandText = "NORVALOR_INSERTAR_COBROSLINE_STANDALONE"
 
 
-            ' Rows are read without checking RowState. Table 1 must not contain deleted rows,
-            ' because reading a field of a deleted DataRow throws. An empty table inserts no
-            ' lines.
+            ' Deleted rows are skipped, because reading a field of a deleted DataRow throws. An
+            ' empty table inserts no lines.
             For i = 0 To Cobro.Tables(1).Rows.Count - 1
 
+                If Cobro.Tables(1).Rows(i).RowState = DataRowState.Deleted Then
+                    Continue For
+                End If
 
                 com.Parameters("@NroCobro").Value = Cobro.Tables(1).Rows(i)("NroCobro")
                 com.Parameters("@NroLinea").Value = Cobro.Tables(1).Rows(i)("NroLinea")
@@ -382,6 +384,10 @@ Partial Public Class Service1
             ' itself.
             Throw New Exception(Err.Description & " " & Ultimaop)
 
+        Finally
+            If cn IsNot Nothing Then
+                cn.Dispose()
+            End If
         End Try
 
     End Function
