@@ -10,8 +10,8 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Envia Nota de credito al POS")>
     Public Function CreateUpdateNotaCreditoStandAlone(ByVal NotaCredito As DataSet) As String
+        Dim conn As New SqlConnection
         Try
-            Dim conn As New SqlConnection
             Dim cmd As New SqlCommand
             conn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             Dim da As New SqlDataAdapter
@@ -24,6 +24,7 @@ Partial Public Class Service1
 
             cmd.Connection = conn
             cmd.Connection.Open()
+            cmd.Transaction = conn.BeginTransaction()
 
             cmd.Parameters.Add("@NumNota", SqlDbType.NVarChar)
             cmd.Parameters.Add("@NumTicketFiscal", SqlDbType.NVarChar)
@@ -223,6 +224,7 @@ Partial Public Class Service1
             cmd.CommandText = "NORVALOR_INSERTAR_NCREDITOLINE_STANDALONE"
 
             For i As Integer = 0 To NotaCredito.Tables(1).Rows.Count - 1
+                If NotaCredito.Tables(1).Rows(i).RowState = DataRowState.Deleted Then Continue For
 
                 cmd.Parameters("@NumNota").Value = NotaCredito.Tables(1).Rows(i)("NumNota")
                 cmd.Parameters("@NumLineas").Value = NotaCredito.Tables(1).Rows(i)("NumLineas")
@@ -338,6 +340,7 @@ Partial Public Class Service1
             cmd.Parameters.Clear()
 
 
+            cmd.Transaction.Commit()
             cmd.Connection.Close()
             cmd.Connection.Dispose()
 
@@ -345,6 +348,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Throw New Exception(Err.Description)
+        Finally
+            conn.Dispose()
         End Try
 
 
