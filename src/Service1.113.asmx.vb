@@ -259,6 +259,9 @@ Partial Public Class Service1
                 ' stored procedure. Callers must compare the result with "SUCCESSFULL" exactly to
                 ' know the closing was stored.
                 Return Err.Description
+            Finally
+                SQLConn.Close()
+                SQLConn.Dispose()
             End Try
         End If
 
