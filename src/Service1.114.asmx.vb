@@ -40,6 +40,9 @@ Partial Public Class Service1
             ' must test for the exact text "SUCCESSFULL". Any other string means the closing was
             ' not marked.
             Return ex.Message
+        Finally
+            sqlConn.Close()
+            sqlConn.Dispose()
         End Try
     End Function
 
