@@ -180,6 +180,8 @@ Partial Public Class Service1
             ' Errors come back as the message text rather than as a fault. Callers must compare
             ' the result to "SUCCESSFULL" exactly, since any other string means failure.
             Return Err.Description
+        Finally
+            connection.Dispose()
         End Try
 
     End Function
@@ -222,6 +224,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            connection.Dispose()
         End Try
 
     End Function
