@@ -105,6 +105,8 @@ Partial Public Class Service1
         Catch ex As Exception
             Return Err.Description
         Finally
+            conSQL.Close()
+            conSQL.Dispose()
         End Try
     End Function
 
@@ -128,6 +130,8 @@ Partial Public Class Service1
         Catch ex As Exception
             Return ex.Message
         Finally
+            conSQL.Close()
+            conSQL.Dispose()
         End Try
     End Function
 
@@ -229,6 +233,8 @@ Partial Public Class Service1
         Catch ex As Exception
             Return Err.Description
         Finally
+            conSQL.Close()
+            conSQL.Dispose()
         End Try
     End Function
 
@@ -251,6 +257,8 @@ Partial Public Class Service1
         Catch ex As Exception
             Return ex.Message
         Finally
+            conSQL.Close()
+            conSQL.Dispose()
         End Try
     End Function
 
