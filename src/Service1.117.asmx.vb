@@ -80,6 +80,9 @@ Public Function GetArqueoEgresosExisteStandAlone(ByVal CodApertura As String, By
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return Err.Description
+        Finally
+            cn.Close()
+            cn.Dispose()
         End Try
     End Function
 
@@ -105,6 +108,9 @@ Public Function GetArqueoEgresosExisteStandAlone(ByVal CodApertura As String, By
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Close()
+            cn.Dispose()
         End Try
     End Function
 #End Region
@@ -221,6 +227,9 @@ Public Function GetArqueoEgresosExisteStandAlone(ByVal CodApertura As String, By
             End If
         Catch ex As Exception
             Return False
+        Finally
+            cn.Close()
+            cn.Dispose()
         End Try
     End Function
     <WebMethod(Description:="Actualiza el status de envio del registro de la factura")> _
@@ -244,6 +253,9 @@ Public Function GetArqueoEgresosExisteStandAlone(ByVal CodApertura As String, By
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Close()
+            cn.Dispose()
         End Try
     End Function
 #End Region
