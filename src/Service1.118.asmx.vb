@@ -25,13 +25,13 @@ Partial Public Class Service1
     <WebMethod(Description:="Crea la Cotizacion en el servidor central de POS")>
     Public Function CreateUpdateCotizacionTransStandAlone(Cotizacion As DataSet) As String
         Dim strOper As String
+        Dim oCnn As SqlConnection = Nothing
+        Dim oCmdHdr As SqlCommand = Nothing
         Try
             Dim ret As String
             If GetCotizacionesExisteStandAlone(Cotizacion.Tables(0).Rows(0)("NumFactura"), Cotizacion.Tables(0).Rows(0)("CodCaja"), Cotizacion.Tables(0).Rows(0)("CodApertura")) Then
                 ret = DeleteCotizacionesLineStandAlone(Cotizacion.Tables(0).Rows(0)("NumFactura"), Cotizacion.Tables(0).Rows(0)("CodCaja"), Cotizacion.Tables(0).Rows(0)("CodApertura"))
             End If
-            Dim oCnn As SqlConnection
-            Dim oCmdHdr As SqlCommand
             oCnn = New SqlConnection()
             oCmdHdr = New SqlCommand()
             oCnn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
@@ -260,7 +260,7 @@ Partial Public Class Service1
                 oCmdHdr.Parameters("@NumNotaCredito").Value = Cotizacion.Tables(1).Rows(i)("NumNotaCredito")
                 oCmdHdr.Parameters("@FechaFactura").Value = Cotizacion.Tables(0).Rows(0)("FechaFactura")
                 oCmdHdr.Parameters("@CodTecnico").Value = Cotizacion.Tables(1).Rows(i)("CodTecnico")
-                oCmdHdr.Parameters("@NomTecnico").Value = Cotizacion.Tables(1).Rows(i)("CodTecnico")
+                oCmdHdr.Parameters("@NomTecnico").Value = Cotizacion.Tables(1).Rows(i)("NomTecnico")
                 oCmdHdr.Parameters("@TipoFacturacion").Value = Cotizacion.Tables(1).Rows(i)("TipoFacturacion")
                 oCmdHdr.Parameters("@Despachado").Value = Cotizacion.Tables(1).Rows(i)("Despachado")
                 oCmdHdr.Parameters("@CantidadPiezasDevueltas").Value = Cotizacion.Tables(1).Rows(i)("CantidadPiezasDevueltas")
@@ -304,6 +304,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Throw New Exception(Err.Description + " " + strOper)
+        Finally
+            If oCmdHdr IsNot Nothing Then oCmdHdr.Dispose()
+            If oCnn IsNot Nothing Then oCnn.Dispose()
         End Try
     End Function
 
