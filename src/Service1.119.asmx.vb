@@ -129,6 +129,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            conn.Close()
+            conn.Dispose()
         End Try
     End Function
 
@@ -136,16 +139,19 @@ Partial Public Class Service1
     Public Function CreateUpdateReciboCobroTransStandAlone(ByVal Recibo As DataSet) As String
 
         Dim Tabla As String
+        Dim connOracle As New SqlConnection
+        Dim tranOracle As SqlTransaction = Nothing
 
         Try
 
-            Dim connOracle As New SqlConnection
             Dim cmdOracle As New SqlCommand
 
             connOracle.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             Tabla = "RECIBOCOBROHDR"
             cmdOracle.Connection = connOracle
             cmdOracle.Connection.Open()
+            tranOracle = connOracle.BeginTransaction()
+            cmdOracle.Transaction = tranOracle
 
             cmdOracle.Parameters.Add("@NroRecibo", SqlDbType.NVarChar)
             cmdOracle.Parameters.Add("@CodCliente", SqlDbType.NVarChar)
@@ -265,12 +271,18 @@ Partial Public Class Service1
             Next
 
             cmdOracle.Parameters.Clear()
+            tranOracle.Commit()
 
             Return "SUCCESSFULL"
 
         Catch ex As Exception
-            Throw New Exception(Err.Description & " " & Tabla)
+            Dim msgError As String = Err.Description & " " & Tabla
+            If tranOracle IsNot Nothing AndAlso tranOracle.Connection IsNot Nothing Then tranOracle.Rollback()
+            Throw New Exception(msgError)
 
+        Finally
+            connOracle.Close()
+            connOracle.Dispose()
         End Try
 
     End Function
@@ -390,6 +402,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            conn.Close()
+            conn.Dispose()
         End Try
 
 
