@@ -18,12 +18,13 @@ Partial Public Class Service1
         ' Declared outside Try so the Catch block can still read it.
         Dim tabla As String
         Try
-            Dim SQLConn As New SqlConnection
+            Using SQLConn As New SqlConnection
             Dim SQLCmd As New SqlCommand
             SQLConn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             tabla = "BOVEDAHDR"
             SQLCmd.Connection = SQLConn
             SQLCmd.Connection.Open()
+            SQLCmd.Transaction = SQLConn.BeginTransaction()
 
             SQLCmd.Parameters.Add("@NroPase", SqlDbType.NVarChar)
             SQLCmd.Parameters.Add("@CodApertura", SqlDbType.NVarChar)
@@ -145,7 +146,9 @@ Partial Public Class Service1
             SQLCmd.Parameters.Clear()
             ' Reached only after the header and every line were stored; any failure throws instead
             ' of returning a status.
+            SQLCmd.Transaction.Commit()
             Return "SUCCESSFULL"
+            End Using
 
         Catch ex As Exception
             Throw New Exception(Err.Description & " " & tabla)
@@ -208,13 +211,15 @@ Partial Public Class Service1
             ' treat any value other than SUCCESSFULL as a failure. The Create methods throw
             ' instead.
             Return ex.Message
+        Finally
+            Conn.Dispose()
         End Try
     End Function
 
     <WebMethod(Description:="Crea el Cliente en el servidor central de POS")>
     Public Function CreateUpdateClienteStandAlone(ByVal DatosCliente As DataSet) As String
         Try
-            Dim SQLConn As New SqlConnection
+            Using SQLConn As New SqlConnection
             Dim SQLCmd As New SqlCommand
 
             SQLConn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -281,6 +286,7 @@ Partial Public Class Service1
             SQLCmd.ExecuteNonQuery()
             SQLCmd.Parameters.Clear()
             Return "SUCCESSFULL"
+            End Using
         Catch ex As Exception
             ' The caught message is rethrown as a plain Exception, which the service returns to
             ' the client as a SOAP fault; the original type and stack are lost.
@@ -337,13 +343,15 @@ Partial Public Class Service1
             ' As in the client update, errors are returned as text, and zero affected rows gives
             ' UNSUCCESSFULL.
             Return ex.Message
+        Finally
+            Conn.Dispose()
         End Try
     End Function
 
     <WebMethod(Description:="Crea el ResumenCierreCaja en el servidor central de POS")>
     Public Function CreateUpdateResumenCierreCajaStandAlone(ByVal DatosResumen As DataSet) As String
         Try
-            Dim SQLConn As New SqlConnection
+            Using SQLConn As New SqlConnection
             Dim SQLCmd As New SqlCommand
 
             SQLConn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -374,6 +382,7 @@ Partial Public Class Service1
             SQLCmd.ExecuteNonQuery()
             SQLCmd.Parameters.Clear()
             Return "SUCCESSFULL"
+            End Using
         Catch ex As Exception
             Throw New Exception(Err.Description)
         End Try
