@@ -66,6 +66,9 @@ Partial Public Class Service1
 
             UpdateCajaEnviadoStandAlone = ex.Message
 
+        Finally
+            sqlCnn.Close()
+            sqlCnn.Dispose()
         End Try
 
     End Function
@@ -73,10 +76,9 @@ Partial Public Class Service1
     <WebMethod(Description:="Crea el ResumenCierreCaja en el servidor central de POS")>
     Public Function CreateUpdateInfoCajaStandAlone(ByVal DatosResumen As DataSet) As String
 
+        Dim sqlCnn As New SqlClient.SqlConnection
+        Dim sqlCmd As New SqlClient.SqlCommand
         Try
-
-            Dim sqlCnn As New SqlClient.SqlConnection
-            Dim sqlCmd As New SqlClient.SqlCommand
             sqlCnn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
 
             sqlCmd.Connection = sqlCnn
@@ -107,6 +109,9 @@ Partial Public Class Service1
 
             Throw New Exception(Err.Description)
 
+        Finally
+            sqlCnn.Close()
+            sqlCnn.Dispose()
         End Try
 
     End Function
@@ -180,12 +185,15 @@ Partial Public Class Service1
         sqlCnn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
         sqlCmd.Connection = sqlCnn
         sqlCmd.Connection.Open()
-        sqlCmd.CommandText = "sp_NORVALOR_SAP_LISTAPRECIO_SelectAll"
-        sqlCmd.CommandType = CommandType.StoredProcedure
-        sqlDta.SelectCommand = sqlCmd
-        sqlDta.Fill(sqlDts)
-        sqlCmd.Connection.Close()
-        sqlCmd.Connection.Dispose()
+        Try
+            sqlCmd.CommandText = "sp_NORVALOR_SAP_LISTAPRECIO_SelectAll"
+            sqlCmd.CommandType = CommandType.StoredProcedure
+            sqlDta.SelectCommand = sqlCmd
+            sqlDta.Fill(sqlDts)
+        Finally
+            sqlCmd.Connection.Close()
+            sqlCmd.Connection.Dispose()
+        End Try
 
         HttpContext.Current.Response.ContentType = "application/json"
         HttpContext.Current.Response.Write(Newtonsoft.Json.JsonConvert.SerializeObject(sqlDts))
@@ -203,11 +211,10 @@ Partial Public Class Service1
         Dim Dataset2 As New DataSet
         Dataset2 = GetUsuariosSelect(CodigoVendedorSAP)
 
+        Dim sqlCnn As New SqlClient.SqlConnection
         Try
 
             Dim result As String = DeleteFacturasEnEspera(CodCliente, CodCliente, "000001")
-
-            Dim sqlCnn As New SqlClient.SqlConnection
             Dim sqlCmd As New SqlClient.SqlCommand
             sqlCnn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
 
@@ -372,6 +379,9 @@ Partial Public Class Service1
             HttpContext.Current.Response.SuppressContent = True
             HttpContext.Current.ApplicationInstance.CompleteRequest()
 
+        Finally
+            sqlCnn.Close()
+            sqlCnn.Dispose()
         End Try
 
         Return Respuesta
