@@ -21,9 +21,9 @@ Partial Public Class Service1
         Dim ds3 As New DataSet
         Dim ds4 As New DataSet
         ds3 = GetParametrizacionSelectAll()
+        Dim cn As New SqlConnection
         Try
 
-            Dim cn As New SqlConnection
             Dim cmd As New SqlCommand
             cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             cmd.Connection = cn
@@ -149,7 +149,7 @@ Partial Public Class Service1
             cmd.Parameters("@TotalLineaUSD").Value = (Cantidad * Precio) / TasaUSD
             cmd.Parameters("@IvaUSD").Value = MontoImpuesto / TasaUSD
             cmd.Parameters("@DescuentoUSD").Value = MontoDescuento / TasaUSD
-            cmd.Parameters("@Serial").Value = ""
+            cmd.Parameters("@Serial").Value = Serial
             cmd.Parameters("@Imei").Value = ""
             cmd.Parameters("@TasaUSD").Value = TasaUSD
             cmd.Parameters("@TasaEUR").Value = TasaEUR
@@ -173,7 +173,7 @@ Partial Public Class Service1
             cmd.Parameters("@ArtFactorUM").Value = dsArticulo.Tables(0).Rows(0)("FactorUM")
             cmd.Parameters("@NumFactFiscal").Value = CodCliente
             cmd.Parameters("@CodigoListaPrecio").Value = ListaPrecio
-            cmd.Parameters("@CodVendedorPOS").Value = CodigoVendedorSAP
+            cmd.Parameters("@CodVendedorPOS").Value = CodigoVendedorPOS
             cmd.Parameters("@NoFiscal").Value = NoFiscal
             cmd.Parameters("@AplicoDescuentoEspecial").Value = False
             cmd.Parameters("@PrecioUnt").Value = Precio + (Precio * (PorcImpuesto / 100))
@@ -197,6 +197,7 @@ Partial Public Class Service1
             HttpContext.Current.ApplicationInstance.CompleteRequest()
 
         Catch ex As Exception
+            cn.Dispose()
 
             'Envio respuesta al cliente
             HttpContext.Current.Response.ContentType = "application/json"
@@ -218,11 +219,11 @@ Partial Public Class Service1
 
         Dim dsUsuario As New DataSet
         dsUsuario = GetUsuariosSelect(CodigoVendedorSAP)
+        Dim cn As New SqlConnection
         Try
             Dim resultadoDeleteCotizacionLINE As String
             resultadoDeleteCotizacionLINE = DeleteCotizacionLINECodigo(NumFactura, CodCaja, "000001")
 
-            Dim cn As New SqlConnection
             Dim cmd As New SqlCommand
             cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             resultado = "FACTURAHDR"
@@ -383,6 +384,7 @@ Partial Public Class Service1
             HttpContext.Current.Response.Flush()
             HttpContext.Current.Response.SuppressContent = True
             HttpContext.Current.ApplicationInstance.CompleteRequest()
+            cn.Dispose()
 
         End Try
 
