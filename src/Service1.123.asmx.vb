@@ -33,9 +33,9 @@ Partial Public Class Service1
 		'Traemos parametros para saber si descontamos existencia
 		DS = GetParametrizacionSelectAll()
 
+		Dim conn As New SqlConnection()
+		Dim comm As New SqlCommand()
 		Try
-			Dim conn As New SqlConnection()
-			Dim comm As New SqlCommand()
 			conn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
 			comm.Connection = conn
 			comm.Connection.Open()
@@ -163,7 +163,7 @@ Partial Public Class Service1
 			comm.Parameters("@TotalLineaUSD").Value = (Cantidad * Precio) / TasaUSD
 			comm.Parameters("@IvaUSD").Value = MontoImpuesto / TasaUSD
 			comm.Parameters("@DescuentoUSD").Value = MontoDescuento / TasaUSD
-			comm.Parameters("@Serial").Value = ""
+			comm.Parameters("@Serial").Value = Serial
 			comm.Parameters("@Imei").Value = ""
 			comm.Parameters("@TasaUSD").Value = TasaUSD
 			comm.Parameters("@TasaEUR").Value = TasaEUR
@@ -186,7 +186,7 @@ Partial Public Class Service1
 			comm.Parameters("@ArtUMVenta").Value = DSArticulo.Tables(0).Rows(0).Item("UMVenta")
 			comm.Parameters("@ArtFactorUM").Value = DSArticulo.Tables(0).Rows(0).Item("FactorUM")
 			comm.Parameters("@CodigoListaPrecio").Value = ListaPrecio
-			comm.Parameters("@CodVendedorPOS").Value = CodigoVendedorSAP
+			comm.Parameters("@CodVendedorPOS").Value = CodigoVendedorPOS
 			comm.Parameters("@NumFactFiscal").Value = CodCliente
 			comm.Parameters("@AplicoDescuentoEspecial").Value = False
 			comm.Parameters("@PrecioUnt").Value = Precio + (Precio * (PorcImpuesto / 100))
@@ -216,6 +216,8 @@ Partial Public Class Service1
 
 		Catch ex As Exception
 
+			conn.Close()
+			conn.Dispose()
 			HttpContext.Current.Response.ContentType = "application/json"
 			HttpContext.Current.Response.Write(JsonConvert.SerializeObject(ex.ToString))
 			HttpContext.Current.Response.Flush()
@@ -366,8 +368,11 @@ Partial Public Class Service1
 		comm.Parameters.Add("@Pass", SqlDbType.NVarChar).Value = Encripta(Pass)
 		comm.Connection.Open()
 		da.SelectCommand = comm
-		da.Fill(ds)
-		comm.Connection.Close()
+		Try
+			da.Fill(ds)
+		Finally
+			comm.Connection.Close()
+		End Try
 		comm.Connection.Dispose()
 
 		' Almacenamos el DataSet en el Objeto de Contexto para 
