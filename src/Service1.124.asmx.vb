@@ -74,6 +74,8 @@ Partial Public Class Service1
             HttpContext.Current.Response.Flush()
             HttpContext.Current.Response.SuppressContent = True
             HttpContext.Current.ApplicationInstance.CompleteRequest()
+        Finally
+            con.Close()
         End Try
 
     End Function
@@ -274,6 +276,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            con.Close()
         End Try
 
     End Function
