@@ -64,6 +64,7 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            Conn.Dispose()
             Return String.Format("ERROR: {0}", ex.Message)
         End Try
     End Function
@@ -98,6 +99,7 @@ Partial Public Class Service1
                 Return ""
             End If
         Catch ex As Exception
+            Conn.Dispose()
             Return "ERROR"
         End Try
     End Function
@@ -112,14 +114,17 @@ Partial Public Class Service1
         Conn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
         comando.Connection = Conn
 
-        comando.Connection.Open()
-        comando.CommandText = "NORVALOR_@NORVALOR_ARTICULOS_SelectAll_PorEnviarSucursal"
-        comando.CommandType = CommandType.StoredProcedure
-        comando.Parameters.Add("@Sucursal", SqlDbType.NVarChar).Value = Sucursal
-        adaptador.SelectCommand = comando
-        adaptador.Fill(dataset)
-        comando.Connection.Close()
-        comando.Connection.Dispose()
+        Try
+            comando.Connection.Open()
+            comando.CommandText = "NORVALOR_@NORVALOR_ARTICULOS_SelectAll_PorEnviarSucursal"
+            comando.CommandType = CommandType.StoredProcedure
+            comando.Parameters.Add("@Sucursal", SqlDbType.NVarChar).Value = Sucursal
+            adaptador.SelectCommand = comando
+            adaptador.Fill(dataset)
+        Finally
+            comando.Connection.Close()
+            comando.Connection.Dispose()
+        End Try
 
         Return dataset
 
@@ -142,17 +147,21 @@ Partial Public Class Service1
         comando.Parameters.Add("@Codigo", SqlDbType.NVarChar).Value = Articulo
         comando.Connection.Open()
 
-        If comando.ExecuteNonQuery > 0 Then
-            comando.Parameters.Clear()
-            comando.Connection.Close()
+        Try
+            If comando.ExecuteNonQuery > 0 Then
+                comando.Parameters.Clear()
+                comando.Connection.Close()
+                comando.Connection.Dispose()
+                Return "SUCCESSFULL"
+            Else
+                comando.Parameters.Clear()
+                comando.Connection.Close()
+                comando.Connection.Dispose()
+                Return "UNSUCCESSFULL"
+            End If
+        Finally
             comando.Connection.Dispose()
-            Return "SUCCESSFULL"
-        Else
-            comando.Parameters.Clear()
-            comando.Connection.Close()
-            comando.Connection.Dispose()
-            Return "UNSUCCESSFULL"
-        End If
+        End Try
 
     End Function
 
@@ -178,6 +187,7 @@ Partial Public Class Service1
             comando.Connection.Dispose()
             Return ds
         Catch ex As Exception
+            Conn.Dispose()
             Return Nothing
         End Try
     End Function
@@ -186,6 +196,7 @@ Partial Public Class Service1
     Public Function SincronizarArticulosPPALIntegrador(ByVal Datos As DataSet) As String
         Try
             Dim articulos, CodListaPrecio As String
+            Dim Errores As String = ""
             Dim TasaDolar As Decimal
             Dim PuertoLibreImpuesto As Boolean
             PuertoLibreImpuesto = False
@@ -389,7 +400,7 @@ Partial Public Class Service1
                                 comando2.ExecuteNonQuery()
 
                             Catch ex As Exception
-
+                                Errores &= String.Format("ERROR fila {0}: {1}" & vbCrLf, I, ex.Message)
                             End Try
                         Next
 
@@ -399,6 +410,7 @@ Partial Public Class Service1
                 End If
             End If
 
+            If Errores.Length > 0 Then Return Errores
             Return "SUCCESSFULL"
         Catch
             Return Err.Description
@@ -416,15 +428,18 @@ Partial Public Class Service1
         Conn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
         comando.Connection = Conn
 
-        comando.Connection.Open()
-        comando.CommandText = "NORVALOR_SAP_ARTICULO_ExisteArticulo"
-        comando.CommandType = CommandType.StoredProcedure
-        comando.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = CodArticulo
-        comando.Parameters.Add("@CodAlmDestino", SqlDbType.NVarChar).Value = CodAlmDestino
-        adaptador.SelectCommand = comando
-        adaptador.Fill(dataset)
-        comando.Connection.Close()
-        comando.Connection.Dispose()
+        Try
+            comando.Connection.Open()
+            comando.CommandText = "NORVALOR_SAP_ARTICULO_ExisteArticulo"
+            comando.CommandType = CommandType.StoredProcedure
+            comando.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = CodArticulo
+            comando.Parameters.Add("@CodAlmDestino", SqlDbType.NVarChar).Value = CodAlmDestino
+            adaptador.SelectCommand = comando
+            adaptador.Fill(dataset)
+        Finally
+            comando.Connection.Close()
+            comando.Connection.Dispose()
+        End Try
 
         If dataset.Tables(0).Rows.Count > 0 Then
             Return True
