@@ -21,6 +21,7 @@ Partial Public Class Service1
         cnn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
 
         cmd.Connection = cnn
+        Try
         cmd.Connection.Open()
         cmd.CommandText = "NORVALOR_@NORVALOR_LISTAS_PRECIO_SelectAll_PorEnviarSucursal"
         cmd.CommandType = CommandType.StoredProcedure
@@ -28,8 +29,10 @@ Partial Public Class Service1
 
         da.SelectCommand = cmd
         da.Fill(ds)
-        cmd.Connection.Close()
-        cmd.Connection.Dispose()
+        Finally
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
+        End Try
         GetListasPreciosIntegradorKLKPOS = ds
 
     End Function
@@ -51,6 +54,7 @@ Partial Public Class Service1
         cmd.Parameters.Add("@Sucursal", SqlDbType.NVarChar).Value = Sucursal
         cmd.Parameters.Add("@Codigo", SqlDbType.NVarChar).Value = Codigo
 
+        Try
         cmd.Connection.Open()
         If cmd.ExecuteNonQuery > 0 Then
             cmd.Parameters.Clear()
@@ -63,6 +67,9 @@ Partial Public Class Service1
             cmd.Connection.Dispose()
             Return "UNSUCCESSFULL"
         End If
+        Finally
+            cmd.Connection.Dispose()
+        End Try
 
     End Function
 
@@ -77,6 +84,7 @@ Partial Public Class Service1
         cnn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
 
         cmd.Connection = cnn
+        Try
         cmd.Connection.Open()
         cmd.CommandText = "NORVALOR_SAP_LISTAPRECIO_ExisteListaPrecio"
         cmd.CommandType = CommandType.StoredProcedure
@@ -85,8 +93,10 @@ Partial Public Class Service1
 
         da.SelectCommand = cmd
         da.Fill(ds)
-        cmd.Connection.Close()
-        cmd.Connection.Dispose()
+        Finally
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
+        End Try
         If ds.Tables.Count > 0 Then
             If ds.Tables(0).Rows.Count > 0 Then
                 ExisteListaDestino = True
@@ -124,6 +134,7 @@ Partial Public Class Service1
             GetListasPreciosPPALSucursalIntegrador = ds
 
         Catch ex As Exception
+            cnn.Close()
             GetListasPreciosPPALSucursalIntegrador = Nothing
         End Try
 
@@ -145,6 +156,7 @@ Partial Public Class Service1
         cnn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
 
         cmd.Connection = cnn
+        Try
         cmd.Connection.Open()
         cmd.CommandText = "NORVALOR_@NORVALOR_PRECIOS_SelectAll_PorEnviarSucursal"
         cmd.CommandType = CommandType.StoredProcedure
@@ -152,8 +164,10 @@ Partial Public Class Service1
 
         da.SelectCommand = cmd
         da.Fill(ds)
-        cmd.Connection.Close()
-        cmd.Connection.Dispose()
+        Finally
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
+        End Try
         GetPreciosIntegradorKLKPOS = ds
 
     End Function
@@ -183,6 +197,7 @@ Partial Public Class Service1
             GetPreciosSucursalIntegrador = ds
 
         Catch ex As Exception
+            cnn.Close()
             GetPreciosSucursalIntegrador = Nothing
         End Try
 
@@ -206,6 +221,7 @@ Partial Public Class Service1
         cmd.Parameters.Add("@Codigo", SqlDbType.NVarChar).Value = Codigo
         cmd.Parameters.Add("@ListaPrecio", SqlDbType.NVarChar).Value = ListaPrecio
 
+        Try
         cmd.Connection.Open()
         If cmd.ExecuteNonQuery > 0 Then
             cmd.Parameters.Clear()
@@ -218,6 +234,9 @@ Partial Public Class Service1
             cmd.Connection.Dispose()
             Return "UNSUCCESSFULL"
         End If
+        Finally
+            cmd.Connection.Dispose()
+        End Try
 
     End Function
 
@@ -261,6 +280,7 @@ Partial Public Class Service1
 
         Catch ex As Exception
 
+            cnn.Close()
             CreatePreciosArticulosBySincronizacion = String.Format("Error in: CreatePreciosArticulosByListaBase {0}", ex.Message)
 
         End Try
@@ -272,8 +292,8 @@ Partial Public Class Service1
 #Region "Entrega De Ventas"
     <WebMethod(Description:="Crea la Recibo de Cobro en el servidor central de POS")> _
     Public Function CreateEntregaDeVentasIM(ByVal DocEntry As Int32, ByVal DocBase As Int32, ByVal Usuario As String) As String
+        Dim cnn As New SqlConnection
         Try
-            Dim cnn As New SqlConnection
             Dim cmd As New SqlCommand
             Dim _error As String
             cnn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
@@ -286,6 +306,7 @@ Partial Public Class Service1
             cmd.Parameters.Add("@Usuario", SqlDbType.NVarChar)
             cmd.CommandType = CommandType.StoredProcedure
             cmd.CommandText = "NORVALOR_SAP_ORDEN_VENTA_LINE_Create"
+            cmd.Transaction = cnn.BeginTransaction()
             cmd.Parameters("@DocEntry").Value = DocEntry
             cmd.Parameters("@DocBase").Value = DocBase
             cmd.Parameters("@Usuario").Value = Usuario
@@ -312,9 +333,11 @@ Partial Public Class Service1
             cmd.Parameters("@DocBase").Value = DocBase
             cmd.Parameters("@Usuario").Value = Usuario
             cmd.ExecuteNonQuery()
+            cmd.Transaction.Commit()
             cmd.Connection.Close()
             CreateEntregaDeVentasIM = "0"
         Catch ex As Exception
+            cnn.Close()
             Throw New Exception(Err.Description)
         End Try
     End Function
@@ -323,8 +346,8 @@ Partial Public Class Service1
 #Region "Entrega De Ventas"
     <WebMethod(Description:="Crea la Recibo de Cobro en el servidor central de POS")> _
     Public Function CreateUpdateEntregaDeVentasIM(ByVal DocEntry As Int32, ByVal DocBase As Int32, ByVal CodeBars As String, ByVal BoxNumber As Int32, ByVal AbsEntry As Int32, ByVal OpenQty As Decimal, ByVal CountQty As Decimal, ByVal Quantity As Decimal, ByVal UserName As String) As String
+        Dim cnn As New SqlConnection
         Try
-            Dim cnn As New SqlConnection
             Dim cmd As New SqlCommand
             Dim _error As String
             cnn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
@@ -342,6 +365,7 @@ Partial Public Class Service1
             cmd.Parameters.Add("@UserName", SqlDbType.NVarChar)
             cmd.CommandType = CommandType.StoredProcedure
             cmd.CommandText = "NORVALOR_SAP_ENTREGA_VENTA_LINE_UpdateQuantity"
+            cmd.Transaction = cnn.BeginTransaction()
             cmd.Parameters("@DocEntry").Value = DocEntry
             cmd.Parameters("@DocBase").Value = DocBase
             cmd.Parameters("@CodeBars").Value = CodeBars
@@ -373,9 +397,11 @@ Partial Public Class Service1
             cmd.Parameters("@AbsEntry").Value = AbsEntry
 
             cmd.ExecuteNonQuery()
+            cmd.Transaction.Commit()
             cmd.Connection.Close()
             CreateUpdateEntregaDeVentasIM = "0"
         Catch ex As Exception
+            cnn.Close()
             Throw New Exception(Err.Description)
         End Try
     End Function
@@ -384,8 +410,8 @@ Partial Public Class Service1
 #Region "Entrega De Ventas"
     <WebMethod(Description:="Crea la Recibo de Cobro en el servidor central de POS")> _
     Public Function UpdateEtiquetaEntregaDeVentasIM(ByVal DocEntry As Int32, ByVal DocBase As Int32, ByVal CodeBars As String, ByVal BoxNumber As Int32, ByVal Etiqueta As Boolean) As String
+        Dim cnn As New SqlConnection
         Try
-            Dim cnn As New SqlConnection
             Dim cmd As New SqlCommand
             Dim _error As String
             cnn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
@@ -409,6 +435,7 @@ Partial Public Class Service1
             cmd.Connection.Close()
             UpdateEtiquetaEntregaDeVentasIM = "0"
         Catch ex As Exception
+            cnn.Close()
             Throw New Exception(Err.Description)
         End Try
     End Function
@@ -417,8 +444,8 @@ Partial Public Class Service1
 #Region "Entrega De Ventas"
     <WebMethod(Description:="Crea la Recibo de Cobro en el servidor central de POS")> _
     Public Function UpdateNSacoEntregaDeVentasIM(ByVal DocEntry As Int32, ByVal DocBase As Int32, ByVal CodeBars As String, ByVal BoxNumberAntes As Int32, ByVal BoxNumberDespues As Int32) As String
+        Dim cnn As New SqlConnection
         Try
-            Dim cnn As New SqlConnection
             Dim cmd As New SqlCommand
             Dim _error As String
             cnn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
@@ -442,6 +469,7 @@ Partial Public Class Service1
             cmd.Connection.Close()
             UpdateNSacoEntregaDeVentasIM = "0"
         Catch ex As Exception
+            cnn.Close()
             Throw New Exception(Err.Description)
         End Try
     End Function
@@ -450,8 +478,8 @@ Partial Public Class Service1
 #Region "Entrega De Ventas"
     <WebMethod(Description:="Crea la Recibo de Cobro en el servidor central de POS")> _
     Public Function UpdateNSacoEntregaDeVentasIMBIN(ByVal DocEntry As Int32, ByVal DocBase As Int32, ByVal CodeBars As String, ByVal BoxNumberAntes As Int32, ByVal BoxNumberDespues As Int32) As String
+        Dim cnn As New SqlConnection
         Try
-            Dim cnn As New SqlConnection
             Dim cmd As New SqlCommand
             Dim _error As String
             cnn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
@@ -475,6 +503,7 @@ Partial Public Class Service1
             cmd.Connection.Close()
             UpdateNSacoEntregaDeVentasIMBIN = "0"
         Catch ex As Exception
+            cnn.Close()
             Throw New Exception(Err.Description)
         End Try
     End Function
@@ -483,8 +512,8 @@ Partial Public Class Service1
 #Region "Entrega De Ventas"
     <WebMethod(Description:="Crea la Recibo de Cobro en el servidor central de POS")> _
     Public Function UpdateEntregaDeVentasDocStatusEnviarIM(ByVal DocBase As Int32) As String
+        Dim cnn As New SqlConnection
         Try
-            Dim cnn As New SqlConnection
             Dim cmd As New SqlCommand
             Dim _error As String
             cnn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
@@ -499,6 +528,7 @@ Partial Public Class Service1
             cmd.Connection.Close()
             UpdateEntregaDeVentasDocStatusEnviarIM = "0"
         Catch ex As Exception
+            cnn.Close()
             Throw New Exception(Err.Description)
         End Try
     End Function
@@ -507,8 +537,8 @@ Partial Public Class Service1
 #Region "Entrega De Ventas"
     <WebMethod(Description:="Crea la Recibo de Cobro en el servidor central de POS")> _
     Public Function UpdateDeleteEntregaDeVentasIM(ByVal DocEntry As Int32, ByVal DocBase As Int32, ByVal CodeBars As String, ByVal BoxNumber As Int32, ByVal UserName As String) As String
+        Dim cnn As New SqlConnection
         Try
-            Dim cnn As New SqlConnection
             Dim cmd As New SqlCommand
             Dim _error As String
             cnn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
@@ -523,6 +553,7 @@ Partial Public Class Service1
             cmd.Parameters.Add("@UserName", SqlDbType.NVarChar)
             cmd.CommandType = CommandType.StoredProcedure
             cmd.CommandText = "NORVALOR_SAP_ENTREGA_VENTA_LINE_UpdateDelete"
+            cmd.Transaction = cnn.BeginTransaction()
             cmd.Parameters("@DocEntry").Value = DocEntry
             cmd.Parameters("@DocBase").Value = DocBase
             cmd.Parameters("@CodeBars").Value = CodeBars
@@ -542,9 +573,11 @@ Partial Public Class Service1
             cmd.Parameters("@CodeBars").Value = CodeBars
             cmd.Parameters("@BoxNumber").Value = BoxNumber
             cmd.ExecuteNonQuery()
+            cmd.Transaction.Commit()
             cmd.Connection.Close()
             UpdateDeleteEntregaDeVentasIM = "0"
         Catch ex As Exception
+            cnn.Close()
             Throw New Exception(Err.Description)
         End Try
     End Function
