@@ -116,6 +116,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Close()
+            cnn.Dispose()
         End Try
 
     End Function
@@ -204,6 +207,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Close()
+            cnn.Dispose()
         End Try
 
     End Function
@@ -238,6 +244,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Close()
+            cnn.Dispose()
         End Try
 
     End Function
@@ -321,6 +330,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Close()
+            cnn.Dispose()
         End Try
 
     End Function
@@ -352,6 +364,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Close()
+            cnn.Dispose()
         End Try
 
     End Function
@@ -383,6 +398,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Close()
+            cnn.Dispose()
         End Try
 
     End Function
@@ -417,6 +435,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Close()
+            cnn.Dispose()
         End Try
 
     End Function
