@@ -22,6 +22,7 @@ Partial Public Class Service1
         Dim sqlComm As New SqlCommand
         Dim sqlAdap As New SqlDataAdapter
 
+        Try
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
 
@@ -63,8 +64,10 @@ Partial Public Class Service1
             End If
         End If
 
-        sqlComm.Connection.Close()
-        sqlComm.Connection.Dispose()
+        Finally
+        cn.Close()
+        cn.Dispose()
+        End Try
 
         Return "SUCCESSFULL"
     End Function
@@ -76,6 +79,7 @@ Partial Public Class Service1
         Dim sqlComm As New SqlCommand
         Dim sqlAdap As New SqlDataAdapter
 
+        Try
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
 
@@ -117,8 +121,10 @@ Partial Public Class Service1
             End If
         End If
 
-        sqlComm.Connection.Close()
-        sqlComm.Connection.Dispose()
+        Finally
+        cn.Close()
+        cn.Dispose()
+        End Try
 
         Return "SUCCESSFULL"
     End Function
@@ -168,12 +174,12 @@ Partial Public Class Service1
                     Next
                 End If
             End If
-            cmd.Connection.Close()
-            cmd.Connection.Dispose()
-
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.ToString
+        Finally
+            cn.Close()
+            cn.Dispose()
         End Try
 
     End Function
@@ -217,6 +223,7 @@ Partial Public Class Service1
         Dim sqlAdap As New SqlDataAdapter
         Dim TransferenciasID As New DataSet
 
+        Try
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
 
@@ -242,8 +249,10 @@ Partial Public Class Service1
             End If
         End If
 
-        sqlComm.Connection.Close()
-        sqlComm.Connection.Dispose()
+        Finally
+        cn.Close()
+        cn.Dispose()
+        End Try
 
         Return "SUCCESSFULL"
     End Function
@@ -285,6 +294,7 @@ Partial Public Class Service1
         Dim sqlAdap As New SqlDataAdapter
         Dim TransferenciasID As New DataSet
 
+        Try
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
 
@@ -310,8 +320,10 @@ Partial Public Class Service1
             End If
         End If
 
-        sqlComm.Connection.Close()
-        sqlComm.Connection.Dispose()
+        Finally
+        cn.Close()
+        cn.Dispose()
+        End Try
 
         Return "SUCCESSFULL"
     End Function
@@ -326,6 +338,7 @@ Partial Public Class Service1
         Dim sqlAdap As New SqlDataAdapter
         Dim TransferenciasID As New DataSet
 
+        Try
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
 
@@ -351,8 +364,10 @@ Partial Public Class Service1
             End If
         End If
 
-        sqlComm.Connection.Close()
-        sqlComm.Connection.Dispose()
+        Finally
+        cn.Close()
+        cn.Dispose()
+        End Try
 
         Return "SUCCESSFULL"
     End Function
