@@ -187,7 +187,7 @@ Partial Public Class Service1
                             .ExecuteNonQuery()
 
                         Catch ex As Exception
-
+                            RespuestaInsert = RespuestaInsert & "Fila " & i & ": " & ex.Message & vbCrLf
                         End Try
 
                     Next
@@ -204,6 +204,10 @@ Partial Public Class Service1
 
             End If
 
+        End If
+
+        If RespuestaInsert <> "" Then
+            Return RespuestaInsert
         End If
 
         Return "SUCCESSFULL"
