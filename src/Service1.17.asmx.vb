@@ -224,6 +224,8 @@ Partial Public Class Service1
                                 cmd2.CommandType = CommandType.StoredProcedure
                                 cmd2.ExecuteNonQuery()
                             Catch ex As Exception
+                                cmd2.Connection.Close()
+                                cmd2.Connection.Dispose()
                                 Return ex.Message
 
                             End Try
@@ -256,7 +258,13 @@ Partial Public Class Service1
         cmd.CommandType = CommandType.Text
         cmd.Connection.Open()
         Dim i As Integer
-        i = cmd.ExecuteNonQuery
+        Try
+            i = cmd.ExecuteNonQuery
+        Catch
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
+            Throw
+        End Try
         If i > 0 Then
             cmd.Parameters.Clear()
             cmd.Connection.Close()
@@ -290,7 +298,13 @@ Partial Public Class Service1
         cmd.CommandType = CommandType.Text
         cmd.Connection.Open()
         Dim i As Integer
-        i = cmd.ExecuteNonQuery
+        Try
+            i = cmd.ExecuteNonQuery
+        Catch
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
+            Throw
+        End Try
         If i > 0 Then
             cmd.Parameters.Clear()
             cmd.Connection.Close()
@@ -322,7 +336,13 @@ Partial Public Class Service1
         cmd.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = CodArticulo
         cmd.Connection.Open()
         Dim i As Integer
-        i = cmd.ExecuteNonQuery
+        Try
+            i = cmd.ExecuteNonQuery
+        Catch
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
+            Throw
+        End Try
         If i > 0 Then
             cmd.Parameters.Clear()
             cmd.Connection.Close()
