@@ -187,6 +187,7 @@ Partial Public Class Service1
         ' ExecuteNonQuery needs an open connection, unlike DataAdapter.Fill, so it is opened
         ' explicitly.
         objSqlCommand.Connection.Open()
+        Try
         ' "SUCCESSFULL" is returned only when at least one row was deleted. An unknown or
         ' already deleted code gives "UNSUCCESSFULL".
         If objSqlCommand.ExecuteNonQuery > 0 Then
@@ -205,6 +206,9 @@ Partial Public Class Service1
             Return "UNSUCCESSFULL"
 
         End If
+        Finally
+            objSqlCommand.Connection.Dispose()
+        End Try
 
 
 
@@ -323,14 +327,14 @@ Partial Public Class Service1
 
         ' NumPerMsr is not selected or grouped here; the factor comes from
         ' GetPiezasPorUnidadEntradaSAPB1 instead.
-        objSqlCommand.CommandText = String.Format("SELECT OPDN.DocNum,OPDN.DocDate, OPDN.bplid,opdn.CANCELED,OPDN.bplname,OPDN.ObjType, 
+        objSqlCommand.CommandText = String.Format("SELECT OPDN.DocEntry,OPDN.DocNum,OPDN.DocDate, OPDN.bplid,opdn.CANCELED,OPDN.bplname,OPDN.ObjType, 
                               PDN1.ItemCode,PDN1.Dscription,sum(PDN1.Quantity) Quantity,PDN1.WhsCode,OITB.ItmsGrpNam,OPDN.DocTime,PDN1.UomCode,PDN1.LineNum,OPDN.Comments 
                               FROM OPDN INNER JOIN PDN1 
                               inner join oitm on pdn1.ItemCode = OITM.ItemCode 
                               inner join OITB on oitm.ItmsGrpCod = OITB.ItmsGrpCod 
                               ON opdn.DocEntry = pdn1.DocEntry where PDN1.Whscode in ({0}) 
                               group by OPDN.DocNum,OPDN.DocDate, OPDN.bplid,OPDN.bplname,OPDN.ObjType, 
-                              PDN1.ItemCode,PDN1.Dscription,PDN1.WhsCode,OITB.ItmsGrpNam,opdn.CANCELED,OPDN.DocTime,PDN1.LineNum,PDN1.UomCode,OPDN.Comments 
+                              PDN1.ItemCode,PDN1.Dscription,PDN1.WhsCode,OITB.ItmsGrpNam,opdn.CANCELED,OPDN.DocTime,PDN1.LineNum,PDN1.UomCode,OPDN.Comments,OPDN.DocEntry 
                                order by PDN1.LineNum", ParametrosLista(objSqlCommand, CodAlm, "CodAlm"))
         objSqlCommand.CommandType = CommandType.Text
         objSqlDataAdapter.SelectCommand = objSqlCommand
@@ -339,9 +343,9 @@ Partial Public Class Service1
         For yvy As Integer = 0 To (dsMoviminetosSAP.Tables(0).Rows.Count - 1)
 
             If dsMoviminetosSAP.Tables(0).Rows.Count > 0 Then
-                ' Each result row costs one extra database round trip. The row's DocNum value
+                ' Each result row costs one extra database round trip. The row's DocEntry value
                 ' is passed as that method's DocEntry argument.
-                dsPiezas = GetPiezasPorUnidadEntradaSAPB1(dsMoviminetosSAP.Tables(0).Rows(yvy)("ItemCode"), (dsMoviminetosSAP.Tables(0).Rows(yvy)("DocNum")))
+                dsPiezas = GetPiezasPorUnidadEntradaSAPB1(dsMoviminetosSAP.Tables(0).Rows(yvy)("ItemCode"), (dsMoviminetosSAP.Tables(0).Rows(yvy)("DocEntry")))
 
                 'entro : O sea esta cancelada
 
