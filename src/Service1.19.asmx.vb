@@ -96,7 +96,7 @@ Partial Public Class Service1
                 ' The factor is the first NumPerMsr returned for this item in the document. If the
                 ' item is on several lines, every line gets that first line's factor. If no row
                 ' comes back, Rows(0) throws.
-                dsCantidadPorUnidad = GetPiezasPorUnidadEntradaPorInvSAPB1(ds.Tables(0).Rows(i)("ItemCode"), ds.Tables(0).Rows(i)("DocNum"))
+                dsCantidadPorUnidad = GetPiezasPorUnidadEntradaPorInvSAPB1(ds.Tables(0).Rows(i)("ItemCode"), DocNum)
 
                 'comprobar si se debe de cambiar la cantidad
                 If ds.Tables(0).Rows(i)("UomCode") = "PZA" Or ds.Tables(0).Rows(i)("UomCode") = "Manual" Then
@@ -233,11 +233,11 @@ Partial Public Class Service1
 
         ' There is no document filter here, so this returns every receipt line in the listed
         ' warehouses. The closing parenthesis is what separates the IN list from GROUP BY.
-        comando.CommandText = "SELECT OIGN.DocNum,OIGN.DocDate, OIGN.bplid,OIGN.bplname,OIGN.ObjType, IGN1.ItemCode,IGN1.Dscription,sum(IGN1.Quantity) Quantity,IGN1.WhsCode,OITB.ItmsGrpNam,OIGN.DocTime,IGN1.UomCode,IGN1.LineNum,OIGN.Comments " & _
+        comando.CommandText = "SELECT OIGN.DocEntry,OIGN.DocNum,OIGN.DocDate, OIGN.bplid,OIGN.bplname,OIGN.ObjType, IGN1.ItemCode,IGN1.Dscription,sum(IGN1.Quantity) Quantity,IGN1.WhsCode,OITB.ItmsGrpNam,OIGN.DocTime,IGN1.UomCode,IGN1.LineNum,OIGN.Comments " & _
         "FROM OIGN INNER JOIN IGN1 inner join oitm on ign1.ItemCode = OITM.ItemCode inner join OITB on oitm.ItmsGrpCod = OITB.ItmsGrpCod ON OIGN.DocEntry = IGN1.DocEntry " & _
         "where " & _
         "IGN1.Whscode in (" & parametrosAlm & ")" & _
-        "group by OIGN.DocNum,OIGN.DocDate, OIGN.bplid,OIGN.bplname,OIGN.ObjType, IGN1.ItemCode,IGN1.Dscription,IGN1.WhsCode,OITB.ItmsGrpNam,OIGN.DocTime,IGN1.LineNum,IGN1.UomCode,OIGN.Comments"
+        "group by OIGN.DocEntry,OIGN.DocNum,OIGN.DocDate, OIGN.bplid,OIGN.bplname,OIGN.ObjType, IGN1.ItemCode,IGN1.Dscription,IGN1.WhsCode,OITB.ItmsGrpNam,OIGN.DocTime,IGN1.LineNum,IGN1.UomCode,OIGN.Comments"
 
         comando.CommandType = CommandType.Text
 
@@ -246,9 +246,9 @@ Partial Public Class Service1
 
         For i As Integer = 0 To ds.Tables(0).Rows.Count - 1 Step 1
             If (ds.Tables(0).Rows.Count > 0) Then
-                ' The DocNum value of each row is passed as the DocEntry argument of the factor
+                ' The DocEntry value of each row is passed as the DocEntry argument of the factor
                 ' lookup.
-                dsCantidadPorUnidad = GetPiezasPorUnidadEntradaPorInvSAPB1(ds.Tables(0).Rows(i)("ItemCode"), ds.Tables(0).Rows(i)("DocNum"))
+                dsCantidadPorUnidad = GetPiezasPorUnidadEntradaPorInvSAPB1(ds.Tables(0).Rows(i)("ItemCode"), ds.Tables(0).Rows(i)("DocEntry"))
 
                 'comprobar si se debe de cambiar la cantidad
                 If ds.Tables(0).Rows(i)("UomCode") = "PZA" Or ds.Tables(0).Rows(i)("UomCode") = "Manual" Then
