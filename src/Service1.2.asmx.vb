@@ -28,7 +28,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
             objConnection.Open()
             Dim objCommand As New OracleClient.OracleCommand(Query, objConnection)
             objCommand.Parameters.AddWithValue("NFactura", If(CObj(NFactura), DBNull.Value))
@@ -40,10 +40,11 @@ Partial Public Class Service1
             _DataSet.Tables.Add(_DataTable)
 
             Return _DataSet
+            End Using
 
         Catch ex As Exception
 
-            Return _DataSet
+            Throw
 
         End Try
 
@@ -60,7 +61,7 @@ Partial Public Class Service1
         Dim Query2 As String = "select NO_TRANSA_CAJA, FORMA_PAGO, MONTO, NO_FISICO_DOC, BANCO FROM PVFORMA_PAGO WHERE NO_TRANSA_CAJA LIKE '%' || :CodSucursal || '16' AND TSTAMP > to_date(:Desde, 'yyyyMMdd') AND TSTAMP < to_date(:Hasta, 'yyyyMMdd') ORDER BY NO_FISICO_DOC"
         Try
 
-            Dim objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
             objConnection.Open()
             Dim objCommand As New OracleClient.OracleCommand(Query2, objConnection)
             Dim objCommand2 As New OracleClient.OracleCommand(Query, objConnection)
@@ -85,10 +86,11 @@ Partial Public Class Service1
             _DataSet.Tables.Add(_DataTable)
 
             Return _DataSet
+            End Using
 
         Catch ex As Exception
 
-            Return _DataSet
+            Throw
 
         End Try
 
@@ -105,7 +107,7 @@ Partial Public Class Service1
         Dim Query2 As String = "select TIPO_DOC, NO_FISICO, CENTROF, NOMBRE_CLIENTE, NO_TRANSA_MOV, TOTAL_BRUTO, TOTAL_DESCUENTO, TOTAL_IMP, TOTAL, FECHA FROM PVHENCABEZADO_MOVIMIENTOS WHERE CENTROD=:CodSucursal AND FECHA >= to_date(:Desde, 'yyyyMMdd') AND FECHA <= to_date(:Hasta, 'yyyyMMdd') ORDER BY NO_FISICO"
         Try
 
-            Dim objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
             objConnection.Open()
             Dim objCommand As New OracleClient.OracleCommand(Query2, objConnection)
             Dim objCommand2 As New OracleClient.OracleCommand(Query, objConnection)
@@ -130,10 +132,11 @@ Partial Public Class Service1
             _DataSet.Tables.Add(_DataTable)
 
             Return _DataSet
+            End Using
 
         Catch ex As Exception
 
-            Return _DataSet
+            Throw
 
         End Try
 
@@ -150,7 +153,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
             objConnection.Open()
             Dim objCommand As New OracleClient.OracleCommand(Query2, objConnection)
             objCommand.Parameters.AddWithValue("CodSucursal", If(CObj(CodSucursal), DBNull.Value))
@@ -165,10 +168,11 @@ Partial Public Class Service1
             _DataSet.Tables.Add(_DataTable2)
 
             Return _DataSet
+            End Using
 
         Catch ex As Exception
 
-            Return _DataSet
+            Throw
 
         End Try
 
@@ -184,7 +188,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
             objConnection.Open()
             Dim objCommand As New OracleClient.OracleCommand(Query, objConnection)
             objCommand.Parameters.AddWithValue("Fecha", If(CObj(Fecha), DBNull.Value))
@@ -197,10 +201,11 @@ Partial Public Class Service1
             _DataSet.Tables.Add(_DataTable)
 
             Return _DataSet
+            End Using
 
         Catch ex As Exception
 
-            Return _DataSet
+            Throw
 
         End Try
 
@@ -216,7 +221,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
             objConnection.Open()
             Dim objCommand As New OracleClient.OracleCommand(Query, objConnection)
             Dim da As New OracleClient.OracleDataAdapter(objCommand)
@@ -227,10 +232,11 @@ Partial Public Class Service1
             _DataSet.Tables.Add(_DataTable)
 
             Return _DataSet
+            End Using
 
         Catch ex As Exception
 
-            Return _DataSet
+            Throw
 
         End Try
 
@@ -308,7 +314,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
             objConnection.Open()
             Dim objCommand As New OracleClient.OracleCommand(Query, objConnection)
             Dim Valores() As Object = {NO_CIA, ID_IDENTIFICACION, COD_CLIENTE, FH_CREA, CENTROD_CREA, NO_TARJETA, TIPO_PERSONA, PREFIJO_NOMBRE, APELLIDO1, APELLIDO2, NOMBRE_PILA, NOMBRE, SEXO, COD_PROFESION, COD_PUESTO, ESCOLARIDAD, IND_ASOCIACION, F_NACIMIENTO, F_AFILIACION, ESTADO_CIVIL, FECHA_MATRIMONIO, IND_NACIONAL, PAIS_NACIONALIDAD, PAIS, PROVINCIA, CANTON, DISTRITO, BARRIO, DIRECCION, EMAIL1, EMAIL2, TELEFONO, FAX, APARTADO_POSTAL, F_IMPRESION_CARNET, CStr(REIMPRESION_CARNET), PROVINCIA_OFICINA, CANTON_OFICINA, DISTRITO_OFICINA, DIRECCION_OFICINA, TELEFONO_OFICINA, FAX_OFICINA, APARTADO_POSTAL_OFICINA, TSTAMP, IND_COD_CLIENTE, NOMBRE_TRABAJO, CONTACTO, IND_EMPLEADO, NO_VENDEDOR, TIPO_CLIENTE, TELEFONO_MOVIL, LUGAR_NACIMIENTO, TIPO_SANGRE, ALERGIAS, ENVIO_TIENDA, FECHA_ENVIO_TIENDA, FECHA_ENVIO_PROV, FECHA_RECIBO_PROV, OBSERVACIONES, ENTREGADO_CLIENTE, FECHA_ENTREGA_CLIENTE}
@@ -320,6 +326,7 @@ Partial Public Class Service1
             objConnection.Close()
 
             Return "SUCCESSFULL"
+            End Using
         Catch ex As Exception
             errores = 1
             Return ex.ToString
@@ -328,7 +335,7 @@ Partial Public Class Service1
     <WebMethod(Description:="Actualiza LogErrorIntegrador en cobros")>
     Public Function UpdateLogErrorIntegradorCobro(NCobro As String, LogErrorIntegrador As String) As String
         Try
-            Dim objConnection As New SqlClient.SqlConnection
+            Using objConnection As New SqlClient.SqlConnection
             Dim objCommand As New SqlClient.SqlCommand
             Dim objAdapter As New SqlClient.SqlDataAdapter
             Dim objDataSet As New Data.DataSet
@@ -355,6 +362,7 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
 
             End If
+            End Using
 
         Catch
             Return Err.Description
@@ -364,7 +372,7 @@ Partial Public Class Service1
     <WebMethod(Description:="Actualiza LogErrorIntegrador en factura")>
     Public Function UpdateLogErrorIntegrador(NumFactura As String, CodCaja As String, CodApertura As String, LogErrorIntegrador As String) As String
         Try
-            Dim objConnection As New SqlClient.SqlConnection
+            Using objConnection As New SqlClient.SqlConnection
             Dim objCommand As New SqlClient.SqlCommand
             Dim objAdapter As New SqlClient.SqlDataAdapter
             Dim objDataSet As New Data.DataSet
@@ -393,6 +401,7 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
 
             End If
+            End Using
 
         Catch
             Return Err.Description
@@ -410,7 +419,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
             objConnection.Open()
             Dim objCommand As New OracleClient.OracleCommand(Query, objConnection)
             objCommand.Parameters.AddWithValue("Compania", If(CObj(Compania), DBNull.Value))
@@ -432,9 +441,10 @@ Partial Public Class Service1
             Else
                 Return False
             End If
+            End Using
         Catch ex As Exception
             errores = 1
-            Return False
+            Throw
         End Try
     End Function
     <WebMethod(Description:="Inserta en la tabla ARINMA del ERP NAF")>
@@ -490,7 +500,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using objConnection As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
             objConnection.Open()
             Dim objCommand As New OracleClient.OracleCommand(Query, objConnection)
             Dim Valores() As Object = {NO_CIA, BODEGA, NO_ARTI, CLASE, CATEGORIA, UBICACION, SAL_ANT_UN, COMP_UN, OTRS_UN, VENT_UN, CONS_UN, SAL_PEND_UN, ENT_PEND_UN, PEDIDOS_PEND, MANIFIESTOPEND, SAL_ANT_MO, COMP_MON, OTRS_MON, VENT_MON, CONS_MON, COSTO_UNI, TOM_FISIC, PROCESO_TOMA, PROCESO_SOLI, NO_SOLIC, ULT_COSTO, EXIST_PREP, COSTO_PREP, AFECTA_COSTO, FEC_U_VEN, NO_CONTEO, COSTO_UNI_DOL, TIPO_CAMBIO, FEC_U_ENT, FEC_U_TOM, TSTAMP, MINIMO, MAXIMO, REORDEN, TIEMPO_REP, NO_CONTEO_DOS, TOMA_FISICA_DOS}
@@ -502,6 +512,7 @@ Partial Public Class Service1
             objConnection.Close()
 
             Return "SUCCESSFULL"
+            End Using
         Catch ex As Exception
             errores = 1
             Return ex.ToString
