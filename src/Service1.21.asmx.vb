@@ -28,7 +28,13 @@ Partial Public Class Service1
         cm.CommandType = CommandType.Text
 
         cm.Connection.Open()
-        Dim modificaciones As Integer = cm.ExecuteNonQuery
+        Dim modificaciones As Integer
+        Try
+            modificaciones = cm.ExecuteNonQuery
+        Catch
+            cm.Connection.Dispose()
+            Throw
+        End Try
         ' Zero rows affected means no queue entry had this code, for example on a second call for
         ' a note already deleted. The caller then gets UNSUCCESSFULL rather than an exception.
         If modificaciones > 0 Then
@@ -104,7 +110,7 @@ Partial Public Class Service1
                 ' Quantity is scaled by the first NumPerMsr returned for the item, so 3 units of
                 ' 12 pieces give 36. If the lookup returns no row, Rows(0) throws and the whole
                 ' call fails.
-                dsPiezasUnidad = GetPiezasPorUnidadNotaCreditoProvSAPB1(ds.Tables(0).Rows(I).Item("ItemCode"), ds.Tables(0).Rows(I).Item("DocNum"))
+                dsPiezasUnidad = GetPiezasPorUnidadNotaCreditoProvSAPB1(ds.Tables(0).Rows(I).Item("ItemCode"), DocEntry)
                 ' A cancelled note (Canceled = C) puts the scaled quantity in InQty and tags the
                 ' row CNCP. Otherwise the quantity goes to OuQty with NCP. Balance is always 0,
                 ' CodCaja and CodApertura are empty, and WhsCodeOrigen and WhsCodeDestino both
@@ -184,7 +190,7 @@ Partial Public Class Service1
         cm.Connection = cn
         ' ParametrosListaAlmacenes adds its parameters to cm while this string is built, so it
         ' must be given the same command that is filled below.
-        cm.CommandText = "SELECT ORPC.DocNum,ORPC.DocDate, ORPC.bplid,ORPC.bplname,ORPC.ObjType, RPC1.ItemCode,RPC1.Dscription,sum((RPC1.Quantity)) Quantity,RPC1.WhsCode,OITB.ItmsGrpNam,ORPC.DocTime,RPC1.uomcode,ORPC.Canceled,RPC1.LineNum,ORPC.Comments FROM ORPC INNER JOIN RPC1 inner join oitm on RPC1.ItemCode = OITM.ItemCode inner join OITB on oitm.ItmsGrpCod = OITB.ItmsGrpCod ON ORPC.DocEntry = RPC1.DocEntry where RPC1.Whscode in (" & ParametrosListaAlmacenes(cm, CodAlm) & ")group by ORPC.DocNum,ORPC.DocDate, ORPC.bplid,ORPC.bplname,ORPC.ObjType,RPC1.LineNum,RPC1.uomcode, RPC1.ItemCode,RPC1.Dscription,RPC1.WhsCode,OITB.ItmsGrpNam,ORPC.DocTime,ORPC.Canceled,ORPC.Comments"
+        cm.CommandText = "SELECT ORPC.DocEntry,ORPC.DocNum,ORPC.DocDate, ORPC.bplid,ORPC.bplname,ORPC.ObjType, RPC1.ItemCode,RPC1.Dscription,sum((RPC1.Quantity)) Quantity,RPC1.WhsCode,OITB.ItmsGrpNam,ORPC.DocTime,RPC1.uomcode,ORPC.Canceled,RPC1.LineNum,ORPC.Comments FROM ORPC INNER JOIN RPC1 inner join oitm on RPC1.ItemCode = OITM.ItemCode inner join OITB on oitm.ItmsGrpCod = OITB.ItmsGrpCod ON ORPC.DocEntry = RPC1.DocEntry where RPC1.Whscode in (" & ParametrosListaAlmacenes(cm, CodAlm) & ")group by ORPC.DocEntry,ORPC.DocNum,ORPC.DocDate, ORPC.bplid,ORPC.bplname,ORPC.ObjType,RPC1.LineNum,RPC1.uomcode, RPC1.ItemCode,RPC1.Dscription,RPC1.WhsCode,OITB.ItmsGrpNam,ORPC.DocTime,ORPC.Canceled,ORPC.Comments"
         cm.CommandType = CommandType.Text
 
         Dim objetos As New DataSet
@@ -220,7 +226,7 @@ Partial Public Class Service1
                 ' Quantity is scaled by the first NumPerMsr returned for the item, so 3 units of
                 ' 12 pieces give 36. If the lookup returns no row, Rows(0) throws and the whole
                 ' call fails.
-                dsPiezasUnidad = GetPiezasPorUnidadNotaCreditoProvSAPB1(ds.Tables(0).Rows(I).Item("ItemCode"), ds.Tables(0).Rows(I).Item("DocNum"))
+                dsPiezasUnidad = GetPiezasPorUnidadNotaCreditoProvSAPB1(ds.Tables(0).Rows(I).Item("ItemCode"), ds.Tables(0).Rows(I).Item("DocEntry"))
                 ' Canceled = C sends the quantity to InQty with CNCP; any other value sends it to
                 ' OuQty with NCP.
                 If ds.Tables(0).Rows(I).Item("CANCELED") = "C" Then
@@ -373,6 +379,7 @@ Partial Public Class Service1
                 ' Each row triggers one stored-procedure call on a single open connection, with no
                 ' transaction. If a call throws, the rows already sent stay applied and the
                 ' exception reaches the caller.
+                Try
                 For I = 0 To Datos.Tables(0).Rows.Count - 1
                     ' Parameters are cleared on every pass because the same names are added again
                     ' for each row.
@@ -390,6 +397,10 @@ Partial Public Class Service1
                     cm.ExecuteNonQuery()
 
                 Next
+                Catch
+                    cm.Connection.Dispose()
+                    Throw
+                End Try
             End If
         End If
 
@@ -420,6 +431,7 @@ Partial Public Class Service1
                 ' This loop follows the same flow as
                 ' SincronizarExistenciaSAPB1IntegradorContabilizacion; only the stored procedure
                 ' differs.
+                Try
                 For I = 0 To Datos.Tables(0).Rows.Count - 1
                     cm.Parameters.Clear()
                     cm.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("itemcode")
@@ -432,6 +444,10 @@ Partial Public Class Service1
                     cm.CommandType = CommandType.StoredProcedure
                     cm.ExecuteNonQuery()
                 Next
+                Catch
+                    cm.Connection.Dispose()
+                    Throw
+                End Try
             End If
         End If
 
