@@ -30,6 +30,7 @@ Partial Public Class Service1
         cmd.CommandText = "delete from [@NORVALOR_CONTABILIZACION] where code = @Entrada"
         cmd.CommandType = CommandType.Text
         cmd.Connection.Open()
+        Try
         ' Zero affected rows, such as an unknown or already deleted code, gives UNSUCCESSFULL. A
         ' second call with the same code therefore never reports success.
         If cmd.ExecuteNonQuery > 0 Then
@@ -43,6 +44,9 @@ Partial Public Class Service1
             cmd.Connection.Dispose()
             Return "UNSUCCESSFULL"
         End If
+        Finally
+            cmd.Connection.Dispose()
+        End Try
     End Function
 
     <WebMethod(Description:="Devuelve DataSet con las Devoluciones en compra de SAP B1")>
@@ -332,10 +336,10 @@ Partial Public Class Service1
         For j = 0 To ds.Tables(0).Rows.Count - 1
             If ds.Tables(0).Rows.Count > 0 Then
 
-                ' ds3 is fetched once per result line. It is passed the row's DocNum column, not
-                ' the DocEntry given to this method. The first cell of its first row scales the
+                ' ds3 is fetched once per result line. It is passed the DocEntry given to this
+                ' method (the DocNum argument). The first cell of its first row scales the
                 ' quantity, so if no row comes back, Rows(0) throws and the whole call fails.
-                ds3 = GetPiezasPorUnidadSalidaInvSAPB1(ds.Tables(0).Rows(j)("ItemCode"), ds.Tables(0).Rows(j)("DocNum"))
+                ds3 = GetPiezasPorUnidadSalidaInvSAPB1(ds.Tables(0).Rows(j)("ItemCode"), DocNum)
 
                 If ds.Tables(0).Rows(j)("UomCode") = "PZA" Or ds.Tables(0).Rows(j)("UomCode") = "Manual" Then
                     ' Goods issues always land in OuQty as Quantity times that cell, e.g. 3 × 12 =
