@@ -35,6 +35,7 @@ Partial Public Class Service1
                 Conexion.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 ComandoSQL.Connection = Conexion
                 ComandoSQL.Connection.Open()
+                Try
                 ' Each row needs itemcode, whscode and Quantity columns. Each row is written by
                 ' its own call, so an error on a later row leaves the earlier rows already
                 ' written.
@@ -54,13 +55,18 @@ Partial Public Class Service1
                     ' would add a second set of parameters with the same names.
                     ComandoSQL.Parameters.Clear()
                 Next
+                Catch
+                    ComandoSQL.Connection.Close()
+                    ComandoSQL.Connection.Dispose()
+                    Throw
+                End Try
             End If
         End If
         ' With no tables or no rows the connection is never opened, and Close and Dispose on a
         ' closed connection do nothing. The call returns SUCCESSFULL in every case that does not
         ' throw.
-        ComandoSQL.Connection.Close()
-        ComandoSQL.Connection.Dispose()
+        Conexion.Close()
+        Conexion.Dispose()
         Return "SUCCESSFULL"
     End Function
     <WebMethod(Description:="Elimina las devoluciones de la tabla de usuario NORVALOR_SALIDAINV")>
@@ -75,6 +81,7 @@ Partial Public Class Service1
         ComandoSQL.CommandText = "delete from [@NORVALOR_SALIDAINV] where code = @Entrada"
         ComandoSQL.CommandType = CommandType.Text
         ComandoSQL.Connection.Open()
+        Try
         ' SUCCESSFULL only when at least one row with that code was deleted. A code that is
         ' already removed or was never present returns UNSUCCESSFULL.
         If ComandoSQL.ExecuteNonQuery > 0 Then
@@ -88,6 +95,11 @@ Partial Public Class Service1
             ComandoSQL.Connection.Dispose()
             Return "UNSUCCESSFULL"
         End If
+        Catch
+            ComandoSQL.Connection.Close()
+            ComandoSQL.Connection.Dispose()
+            Throw
+        End Try
     End Function
     <WebMethod(Description:="Devuelve DataSet con la cantidad de piezas segun la unidad de medida del articulo de  SAP B1")>
     Public Function GetPiezasPorUnidadSalidaInvSAPB1(ByVal CodArticulo As String, ByVal DocEntry As String) As System.Data.DataSet
@@ -146,7 +158,7 @@ Partial Public Class Service1
         ' Adds the warehouse parameters to this command, so the returned names are only valid in
         ' this same command's text.
         Dim NombresAlmacen As String = AgregarParametrosListaAlm(ComandoSQL, CodAlm)
-        ComandoSQL.CommandText = "SELECT OIGE.DocNum,OIGE.DocDate, OIGE.bplid,OIGE.bplname,OIGE.ObjType, IGE1.ItemCode,IGE1.Dscription,sum((IGE1.Quantity)) Quantity,IGE1.WhsCode,OITB.ItmsGrpNam,OIGE.DocTime,IGE1.UomCode,IGE1.LineNum,OIGE.Comments FROM OIGE INNER JOIN IGE1 inner join oitm on IGE1.ItemCode = OITM.ItemCode inner join OITB on oitm.ItmsGrpCod = OITB.ItmsGrpCod ON OIGE.DocEntry = IGE1.DocEntry where IGE1.Whscode in (" & NombresAlmacen & ")group by OIGE.DocNum,OIGE.DocDate, OIGE.bplid,OIGE.bplname,OIGE.ObjType,IGE1.LineNum,IGE1.UomCode, IGE1.ItemCode,IGE1.Dscription,IGE1.WhsCode,OITB.ItmsGrpNam,OIGE.DocTime,OIGE.Comments"
+        ComandoSQL.CommandText = "SELECT OIGE.DocEntry,OIGE.DocNum,OIGE.DocDate, OIGE.bplid,OIGE.bplname,OIGE.ObjType, IGE1.ItemCode,IGE1.Dscription,sum((IGE1.Quantity)) Quantity,IGE1.WhsCode,OITB.ItmsGrpNam,OIGE.DocTime,IGE1.UomCode,IGE1.LineNum,OIGE.Comments FROM OIGE INNER JOIN IGE1 inner join oitm on IGE1.ItemCode = OITM.ItemCode inner join OITB on oitm.ItmsGrpCod = OITB.ItmsGrpCod ON OIGE.DocEntry = IGE1.DocEntry where IGE1.Whscode in (" & NombresAlmacen & ")group by OIGE.DocEntry,OIGE.DocNum,OIGE.DocDate, OIGE.bplid,OIGE.bplname,OIGE.ObjType,IGE1.LineNum,IGE1.UomCode, IGE1.ItemCode,IGE1.Dscription,IGE1.WhsCode,OITB.ItmsGrpNam,OIGE.DocTime,OIGE.Comments"
         ComandoSQL.CommandType = CommandType.Text
         Adapter.SelectCommand = ComandoSQL
         Adapter.Fill(ds)
@@ -154,7 +166,7 @@ Partial Public Class Service1
             If ds.Tables(0).Rows.Count > 0 Then
                 ' Only the first cell of the lookup is used. If it returns no row, Rows(0) raises
                 ' an exception and the whole call fails.
-                dsPiezas = GetPiezasPorUnidadSalidaInvSAPB1(ds.Tables(0).Rows(xyz)("ItemCode"), ds.Tables(0).Rows(xyz)("DocNum"))
+                dsPiezas = GetPiezasPorUnidadSalidaInvSAPB1(ds.Tables(0).Rows(xyz)("ItemCode"), ds.Tables(0).Rows(xyz)("DocEntry"))
                 If ds.Tables(0).Rows(xyz)("UomCode") = "PZA" Or ds.Tables(0).Rows(xyz)("UomCode") = "Manual" Then
                     ' The quantity goes to OuQty as pieces: quantity times the first lookup value.
                     ' For example, 3 units at 12 per unit give 36. InQty and Balance stay 0, and
@@ -318,7 +330,7 @@ Partial Public Class Service1
         Adapter.Fill(ds)
         For xyz As Integer = 0 To ds.Tables(0).Rows.Count - 1
             If ds.Tables(0).Rows.Count > 0 Then
-                dsPiezas = GetPiezasPorUnidadTrasladoSAPB1(ds.Tables(0).Rows(xyz)("ItemCode"), ds.Tables(0).Rows(xyz)("DocNum"))
+                dsPiezas = GetPiezasPorUnidadTrasladoSAPB1(ds.Tables(0).Rows(xyz)("ItemCode"), DocNum)
                 ' A negative transfer line is reported as an inbound quantity with its sign
                 ' flipped and type ANUT. A zero or positive line goes out as OuQty with type TM.
                 ' For -2 units at 6 pieces each, InQty is (-2 × 6) × -1 = 12.
