@@ -32,6 +32,7 @@ Partial Public Class Service1
         SQL_Command.CommandType = CommandType.Text
         ' ExecuteNonQuery needs an open connection, unlike Fill in the query methods.
         SQL_Command.Connection.Open()
+        Try
 
         ' ExecuteNonQuery returns the number of rows deleted. If no row has that code the result
         ' is UNSUCCESSFULL. Several rows sharing the code are all removed and still give
@@ -47,6 +48,9 @@ Partial Public Class Service1
             SQL_Command.Connection.Dispose()
             Return "UNSUCCESSFULL"
         End If
+        Finally
+            SQL_Command.Connection.Dispose()
+        End Try
     End Function
 
     ''' <summary>
@@ -224,7 +228,7 @@ Partial Public Class Service1
                 ' The lookup must return at least one NumPerMsr row; with none, Rows(0) below
                 ' throws and the whole call fails. Each line runs its own query on its own
                 ' connection.
-                DSPiezas = GetPiezasPorUnidadDevolucionSAPB1(DS.Tables(0).Rows(i).Item("ItemCode"), DS.Tables(0).Rows(i).Item("DocNum"))
+                DSPiezas = GetPiezasPorUnidadDevolucionSAPB1(DS.Tables(0).Rows(i).Item("ItemCode"), DocNum)
 
                 ' Same rule as the other listing. Canceled (C) fills InQty with CDVC, anything
                 ' else fills OuQty with DVC. Column names match the query regardless of case.
@@ -278,6 +282,7 @@ Partial Public Class Service1
         SQL_Command.CommandText = "delete from [@NORVALOR_DEVOLUCIONES] where code = @Entrada"
         SQL_Command.CommandType = CommandType.Text
         SQL_Command.Connection.Open()
+        Try
 
         If SQL_Command.ExecuteNonQuery > 0 Then
             SQL_Command.Parameters.Clear()
@@ -290,6 +295,9 @@ Partial Public Class Service1
             SQL_Command.Connection.Dispose()
             Return "UNSUCCESSFULL"
         End If
+        Finally
+            SQL_Command.Connection.Dispose()
+        End Try
     End Function
 
 
@@ -381,7 +389,7 @@ Partial Public Class Service1
 
         ' Only the generated parameter names are joined into the SQL text, for example
         ' "@Almacen0,@Almacen1,@Almacen2". The codes themselves travel as parameter values.
-        SQL_Command.CommandText = "SELECT ORPD.DocNum,ORPD.DocDate, ORPD.bplid,ORPD.bplname,ORPD.ObjType, RPD1.ItemCode,RPD1.Dscription,sum((RPD1.Quantity)) Quantity,RPD1.WhsCode,OITB.ItmsGrpNam,ORPD.DocTime,rpd1.uomcode,ORPD.Canceled,RPD1.LineNum,ORPD.Comments FROM ORPD INNER JOIN RPD1 inner join oitm on RPD1.ItemCode = OITM.ItemCode inner join OITB on oitm.ItmsGrpCod = OITB.ItmsGrpCod ON ORPD.DocEntry = RPD1.DocEntry where RPD1.Whscode in (" & ListaAlmacenes & ")group by ORPD.DocNum,ORPD.DocDate, ORPD.bplid,ORPD.bplname,ORPD.ObjType,RPD1.LineNum,rpd1.uomcode, RPD1.ItemCode,RPD1.Dscription,RPD1.WhsCode,OITB.ItmsGrpNam,ORPD.DocTime,ORPD.Canceled,ORPD.Comments"
+        SQL_Command.CommandText = "SELECT ORPD.DocEntry,ORPD.DocNum,ORPD.DocDate, ORPD.bplid,ORPD.bplname,ORPD.ObjType, RPD1.ItemCode,RPD1.Dscription,sum((RPD1.Quantity)) Quantity,RPD1.WhsCode,OITB.ItmsGrpNam,ORPD.DocTime,rpd1.uomcode,ORPD.Canceled,RPD1.LineNum,ORPD.Comments FROM ORPD INNER JOIN RPD1 inner join oitm on RPD1.ItemCode = OITM.ItemCode inner join OITB on oitm.ItmsGrpCod = OITB.ItmsGrpCod ON ORPD.DocEntry = RPD1.DocEntry where RPD1.Whscode in (" & ListaAlmacenes & ")group by ORPD.DocEntry,ORPD.DocNum,ORPD.DocDate, ORPD.bplid,ORPD.bplname,ORPD.ObjType,RPD1.LineNum,rpd1.uomcode, RPD1.ItemCode,RPD1.Dscription,RPD1.WhsCode,OITB.ItmsGrpNam,ORPD.DocTime,ORPD.Canceled,ORPD.Comments"
         SQL_Command.CommandType = CommandType.Text
         SQL_Adapter.SelectCommand = SQL_Command
 
@@ -398,7 +406,7 @@ Partial Public Class Service1
 
                 ' Same precondition: at least one NumPerMsr row per line, or Rows(0) throws. One
                 ' extra query per line.
-                DSPiezas = GetPiezasPorUnidadDevolucionSAPB1(DS.Tables(0).Rows(i).Item("ItemCode"), DS.Tables(0).Rows(i).Item("DocNum"))
+                DSPiezas = GetPiezasPorUnidadDevolucionSAPB1(DS.Tables(0).Rows(i).Item("ItemCode"), DS.Tables(0).Rows(i).Item("DocEntry"))
 
                 ' The columns are looked up as "CANCELED" and "UomCode" while the query returns
                 ' Canceled and uomcode. DataRow lookup falls back to a case-insensitive match. A
