@@ -57,6 +57,7 @@ Partial Public Class Service1
         objCommand.CommandText = "delete from [@NORVALOR_ENTREGA] where code = @Entrega"
         objCommand.CommandType = CommandType.Text
         objCommand.Connection.Open()
+        Try
         Dim idreturn As Integer = objCommand.ExecuteNonQuery()
         If idreturn > 0 Then
             objCommand.Parameters.Clear()
@@ -69,6 +70,9 @@ Partial Public Class Service1
             objCommand.Connection.Dispose()
             Return "UNSUCCESSFULL"
         End If
+        Finally
+            objConn.Dispose()
+        End Try
 
     End Function
 
@@ -204,6 +208,7 @@ Partial Public Class Service1
                 objConn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 objCommand.Connection = objConn
                 objCommand.Connection.Open()
+                Try
                 objCommand.Parameters.Add("@DocEntry", SqlDbType.Int)
                 objCommand.Parameters.Add("@DocNum", SqlDbType.Int)
                 objCommand.Parameters.Add("@Currency", SqlDbType.NVarChar)
@@ -255,13 +260,17 @@ Partial Public Class Service1
                     objCommand.ExecuteNonQuery()
 
                 Next
+                Finally
+                    objConn.Close()
+                    objConn.Dispose()
+                End Try
 
 
             End If
         End If
 
-        objCommand.Connection.Close()
-        objCommand.Connection.Dispose()
+        objConn.Close()
+        objConn.Dispose()
         Return "SUCCESSFULL"
     End Function
 
@@ -277,6 +286,7 @@ Public Function SincronizarEntragaTransaccional(Documento As String, Sucursal As
                 objConn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 objCommand.Connection = objConn
                 objCommand.Connection.Open()
+                Try
                 objCommand.Parameters.Add("@NrodocumentoSap", SqlDbType.NVarChar)
                 objCommand.Parameters.Add("@Fecha", SqlDbType.Date)
                 objCommand.Parameters.Add("@TipoDocumento", SqlDbType.NVarChar)
@@ -325,13 +335,17 @@ Public Function SincronizarEntragaTransaccional(Documento As String, Sucursal As
                     objCommand.ExecuteNonQuery()
 
                 Next
+                Finally
+                    objConn.Close()
+                    objConn.Dispose()
+                End Try
 
 
             End If
         End If
 
-        objCommand.Connection.Close()
-        objCommand.Connection.Dispose()
+        objConn.Close()
+        objConn.Dispose()
         Return "SUCCESSFULL"
     End Function
 
@@ -380,7 +394,7 @@ Public Function SincronizarEntragaTransaccional(Documento As String, Sucursal As
                 Return objDataset
             End If
         Else
-
+            Return objDataset
         End If
     End Function
 
@@ -395,6 +409,7 @@ Public Function SincronizarEntragaTransaccional(Documento As String, Sucursal As
                 objConn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 objCommand.Connection = objConn
                 objCommand.Connection.Open()
+                Try
 
                 objCommand.CommandText = "NORVALOR_POS_InsertOrUpdateSerialesTransaccional"
                 For i As Integer = 0 To Datos.Tables(0).Rows.Count - 1
@@ -412,10 +427,14 @@ Public Function SincronizarEntragaTransaccional(Documento As String, Sucursal As
                     objCommand.ExecuteNonQuery()
 
                 Next
+                Finally
+                    objConn.Close()
+                    objConn.Dispose()
+                End Try
             End If
         End If
-        objCommand.Connection.Close()
-        objCommand.Connection.Dispose()
+        objConn.Close()
+        objConn.Dispose()
         Return "SUCCESSFULL"
     End Function
 #End Region
