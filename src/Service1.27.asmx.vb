@@ -50,9 +50,12 @@ Partial Public Class Service1
 
         'Ejecucion del comando
         da.SelectCommand = cmd
-        da.Fill(ds)
-        cmd.Connection.Close()
-        cmd.Connection.Dispose()
+        Try
+            da.Fill(ds)
+        Finally
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
+        End Try
 
         'Datos lineas
         Cn.ConnectionString = Globales.KLKPOS_ConnectionStringSAP
@@ -79,9 +82,12 @@ Partial Public Class Service1
 
         'Ejecucion del comando
         daline.SelectCommand = cmdline
-        daline.Fill(dsline)
-        cmdline.Connection.Close()
-        cmdline.Connection.Dispose()
+        Try
+            daline.Fill(dsline)
+        Finally
+            cmdline.Connection.Close()
+            cmdline.Connection.Dispose()
+        End Try
 
         listStringResult(0) = JsonConvert.SerializeObject(ds)
         listStringResult(1) = JsonConvert.SerializeObject(dsline)
@@ -145,6 +151,7 @@ Partial Public Class Service1
                 CnProdAcceso.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
                 CmdlineosAcceso.Connection = CnProdAcceso
                 CmdlineosAcceso.Connection.Open()
+                Try
                 'recorro las tablas
                 For i As Decimal = 0 To Datos.Tables(0).Rows.Count - 1
                     CmdlineosAcceso.Parameters.Clear()
@@ -194,6 +201,9 @@ Partial Public Class Service1
                         Next
                     End If
                 Next
+                Finally
+                    CmdlineosAcceso.Connection.Close()
+                End Try
             End If
         End If
 
@@ -221,6 +231,7 @@ Partial Public Class Service1
                 CnProdAcceso.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
                 CmdlineosAcceso.Connection = CnProdAcceso
                 CmdlineosAcceso.Connection.Open()
+                Try
                 'recorro las tablas
                 For i As Decimal = 0 To Datos.Tables(0).Rows.Count - 1
                     CmdlineosAcceso.Parameters.Clear()
@@ -241,6 +252,9 @@ Partial Public Class Service1
                     CmdlineosAcceso.CommandType = CommandType.StoredProcedure
                     CmdlineosAcceso.ExecuteNonQuery()
                 Next
+                Finally
+                    CmdlineosAcceso.Connection.Close()
+                End Try
 
             End If
         End If
