@@ -214,11 +214,12 @@ Partial Public Class Service1
                 End If
             Next
 
-            SqlCommandObj.Connection.Close()
-            SqlCommandObj.Connection.Dispose()
             Return "SUCCESSFULL"
         Catch ex As Exception
-
+            Return ex.Message
+        Finally
+            SqlConnectionObj.Close()
+            SqlConnectionObj.Dispose()
         End Try
 
     End Function
@@ -245,6 +246,9 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlConnectionObj.Close()
+            SqlConnectionObj.Dispose()
         End Try
     End Function
 
@@ -270,6 +274,9 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlConnectionObj.Close()
+            SqlConnectionObj.Dispose()
         End Try
     End Function
 
@@ -292,6 +299,9 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlConnectionObj.Close()
+            SqlConnectionObj.Dispose()
         End Try
     End Function
 
@@ -318,6 +328,9 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlConnectionObj.Close()
+            SqlConnectionObj.Dispose()
         End Try
     End Function
 
@@ -413,6 +426,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlConnectionObj.Close()
+            SqlConnectionObj.Dispose()
         End Try
     End Function
 
@@ -438,6 +454,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlConnectionObj.Close()
+            SqlConnectionObj.Dispose()
         End Try
     End Function
 
@@ -521,6 +540,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlConnectionObj.Close()
+            SqlConnectionObj.Dispose()
         End Try
 
     End Function
@@ -530,12 +552,12 @@ Partial Public Class Service1
     ''' </summary>
     <WebMethod(Description:="Elimina un Elemento del tipo de Embalaje")> _
     Public Function DeleteTipoEmbalaje(ByVal Codigo As String) As String
+        Dim SqlConnectionObj As New SqlConnection()
+        Dim SqlCommandObj As New SqlCommand()
 
         Try
 
 
-            Dim SqlConnectionObj As New SqlConnection()
-            Dim SqlCommandObj As New SqlCommand()
 
             'Seteando objetos de la BD
             SqlConnectionObj.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -554,6 +576,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlConnectionObj.Close()
+            SqlConnectionObj.Dispose()
         End Try
 
     End Function
