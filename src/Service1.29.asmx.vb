@@ -75,14 +75,16 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Dispose()
         End Try
     End Function
 
     <WebMethod(Description:="Elimina un Elemento del tipo de Embalaje")>
     Public Function DeleteContenedor(Codigo As String) As String
+        Dim cnn As New SqlConnection
+        Dim cmd As New SqlCommand
         Try
-            Dim cnn As New SqlConnection
-            Dim cmd As New SqlCommand
             cnn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cmd.Connection = cnn
             cmd.CommandText = "sp_NORVALOR_CONTENEDORDESGLOSE_DeleteRow"
@@ -96,6 +98,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Dispose()
         End Try
     End Function
 
@@ -172,6 +176,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Dispose()
         End Try
     End Function
     <WebMethod(Description:="Devuelve DataSet con todos los documentos por enviar a SAP B1")>
@@ -235,6 +241,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Dispose()
         End Try
 
     End Function
@@ -263,6 +271,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Dispose()
         End Try
     End Function
     <WebMethod(Description:="Obtiene los renglones de los traslados de Profit 2K8")>
@@ -287,6 +297,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Dispose()
         End Try
     End Function
     <WebMethod(Description:="Obtiene los renglones de los traslados de Profit 2K8")>
@@ -372,6 +384,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Dispose()
         End Try
     End Function
     <WebMethod(Description:="Obtiene los renglones de los traslados de Profit 2K8")>
@@ -424,6 +438,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Dispose()
         End Try
     End Function
 
