@@ -142,7 +142,7 @@ Partial Public Class Service1
                                    TERMINAL}
 
         Try
-            Dim conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
             Dim cmd As New OracleCommand(SqlCommand, conn)
             For i As Integer = 0 To Valores.Length - 1
@@ -153,6 +153,7 @@ Partial Public Class Service1
             dr = cmd.ExecuteReader
             conn.Close()
             Return "SUCCESSFULL"
+            End Using
         Catch ex As Exception
             errores = 1
             Return ex.ToString
@@ -263,7 +264,7 @@ Partial Public Class Service1
                                    TERMINAL}
 
         Try
-            Dim conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
             Dim cmd As New OracleCommand(SqlCommand, conn)
             For i As Integer = 0 To Valores.Length - 1
@@ -274,6 +275,7 @@ Partial Public Class Service1
             dr = cmd.ExecuteReader
             conn.Close()
             Return "SUCCESSFULL"
+            End Using
         Catch ex As Exception
             errores = 1
             Return ex.ToString
@@ -291,7 +293,7 @@ Partial Public Class Service1
         Dim SqlCommand As String
 
         Try
-            Dim conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
 
             SqlCommand = "DELETE FROM PVFORMA_PAGO WHERE NO_TRANSA_CAJA = :NO_TRANSA_CAJA"
@@ -313,6 +315,7 @@ Partial Public Class Service1
 
             conn.Close()
             Return "SUCCESSFULL"
+            End Using
         Catch ex As Exception
             errores = 1
             Return ex.ToString
@@ -330,7 +333,7 @@ Partial Public Class Service1
         Dim SqlCommand As String
 
         Try
-            Dim conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
 
             SqlCommand = "DELETE FROM PVHLINEAS_MOVIMIENTO WHERE NO_TRANSA_MOV = :NO_TRANSA_MOV"
@@ -352,6 +355,7 @@ Partial Public Class Service1
 
             conn.Close()
             Return "SUCCESSFULL"
+            End Using
         Catch ex As Exception
             errores = 1
             Return ex.ToString
@@ -369,7 +373,7 @@ Partial Public Class Service1
         Dim SqlCommand As String
 
         Try
-            Dim conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
 
             SqlCommand = "UPDATE PVHENCABEZADO_MOVIMIENTOS set ERRORINTEGRACIONAF=:ESTATUS WHERE NO_TRANSA_MOV = :NO_TRANSA_MOV"
@@ -383,6 +387,7 @@ Partial Public Class Service1
 
             conn.Close()
             Return "SUCCESSFULL"
+            End Using
         Catch ex As Exception
             errores = 1
             Return ex.ToString
@@ -403,7 +408,7 @@ Partial Public Class Service1
         SqlCommand = "select NO_TRANSA_MOV FROM PVHENCABEZADO_MOVIMIENTOS WHERE NO_TRANSA_MOV = :NO_TRANSA_MOV"
 
         Try
-            Dim conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
             Dim cmd As New OracleCommand(SqlCommand, conn)
             cmd.Parameters.AddWithValue("NO_TRANSA_MOV", If(CObj(NO_TRANSA_MOV), DBNull.Value))
@@ -417,9 +422,10 @@ Partial Public Class Service1
             da.Dispose()
             conn.Close()
             Return (DSJSON.Tables(0).Rows.Count > 0)
+            End Using
         Catch ex As Exception
             errores = 1
-            Return ex.ToString
+            Throw
         End Try
 
     End Function
@@ -468,7 +474,7 @@ Partial Public Class Service1
                                    TSTAMP}
 
         Try
-            Dim conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
             Dim cmd As New OracleCommand(SqlCommand, conn)
             For i As Integer = 0 To Valores.Length - 1
@@ -479,6 +485,7 @@ Partial Public Class Service1
             dr = cmd.ExecuteReader
             conn.Close()
             Return "SUCCESSFULL"
+            End Using
         Catch ex As Exception
             errores = 1
             Return ex.ToString
@@ -589,7 +596,7 @@ Partial Public Class Service1
                                    NO_TRANSA_NC_P}
 
         Try
-            Dim conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
             Dim cmd As New OracleCommand(SqlCommand, conn)
             For i As Integer = 0 To Valores.Length - 1
@@ -600,6 +607,7 @@ Partial Public Class Service1
             dr = cmd.ExecuteReader
             conn.Close()
             Return "SUCCESSFULL"
+            End Using
         Catch ex As Exception
             errores = 1
             Return ex.ToString
@@ -667,7 +675,7 @@ Partial Public Class Service1
                                    MONTO_TOTAL}
 
         Try
-            Dim conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
             Dim cmd As New OracleCommand(SqlCommand, conn)
             For i As Integer = 0 To Valores.Length - 1
@@ -678,6 +686,7 @@ Partial Public Class Service1
             dr = cmd.ExecuteReader
             conn.Close()
             Return "SUCCESSFULL"
+            End Using
         Catch ex As Exception
             errores = 1
             Return ex.ToString
@@ -796,7 +805,7 @@ Partial Public Class Service1
                                    TOTAL_NETO_DOL}
 
         Try
-            Dim conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
             Dim cmd As New OracleCommand(SqlCommand, conn)
             For i As Integer = 0 To Valores.Length - 1
@@ -807,6 +816,7 @@ Partial Public Class Service1
             dr = cmd.ExecuteReader
             conn.Close()
             Return "SUCCESSFULL"
+            End Using
         Catch ex As Exception
             errores = 1
             Return ex.ToString
