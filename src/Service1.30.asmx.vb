@@ -29,7 +29,10 @@ Partial Public Class Service1
         Connection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
         Command.Connection = Connection
         Command.Connection.Open()
+        Dim objTrans As SqlTransaction = Nothing
         Try
+            objTrans = Connection.BeginTransaction
+            Command.Transaction = objTrans
 
             Dim i As Integer
             For i = 0 To DatosFactCompra.Tables(0).Rows.Count - 1
@@ -61,11 +64,15 @@ Partial Public Class Service1
 
             Next i
 
+            objTrans.Commit()
 
             CreateFacturaCompraProfit2K8 = "SUCCESSFULL"
 
 
         Catch ex As Exception
+            If Not IsNothing(objTrans) AndAlso Not IsNothing(objTrans.Connection) Then
+                objTrans.Rollback()
+            End If
             CreateFacturaCompraProfit2K8 = ex.Message
         Finally
             Command.Connection.Close()
