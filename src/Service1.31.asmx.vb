@@ -229,7 +229,7 @@ Partial Public Class Service1
         Command.Parameters.Clear()
 
         Command.CommandText = "NORVALOR_UPDATE_SALDO_CUENTA_BANCO"
-        Command.Parameters.Add("@cod_cta", SqlDbType.Char).Value = CobroLine.Item("CodigoBancoFPago")
+        Command.Parameters.Add("@cod_cta", SqlDbType.Char).Value = CobroLine.Item("CodigoCuentaBancaria")
         Command.Parameters.Add("@monto", SqlDbType.Decimal).Value =
             IIf(CobroLine.Item("ComentarioUSD") = "", CobroLine.Item("Monto"), CobroLine.Item("MontoUsd"))
         Command.ExecuteNonQuery()
