@@ -234,7 +234,7 @@ Partial Public Class Service1
             cmdProfit.Parameters.Add("@cob_num", SqlDbType.Int).Value = CorrelativoCobro
             cmdProfit.Parameters.Add("@reng_num", SqlDbType.Int).Value = 1
             cmdProfit.Parameters.Add("@tp_doc_cob", SqlDbType.Char).Value = "N/CR"
-            cmdProfit.Parameters.Add("@doc_num", SqlDbType.Int).Value = CorrelativoNotaCreditoProfit
+            cmdProfit.Parameters.Add("@doc_num", SqlDbType.Int).Value = CorrelativoDocumCCNotaCredito
             cmdProfit.Parameters.Add("@neto", SqlDbType.Decimal).Value = DatosNotaCredito.Tables(0).Rows(0).Item("Total")
             cmdProfit.Parameters.Add("@neto_tmp", SqlDbType.Decimal).Value = 0
             cmdProfit.Parameters.Add("@dppago", SqlDbType.Decimal).Value = 0
