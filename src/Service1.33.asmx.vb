@@ -222,6 +222,8 @@ Partial Public Class Service1
 
 
         Catch ex As Exception
+            Command.Connection.Close()
+            Command.Connection.Dispose()
             Return ex.Message
         End Try
 
@@ -310,7 +312,10 @@ Partial Public Class Service1
                 Connexion.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 Command.Connection = Connexion
                 Command.Connection.Open()
+                Dim Transaccion As SqlClient.SqlTransaction = Command.Connection.BeginTransaction()
+                Command.Transaction = Transaccion
 
+                Try
                 Command.CommandText = "DELETE NORVALOR_SAP_BANCO_INT"
                 Command.ExecuteNonQuery()
                 'BORRO TODOS LOS DATOS EXISTENTES EN BANCOS INT
@@ -327,6 +332,11 @@ Partial Public Class Service1
                     Command.CommandType = CommandType.StoredProcedure
                     Command.ExecuteNonQuery()
                 Next
+                Transaccion.Commit()
+                Finally
+                    Command.Connection.Close()
+                    Command.Connection.Dispose()
+                End Try
 
             End If
         End If
@@ -374,7 +384,9 @@ Partial Public Class Service1
                 Connexion.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 Command.Connection = Connexion
                 Command.Connection.Open()
+                Command.Transaction = Command.Connection.BeginTransaction()
 
+                Try
                 Command.CommandText = "DELETE NORVALOR_SAP_CAJA"
                 Command.ExecuteNonQuery()
 
@@ -387,6 +399,11 @@ Partial Public Class Service1
                     Command.CommandType = CommandType.StoredProcedure
                     Command.ExecuteNonQuery()
                 Next
+                Command.Transaction.Commit()
+                Finally
+                    Command.Connection.Close()
+                    Command.Connection.Dispose()
+                End Try
 
             End If
         End If
@@ -433,7 +450,9 @@ Partial Public Class Service1
                 Connexion.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 Command.Connection = Connexion
                 Command.Connection.Open()
+                Command.Transaction = Command.Connection.BeginTransaction()
 
+                Try
                 Command.CommandText = "DELETE NORVALOR_SAP_TARJETA"
                 Command.ExecuteNonQuery()
 
@@ -450,6 +469,11 @@ Partial Public Class Service1
                     Command.CommandType = CommandType.StoredProcedure
                     Command.ExecuteNonQuery()
                 Next
+                Command.Transaction.Commit()
+                Finally
+                    Command.Connection.Close()
+                    Command.Connection.Dispose()
+                End Try
 
             End If
         End If
