@@ -47,6 +47,9 @@ Partial Public Class Service1
                 NORVALOR_BACKOFICE_Connection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 cmd.Connection = NORVALOR_BACKOFICE_Connection
                 cmd.Connection.Open()
+                Dim Transaccion As SqlTransaction = cmd.Connection.BeginTransaction()
+                cmd.Transaction = Transaccion
+                Try
 
                 cmd.CommandText = "DELETE NORVALOR_SAP_CUENTABANCO"
                 cmd.ExecuteNonQuery()
@@ -67,6 +70,12 @@ Partial Public Class Service1
                     cmd.ExecuteNonQuery()
                     cmd.Parameters.Clear()
                 Next
+                Transaccion.Commit()
+                Catch
+                    cmd.Connection.Close()
+                    cmd.Connection.Dispose()
+                    Throw
+                End Try
             End If
         End If
 
@@ -173,6 +182,8 @@ Partial Public Class Service1
                     cmd.Connection.Close()
                     cmd.Connection.Dispose()
                 Catch ex As Exception
+                    cmd.Connection.Close()
+                    cmd.Connection.Dispose()
                     Return "UNSUCCESSFULL" & ex.ToString
                 End Try
 
@@ -229,6 +240,8 @@ Partial Public Class Service1
                         cmd.CommandType = CommandType.StoredProcedure
                         cmd.ExecuteNonQuery()
                     Catch ex As Exception
+                        cmd.Connection.Close()
+                        cmd.Connection.Dispose()
                         Return ex.Message
                     End Try
                 Next
@@ -275,6 +288,8 @@ Partial Public Class Service1
                 NORVALOR_BACKOFICE_Connection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 cmd.Connection = NORVALOR_BACKOFICE_Connection
                 cmd.Connection.Open()
+                cmd.Transaction = cmd.Connection.BeginTransaction()
+                Try
 
                 cmd.CommandText = "DELETE NORVALOR_SAP_ALMACEN"
                 cmd.ExecuteNonQuery()
@@ -290,6 +305,10 @@ Partial Public Class Service1
                     cmd.ExecuteNonQuery()
                     cmd.Parameters.Clear()
                 Next
+                cmd.Transaction.Commit()
+                Finally
+                    cmd.Connection.Close()
+                End Try
             End If
         End If
 
@@ -333,6 +352,8 @@ Partial Public Class Service1
                 NORVALOR_BACKOFICE_Connection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 cmd.Connection = NORVALOR_BACKOFICE_Connection
                 cmd.Connection.Open()
+                cmd.Transaction = cmd.Connection.BeginTransaction()
+                Try
 
                 cmd.CommandText = "DELETE NORVALOR_SAP_IMPUESTOS"
                 cmd.ExecuteNonQuery()
@@ -349,6 +370,10 @@ Partial Public Class Service1
                     cmd.ExecuteNonQuery()
                     cmd.Parameters.Clear()
                 Next
+                cmd.Transaction.Commit()
+                Finally
+                    cmd.Connection.Close()
+                End Try
             End If
         End If
 
@@ -393,6 +418,7 @@ Partial Public Class Service1
                 NORVALOR_BACKOFICE_Connection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 cmd.Connection = NORVALOR_BACKOFICE_Connection
                 cmd.Connection.Open()
+                cmd.Transaction = cmd.Connection.BeginTransaction()
 
                 cmd.CommandText = "DELETE NORVALOR_SAP_MONEDA"
                 cmd.ExecuteNonQuery()
@@ -409,9 +435,12 @@ Partial Public Class Service1
                         cmd.CommandType = CommandType.StoredProcedure
                         cmd.ExecuteNonQuery()
                     Catch ex As Exception
+                        cmd.Connection.Close()
+                        cmd.Connection.Dispose()
                         Return ex.Message
                     End Try
                 Next
+                cmd.Transaction.Commit()
             End If
         End If
 
@@ -455,6 +484,7 @@ Partial Public Class Service1
                 NORVALOR_BACKOFICE_Connection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 cmd.Connection = NORVALOR_BACKOFICE_Connection
                 cmd.Connection.Open()
+                cmd.Transaction = cmd.Connection.BeginTransaction()
 
                 cmd.CommandText = "DELETE NORVALOR_SAP_VENDEDOR"
                 cmd.ExecuteNonQuery()
@@ -467,14 +497,17 @@ Partial Public Class Service1
                         cmd.Parameters.Add("@Activo", SqlDbType.NVarChar).Value = Not Datos.Tables(0).Rows(i)("condic")
                         cmd.Parameters.Add("@FechaCreacion", SqlDbType.Date).Value = Date.Today
                         cmd.Parameters.Add("@FechaModificacion", SqlDbType.Date).Value = Date.Today
-                        cmd.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(i)("comisionv") / 100
+                        cmd.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = usuario
                         cmd.CommandText = "NORVALOR_POS_InsertOrUpdateVendedor"
                         cmd.CommandType = CommandType.StoredProcedure
                         cmd.ExecuteNonQuery()
                     Catch ex As Exception
+                        cmd.Connection.Close()
+                        cmd.Connection.Dispose()
                         Return ex.Message
                     End Try
                 Next
+                cmd.Transaction.Commit()
             End If
         End If
 
@@ -512,6 +545,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
         End Try
     End Function
 #End Region
