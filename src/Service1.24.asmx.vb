@@ -76,8 +76,8 @@ Partial Public Class Service1
         ' which is the origin warehouse. LineNum is in the GROUP BY, so sum(Quantity) totals one
         ' document line, not one item. Any column added to the SELECT must also be added to the
         ' GROUP BY.
-        cmd.CommandText = "SELECT OWTR.DocNum,OWTR.DocDate, OWTR.bplid,OWTR.CANCELED,OWTR.bplname,OWTR.ObjType, WTR1.ItemCode,WTR1.Dscription,sum(WTR1.Quantity) Quantity,WTR1.FromWhsCod,WTR1.WhsCode,OITB.ItmsGrpNam,OWTR.DocTime,WTR1.UomCode,WTR1.LineNum,OWTR.Comments  FROM OWTR INNER JOIN WTR1 inner join oitm on WTR1.ItemCode = OITM.ItemCode inner join OITB on oitm.ItmsGrpCod = OITB.ItmsGrpCod ON OWTR.DocEntry = WTR1.DocEntry where WTR1.FromWhsCod in (" & String.Join(",", almacenes) & ") " _
-            & "group by OWTR.DocNum, OWTR.DocDate,OWTR.bplid,OWTR.bplname,OWTR.ObjType, WTR1.ItemCode,WTR1.Dscription,WTR1.FromWhsCod,WTR1.WhsCode,OITB.ItmsGrpNam,OWTR.CANCELED,OWTR.DocTime,WTR1.LineNum,WTR1.UomCode,OWTR.Comments "
+        cmd.CommandText = "SELECT OWTR.DocEntry,OWTR.DocNum,OWTR.DocDate, OWTR.bplid,OWTR.CANCELED,OWTR.bplname,OWTR.ObjType, WTR1.ItemCode,WTR1.Dscription,sum(WTR1.Quantity) Quantity,WTR1.FromWhsCod,WTR1.WhsCode,OITB.ItmsGrpNam,OWTR.DocTime,WTR1.UomCode,WTR1.LineNum,OWTR.Comments  FROM OWTR INNER JOIN WTR1 inner join oitm on WTR1.ItemCode = OITM.ItemCode inner join OITB on oitm.ItmsGrpCod = OITB.ItmsGrpCod ON OWTR.DocEntry = WTR1.DocEntry where WTR1.FromWhsCod in (" & String.Join(",", almacenes) & ") " _
+            & "group by OWTR.DocEntry,OWTR.DocNum, OWTR.DocDate,OWTR.bplid,OWTR.bplname,OWTR.ObjType, WTR1.ItemCode,WTR1.Dscription,WTR1.FromWhsCod,WTR1.WhsCode,OITB.ItmsGrpNam,OWTR.CANCELED,OWTR.DocTime,WTR1.LineNum,WTR1.UomCode,OWTR.Comments "
         cmd.CommandType() = System.Data.CommandType.Text
         da.SelectCommand = cmd
         da.Fill(ds)
@@ -92,7 +92,7 @@ Partial Public Class Service1
                 ' The pieces-per-unit factor is read from the first cell of the first row this
                 ' call returns. If that result has no rows, Rows(0) throws and the whole request
                 ' fails. The call runs once for every fetched line.
-                Dt = GetPiezasPorUnidadTrasladoSAPB1(ds.Tables(0).Rows(r)("ItemCode"), ds.Tables(0).Rows(r)("DocNum"))
+                Dt = GetPiezasPorUnidadTrasladoSAPB1(ds.Tables(0).Rows(r)("ItemCode"), ds.Tables(0).Rows(r)("DocEntry"))
 
                 ' This comparison relies on late binding. A negative Quantity is labelled ANUT and
                 ' a positive one TM. Multiplying by -1 keeps the reported pieces positive: -2
@@ -199,7 +199,7 @@ Partial Public Class Service1
             If ds.Tables(0).Rows.Count > 0 Then
 
 
-                Dt = GetPiezasPorUnidadTrasladoSAPB1(ds.Tables(0).Rows(r)("ItemCode"), ds.Tables(0).Rows(r)("DocNum"))
+                Dt = GetPiezasPorUnidadTrasladoSAPB1(ds.Tables(0).Rows(r)("ItemCode"), DocNum)
 
                 If ds.Tables(0).Rows(r)("Quantity") < 0 Then
 
@@ -288,8 +288,8 @@ Partial Public Class Service1
         Next
         ' The closing parenthesis is immediately followed by "group by". SQL Server accepts this
         ' because ")" ends the token.
-        cmd.CommandText = "SELECT OWTR.DocNum,OWTR.DocDate, OWTR.bplid,OWTR.CANCELED,OWTR.bplname,OWTR.ObjType, WTR1.ItemCode,WTR1.Dscription,sum(WTR1.Quantity) Quantity,WTR1.FromWhsCod,WTR1.WhsCode,OITB.ItmsGrpNam,OWTR.DocTime,WTR1.UomCode,WTR1.LineNum,OWTR.Comments FROM OWTR INNER JOIN WTR1 inner join oitm on WTR1.ItemCode = OITM.ItemCode inner join OITB on oitm.ItmsGrpCod = OITB.ItmsGrpCod ON OWTR.DocEntry = WTR1.DocEntry where WTR1.WhsCode in (" & String.Join(",", almacenes) & ")" _
-            & "group by OWTR.DocNum, OWTR.DocDate,OWTR.bplid,OWTR.bplname,OWTR.ObjType, WTR1.ItemCode,WTR1.Dscription,WTR1.FromWhsCod,WTR1.WhsCode,OITB.ItmsGrpNam,OWTR.CANCELED,OWTR.DocTime,WTR1.LineNum,WTR1.UomCode,OWTR.Comments"
+        cmd.CommandText = "SELECT OWTR.DocEntry,OWTR.DocNum,OWTR.DocDate, OWTR.bplid,OWTR.CANCELED,OWTR.bplname,OWTR.ObjType, WTR1.ItemCode,WTR1.Dscription,sum(WTR1.Quantity) Quantity,WTR1.FromWhsCod,WTR1.WhsCode,OITB.ItmsGrpNam,OWTR.DocTime,WTR1.UomCode,WTR1.LineNum,OWTR.Comments FROM OWTR INNER JOIN WTR1 inner join oitm on WTR1.ItemCode = OITM.ItemCode inner join OITB on oitm.ItmsGrpCod = OITB.ItmsGrpCod ON OWTR.DocEntry = WTR1.DocEntry where WTR1.WhsCode in (" & String.Join(",", almacenes) & ")" _
+            & "group by OWTR.DocEntry,OWTR.DocNum, OWTR.DocDate,OWTR.bplid,OWTR.bplname,OWTR.ObjType, WTR1.ItemCode,WTR1.Dscription,WTR1.FromWhsCod,WTR1.WhsCode,OITB.ItmsGrpNam,OWTR.CANCELED,OWTR.DocTime,WTR1.LineNum,WTR1.UomCode,OWTR.Comments"
         cmd.CommandType() = System.Data.CommandType.Text
         da.SelectCommand = cmd
         da.Fill(ds)
@@ -299,7 +299,7 @@ Partial Public Class Service1
             If ds.Tables(0).Rows.Count > 0 Then
 
 
-                Dt = GetPiezasPorUnidadTrasladoSAPB1(ds.Tables(0).Rows(r)("ItemCode"), ds.Tables(0).Rows(r)("DocNum"))
+                Dt = GetPiezasPorUnidadTrasladoSAPB1(ds.Tables(0).Rows(r)("ItemCode"), ds.Tables(0).Rows(r)("DocEntry"))
 
                 ' Negative sums become positive OuQty values labelled ANUT, and positive sums go
                 ' to InQty labelled TM.
