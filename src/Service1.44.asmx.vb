@@ -302,7 +302,7 @@ Partial Public Class Service1
                 cmd.Parameters("@FechaFactura").Value = Factura.Tables(0).Rows(0).Item("FechaFactura")
                 cmd.Parameters("@CodTecnico").Value = Factura.Tables(1).Rows(n).Item("CodTecnico")
 
-                cmd.Parameters("@NomTecnico").Value = Factura.Tables(1).Rows(n).Item("CodTecnico")
+                cmd.Parameters("@NomTecnico").Value = Factura.Tables(1).Rows(n).Item("NomTecnico")
                 cmd.Parameters("@TipoFacturacion").Value = Factura.Tables(1).Rows(n).Item("TipoFacturacion")
                 cmd.Parameters("@IDSucursal").Value = IDSucursal
                 cmd.Parameters("@Sucursal").Value = Sucursal
