@@ -252,7 +252,7 @@ Partial Public Class Service1
                     objcommand.Parameters("@SucursalDestino").Value = datos.Tables(1).Rows(Row).Item("SucursalDestino")
                     objcommand.Parameters("@CodSucursalOrigen").Value = datos.Tables(1).Rows(Row).Item("CodSucursalOrigen")
                     objcommand.Parameters("@SucursalOrigen").Value = datos.Tables(1).Rows(Row).Item("SucursalOrigen")
-                    objcommand.Parameters("@CodCtaSAP").Value = datos.Tables(1).Rows(0).Item("CodCtaSAP")
+                    objcommand.Parameters("@CodCtaSAP").Value = datos.Tables(1).Rows(Row).Item("CodCtaSAP")
                     objcommand.Parameters("@TasaUSD").Value = datos.Tables(0).Rows(0).Item("TasaUSD")
                     objcommand.Parameters("@TasaEUR").Value = datos.Tables(0).Rows(0).Item("TasaEUR")
                     objcommand.Parameters("@CodTipoMoneda").Value = datos.Tables(1).Rows(Row).Item("CodTipoMoneda")
