@@ -113,10 +113,10 @@ Partial Public Class Service1
                     cmd.Parameters("@CodSucursalDestino").Value = datos.Tables("LINE").Rows(i)("CodSucursalDestino")
                     cmd.Parameters("@SucursalDestino").Value = datos.Tables("LINE").Rows(i)("SucursalDestino")
                     cmd.Parameters("@CodSucursalOrigen").Value = datos.Tables("LINE").Rows(i)("CodSucursalOrigen")
-                    cmd.Parameters("@CodCtaSAP").Value = datos.Tables("LINE").Rows(0)("CodCtaSAP")
+                    cmd.Parameters("@CodCtaSAP").Value = datos.Tables("LINE").Rows(i)("CodCtaSAP")
                     cmd.Parameters("@TasaUSD").Value = datos.Tables(0).Rows(0)("TasaUSD")
                     cmd.Parameters("@TasaEUR").Value = datos.Tables(0).Rows(0)("TasaEUR")
-                    cmd.Parameters("@CodTipoMoneda").Value = datos.Tables(1).Rows(0)("CodTipoMoneda")
+                    cmd.Parameters("@CodTipoMoneda").Value = datos.Tables(1).Rows(i)("CodTipoMoneda")
                     cmd.Parameters("@TasaCOP").Value = datos.Tables(0).Rows(0)("TasaCOP")
 
                     cmd.ExecuteNonQuery()
