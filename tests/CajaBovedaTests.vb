@@ -195,12 +195,15 @@ Public Class CajaBovedaTests
         Dim Numero As String = Servicio.Valor("GetValesCorrelativo")
         Dim Vales As New DataSet, Facturas As New DataSet
         For Each Nombre As String In {"HDR", "LINE"}
-            Tabla(Vales, Nombre, Vale, "NroVale", Numero, "NroLinea", 1, "TipoMoneda", "USD", "Monto", 12D, "NomReceptor", "Pedro")
+            Tabla(Vales, Nombre, Vale, "NroVale", Numero, "NroLinea", 1, "TipoMoneda", "USD", "Monto", 12D, "NomReceptor", "Pedro", "CodCtaSAP", "C1")
         Next
+        ' A second line on another account keeps its own account.
+        Dim Segunda As DataRow = Vales.Tables("LINE").Rows.Add(Vales.Tables("LINE").Rows(0).ItemArray)
+        Segunda("NroLinea") = 2 : Segunda("CodCtaSAP") = "C2"
         Assert.Equal("SUCCESSFULL", Servicio.Valor("Create_Vales", "datos", Vales))
         Dim Leido As DataSet = Servicio.Tablas("GetValesAll", "Nrodoc", Numero, "fecha", Date.Today)
         Assert.Equal("Pedro", Leido.Tables("HDR").Rows(0)("NomReceptor"))
-        Assert.Single(Leido.Tables("LINE").Rows)
+        Assert.Equal({"C1", "C2"}, Leido.Tables("LINE").Rows.Cast(Of DataRow).Select(Function(f) f("CodCtaSAP").ToString()))
         Assert.Empty(Servicio.Tablas("GetValesAll", "Nrodoc", Numero, "fecha", Date.Today.AddDays(-1)).Tables("HDR").Rows)
         Assert.NotEqual(Numero, Servicio.Valor("GetValesCorrelativo"))
 

@@ -20,10 +20,14 @@ Public Class ConsolidacionTests
         Dim Factura As DataSet = Servicio.Tablas("GetTablasFacturasByCodigoStandAlone", "NDocumento", "-", "CodCaja", "K1", "CodApertura", "-")
         Servicio.Fila(Factura.Tables(0), "NumFactura", Numero, "CodCaja", "K1", "CodApertura", "KA", "Total", 116D)
         Servicio.Fila(Factura.Tables(1), "NumFactura", Numero, "CodCaja", "K1", "CodApertura", "KA", "NumLineas", 1, "CodArticulo", "K-ART", "Cantidad", 2D, "AplicoDescuentoEspecial", False)
+        Servicio.Fila(Factura.Tables(1), "NumFactura", Numero, "CodCaja", "K1", "CodApertura", "KA", "NumLineas", 2, "CodArticulo", "K-ART", "Cantidad", 1D, "AplicoDescuentoEspecial", True, "CodTecnico", "5", "NomTecnico", "Juan")
         Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateFacturaTransStandAlone", "Factura", Factura))
         Assert.Contains(Numero, Columna(Servicio.Tablas("GetFacturasHDRConsolidado"), "NumFactura"))
 
         Dim Copia As DataSet = Servicio.Tablas("GetTablasFacturasByCodigoConsolidado", "NDocumento", Numero, "CodCaja", "K1", "CodApertura", "KA")
+        ' Each line keeps its own special-discount flag and its technician's name.
+        Assert.Equal({False, True}, Copia.Tables(1).Rows.Cast(Of DataRow).Select(Function(f) CBool(f("AplicoDescuentoEspecial"))))
+        Assert.Equal("Juan", Copia.Tables(1).Rows(1)("NomTecnico"))
         Assert.Equal("false", Servicio.Valor("GetFacturaExisteConsolidado", "Factura", Numero, "Caja", "K1", "CodApertura", "KA", "Sucursal", "K17"))
         Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateFacturaTransConsolidado", "Factura", Copia, "IDSucursal", "K17", "Sucursal", "Sucursal K"))
         Assert.Equal("true", Servicio.Valor("GetFacturaExisteConsolidado", "Factura", Numero, "Caja", "K1", "CodApertura", "KA", "Sucursal", "K17"))

@@ -30,7 +30,7 @@ Public Class MovilTests
         Fila("CodArticulo") = Articulo : Fila("NomArticulo") = "Cuaderno" : Fila("Serial") = "NO" : Fila("Pesable") = "NO" : Fila("FactorUM") = 1
         Assert.Equal("1", Servicio.Valor("CreateUpdateArticulosKLKPOS", "DatosArticulo", Articulos))
         Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateExistenciaindividual", "Codigo", Articulo, "Almacen", "M01", "Existencia", 5D, "Fechacreacion", Date.Today, "FechaModificacion", Date.Today, "Usuario", "T"))
-        Return """CodCliente"":""" & Cliente & """,""Tipo"":1,""CodigoVendedorSAP"":""MV"",""NombreVendedorSAP"":""Vendedor"",""CodigoVendedorPOS"":""MV"",""NombreVendedorPOS"":""Vendedor"",""TasaUSD"":40,""TasaEUR"":44,""TasaCOP"":0.01,""PorcDescuento"":0,""MontoDescuento"":0,""TipoFacturacion"":""V"",""NoFiscal"":false"
+        Return """CodCliente"":""" & Cliente & """,""Tipo"":1,""CodigoVendedorSAP"":""MV"",""NombreVendedorSAP"":""Vendedor"",""CodigoVendedorPOS"":""MP"",""NombreVendedorPOS"":""Vendedor"",""TasaUSD"":40,""TasaEUR"":44,""TasaCOP"":0.01,""PorcDescuento"":0,""MontoDescuento"":0,""TipoFacturacion"":""V"",""NoFiscal"":false"
     End Function
 
     Private Shared Function Linea(Comun As String, Numero As String, Caja As String, Articulo As String) As String
@@ -50,7 +50,9 @@ Public Class MovilTests
         Assert.Equal("""SUCCESSFULL""", Movil("CreateUpdateFacturaenEsperaTransMovilHDR", Encabezado(Comun, Cliente, Caja)))
         Assert.Equal("""SUCCESSFULL""", Movil("CreateUpdateFacturaenEsperaTransMovilLINE", Linea(Comun, Cliente, Caja, "MA" & K)))
         Assert.Contains("""CodigoAlmacen"":""M01""", Movil("FacturasenEsperaLINEMovil", "{""NumFactura"":""" & Cliente & """}"))
-        Assert.Equal(100D, CDec(Tabla("GetFacturaLineEnEsperaEliminar", "NDocumento", Cliente, "CodCaja", Caja, "CodApertura", "000001").Rows(0)("TotalLinea")))
+        Dim Espera As DataRow = Tabla("GetFacturaLineEnEsperaEliminar", "NDocumento", Cliente, "CodCaja", Caja, "CodApertura", "000001").Rows(0)
+        Assert.Equal(100D, CDec(Espera("TotalLinea")))
+        Assert.Equal("MP", Espera("CodVendedorPOS"))
         Assert.Contains("""NomCliente"":""ANA""", Movil("FacturasenEsperaMovil", "{""NumFactura"":""" & Cliente & """}"))
         Assert.Equal("""SUCCESSFULL""", Movil("EliminarPedidoMovil", "{""NumFactura"":""" & Cliente & """}"))
         Assert.Equal("{""Table"":[]}", Movil("FacturasenEsperaMovil", "{""NumFactura"":""" & Cliente & """}"))

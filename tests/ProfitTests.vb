@@ -147,11 +147,14 @@ Public Class ProfitTests
     Public Sub UnaNotaDeCreditoSeIntegraEnProfitConSusCorrelativos()
         Dim Nc As Integer = CInt(Servicio.Valor("ObtenerCorrelativoProfitNotaCredito")), Cobro As Integer = CInt(Servicio.Valor("ObtenerCorrelativoProfitCobro"))
         Dim Antes As Object = Servicio.EnCatalogo("PROFIT", "SELECT stock_act FROM existencia WHERE co_art = 'P7-NC' AND co_alma = 'P7A'")
+        ' The account records of credit notes run on their own numbers.
+        Servicio.EnCatalogo("PROFIT", "INSERT INTO docum_cc (tipo_doc, nro_doc) VALUES ('N/CR', @p0)", Nc + 100)
         Assert.Equal("SUCCESSFULL", Servicio.Valor("ProfitIntegrarNotaCredito2K8", Nota(Lineas())))
         Assert.Equal(Nc + 1, CInt(Servicio.Valor("ObtenerCorrelativoProfitNotaCredito")))
         Assert.Equal(Cobro + 1, CInt(Servicio.Valor("ObtenerCorrelativoProfitCobro")))
         Assert.Equal(If(IsNothing(Antes), 0D, CDec(Antes)) + 2D, CDec(Servicio.EnCatalogo("PROFIT", "SELECT stock_act FROM existencia WHERE co_art = 'P7-NC' AND co_alma = 'P7A'")))
-        Assert.Equal(2, CInt(Servicio.EnCatalogo("PROFIT", "SELECT COUNT(*) FROM cobro_reng WHERE cob_num = @p0", Cobro + 1)))
+        ' Both collection lines point at the account records made for the note and the debit note.
+        Assert.Equal(2, CInt(Servicio.EnCatalogo("PROFIT", "SELECT COUNT(*) FROM cobro_reng r JOIN docum_cc d ON d.tipo_doc = r.tp_doc_cob AND d.nro_doc = r.doc_num WHERE r.cob_num = @p0", Cobro + 1)))
     End Sub
 
     <Fact>

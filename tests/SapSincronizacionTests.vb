@@ -120,7 +120,8 @@ Public Class SapSincronizacionTests
         Dim n As Integer = Nuevo(), Articulo As String = "S5G" & n
         Servicio.EnCatalogo("SAP", "INSERT INTO OITB (ItmsGrpCod, ItmsGrpNam) VALUES (@p0, 'Grupo S5')", n)
         Servicio.EnCatalogo("SAP", "INSERT INTO OITM (ItemCode, ItmsGrpCod) VALUES (@p0, @p1)", Articulo, n)
-        Servicio.EnCatalogo("SAP", "INSERT INTO OIGN (DocEntry, DocNum, DocDate, ObjType) VALUES (@p0, @p0, @p1, '59')", n, Date.Today)
+        ' Its number differs from its entry, as a numbering series makes it.
+        Servicio.EnCatalogo("SAP", "INSERT INTO OIGN (DocEntry, DocNum, DocDate, ObjType) VALUES (@p0, @p0 + 500000, @p1, '59')", n, Date.Today)
         Servicio.EnCatalogo("SAP", "INSERT INTO IGN1 (DocEntry, LineNum, ItemCode, Dscription, Quantity, WhsCode, UomCode, NumPerMsr) VALUES (@p0, 0, @p1, 'Art', 3, 'S5W', 'PZA', 1)", n, Articulo)
         Dim Entrada As String = Servicio.Llamar("GetEntradasPorInventraioIntegrador", "CodAlm", "'S5W'", "DocNum", n).Value
         Assert.Contains("""ItemCode"":""" & Articulo & """", Entrada)
