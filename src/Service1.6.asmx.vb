@@ -183,6 +183,8 @@ Partial Public Class Service1
                 NORVALOR_BACKOFICE.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 SqlCmd.Connection = NORVALOR_BACKOFICE
                 SqlCmd.Connection.Open()
+                SqlCmd.Transaction = SqlCmd.Connection.BeginTransaction()
+                Try
 
                 SqlCmd.CommandText = "DELETE NORVALOR_SAP_ALMACEN"
                 SqlCmd.ExecuteNonQuery()
@@ -200,6 +202,10 @@ Partial Public Class Service1
                     SqlCmd.CommandType = CommandType.StoredProcedure
                     SqlCmd.ExecuteNonQuery()
                 Next
+                SqlCmd.Transaction.Commit()
+                Finally
+                    SqlCmd.Connection.Close()
+                End Try
 
             End If
 
@@ -349,6 +355,8 @@ Partial Public Class Service1
                 NORVALOR_BACKOFICE.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 SqlCmd.Connection = NORVALOR_BACKOFICE
                 SqlCmd.Connection.Open()
+                SqlCmd.Transaction = SqlCmd.Connection.BeginTransaction()
+                Try
 
                 SqlCmd.CommandText = "DELETE NORVALOR_SAP_PLANDECUENTA"
                 SqlCmd.ExecuteNonQuery()
@@ -367,6 +375,10 @@ Partial Public Class Service1
                     SqlCmd.CommandType = CommandType.StoredProcedure
                     SqlCmd.ExecuteNonQuery()
                 Next
+                SqlCmd.Transaction.Commit()
+                Finally
+                    SqlCmd.Connection.Close()
+                End Try
 
             End If
 
