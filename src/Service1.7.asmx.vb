@@ -23,6 +23,8 @@ Partial Public Class Service1
                 cmd.Connection = cn
 
                 cmd.Connection.Open()
+                cmd.Transaction = cmd.Connection.BeginTransaction()
+                Try
                 cmd.CommandText = "DELETE NORVALOR_SAP_BANCO"
                 cmd.ExecuteNonQuery()
 
@@ -41,11 +43,15 @@ Partial Public Class Service1
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.ExecuteNonQuery()
                 Next
+                cmd.Transaction.Commit()
+                Finally
+                    cmd.Connection.Close()
+                End Try
 
             End If
         End If
-        cmd.Connection.Close()
-        cmd.Connection.Dispose()
+        cn.Close()
+        cn.Dispose()
 
         Return "SUCCESSFULL"
     End Function
@@ -62,6 +68,8 @@ Partial Public Class Service1
                 cmd.Connection = cn
 
                 cmd.Connection.Open()
+                cmd.Transaction = cmd.Connection.BeginTransaction()
+                Try
                 cmd.CommandText = "DELETE NORVALOR_SAP_VENDEDOR"
                 cmd.ExecuteNonQuery()
 
@@ -85,10 +93,14 @@ Partial Public Class Service1
                     cmd.ExecuteNonQuery()
                     i += 1
                 End While
+                cmd.Transaction.Commit()
+                Finally
+                    cmd.Connection.Close()
+                End Try
             End If
         End If
-        cmd.Connection.Close()
-        cmd.Connection.Dispose()
+        cn.Close()
+        cn.Dispose()
 
         Return "SUCCESSFULL"
     End Function
