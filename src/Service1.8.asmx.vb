@@ -336,6 +336,8 @@ Partial Public Class Service1
                 cmd.Connection = cn
 
                 cmd.Connection.Open()
+                cmd.Transaction = cmd.Connection.BeginTransaction()
+                Try
                 'Elimino restricciones temporalmente para guardar los datos
                 cmd.CommandText = "DELETE NORVALOR_SAP_ALMACEN"
                 cmd.ExecuteNonQuery()
@@ -356,6 +358,10 @@ Partial Public Class Service1
                     cContaRegistros += 1
                     cmd.Parameters.Clear()
                 End While
+                cmd.Transaction.Commit()
+                Finally
+                    cmd.Connection.Close()
+                End Try
             End If
         End If
 
@@ -404,6 +410,8 @@ Partial Public Class Service1
                 cmd.Connection = cn
 
                 cmd.Connection.Open()
+                cmd.Transaction = cmd.Connection.BeginTransaction()
+                Try
                 'Elimino restricciones temporalmente para guardar los datos
                 cmd.CommandText = "DELETE NORVALOR_SAP_BANCO"
                 cmd.ExecuteNonQuery()
@@ -425,6 +433,10 @@ Partial Public Class Service1
                     cContaRegistros += 1
                     cmd.Parameters.Clear()
                 End While
+                cmd.Transaction.Commit()
+                Finally
+                    cmd.Connection.Close()
+                End Try
             End If
         End If
 
@@ -473,6 +485,8 @@ Partial Public Class Service1
                 cmd.Connection = cn
 
                 cmd.Connection.Open()
+                cmd.Transaction = cmd.Connection.BeginTransaction()
+                Try
                 'Elimino restricciones temporalmente para guardar los datos
                 cmd.CommandText = "DELETE NORVALOR_SAP_IMPUESTOS"
                 cmd.ExecuteNonQuery()
@@ -494,6 +508,10 @@ Partial Public Class Service1
                     cContaRegistros += 1
                     cmd.Parameters.Clear()
                 End While
+                cmd.Transaction.Commit()
+                Finally
+                    cmd.Connection.Close()
+                End Try
             End If
         End If
 
