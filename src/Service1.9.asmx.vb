@@ -48,6 +48,8 @@ Partial Public Class Service1
                 cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 cm.Connection = cn
                 cm.Connection.Open()
+                cm.Transaction = cm.Connection.BeginTransaction()
+                Try
                 cm.CommandText = "DELETE NORVALOR_SAP_VENDEDOR"
                 cm.ExecuteNonQuery()
 
@@ -62,16 +64,20 @@ Partial Public Class Service1
                     End If
                     cm.Parameters.Add("@FechaCreacion", SqlDbType.Date).Value = Date.Today
                     cm.Parameters.Add("@FechaModificacion", SqlDbType.Date).Value = Date.Today
-                    cm.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(i)("Commission")
+                    cm.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = usuario
 
                     cm.CommandText = "NORVALOR_POS_InsertOrUpdateVendedor"
                     cm.CommandType = CommandType.StoredProcedure
                     cm.ExecuteNonQuery()
                 Next
+                cm.Transaction.Commit()
+                Finally
+                    cm.Connection.Close()
+                End Try
             End If
         End If
-        cm.Connection.Close()
-        cm.Connection.Dispose()
+        cn.Close()
+        cn.Dispose()
         Return "SUCCESSFULL"
     End Function
 
@@ -109,6 +115,8 @@ Partial Public Class Service1
                 cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 cm.Connection = cn
                 cm.Connection.Open()
+                cm.Transaction = cm.Connection.BeginTransaction()
+                Try
                 cm.CommandText = "DELETE NORVALOR_SAP_PLANDECUENTA"
                 cm.ExecuteNonQuery()
 
@@ -125,10 +133,14 @@ Partial Public Class Service1
                     cm.CommandType = CommandType.StoredProcedure
                     cm.ExecuteNonQuery()
                 Next
+                cm.Transaction.Commit()
+                Finally
+                    cm.Connection.Close()
+                End Try
             End If
         End If
-        cm.Connection.Close()
-        cm.Connection.Dispose()
+        cn.Close()
+        cn.Dispose()
         Return "SUCCESSFULL"
     End Function
 
@@ -162,6 +174,8 @@ Partial Public Class Service1
                 cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 cm.Connection = cn
                 cm.Connection.Open()
+                cm.Transaction = cm.Connection.BeginTransaction()
+                Try
                 cm.CommandText = "DELETE NORVALOR_SAP_MONEDA"
                 cm.ExecuteNonQuery()
 
@@ -176,10 +190,14 @@ Partial Public Class Service1
                     cm.CommandType = CommandType.StoredProcedure
                     cm.ExecuteNonQuery()
                 Next
+                cm.Transaction.Commit()
+                Finally
+                    cm.Connection.Close()
+                End Try
             End If
         End If
-        cm.Connection.Close()
-        cm.Connection.Dispose()
+        cn.Close()
+        cn.Dispose()
         Return "SUCCESSFULL"
     End Function
 
@@ -212,6 +230,8 @@ Partial Public Class Service1
                 cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 cm.Connection = cn
                 cm.Connection.Open()
+                cm.Transaction = cm.Connection.BeginTransaction()
+                Try
                 cm.CommandText = "DELETE NORVALOR_SAP_SERIE"
                 cm.ExecuteNonQuery()
 
@@ -227,10 +247,14 @@ Partial Public Class Service1
                     cm.CommandType = CommandType.StoredProcedure
                     cm.ExecuteNonQuery()
                 Next
+                cm.Transaction.Commit()
+                Finally
+                    cm.Connection.Close()
+                End Try
             End If
         End If
-        cm.Connection.Close()
-        cm.Connection.Dispose()
+        cn.Close()
+        cn.Dispose()
         Return "SUCCESSFULL"
     End Function
 
@@ -263,6 +287,8 @@ Partial Public Class Service1
                 cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 cm.Connection = cn
                 cm.Connection.Open()
+                cm.Transaction = cm.Connection.BeginTransaction()
+                Try
                 cm.CommandText = "DELETE NORVALOR_SAPRETENCIONES"
                 cm.ExecuteNonQuery()
 
@@ -277,10 +303,14 @@ Partial Public Class Service1
                     cm.CommandType = CommandType.StoredProcedure
                     cm.ExecuteNonQuery()
                 Next
+                cm.Transaction.Commit()
+                Finally
+                    cm.Connection.Close()
+                End Try
             End If
         End If
-        cm.Connection.Close()
-        cm.Connection.Dispose()
+        cn.Close()
+        cn.Dispose()
         Return "SUCCESSFULL"
     End Function
 
