@@ -554,6 +554,8 @@ Partial Public Class Service1
                 cnx.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 CommandCabPedido.Connection = cnx
                 CommandCabPedido.Connection.Open()
+                CommandCabPedido.Transaction = CommandCabPedido.Connection.BeginTransaction()
+                Try
 
                 CommandCabPedido.CommandText = "DELETE NORVALOR_SAP_VENDEDOR"
                 CommandCabPedido.ExecuteNonQuery()
@@ -574,7 +576,7 @@ Partial Public Class Service1
                         Activo = Not Datos.Tables(0).Rows(i).Item("inactivo")
                         FechaCreacion = Date.Today
                         FechaModificacion = Date.Today
-                        Usuario = Datos.Tables(0).Rows(i).Item("comisionv")
+                        Usuario = Globales.usuario
 
                         ''Preparar los datos para el store procedure
                         CommandCabPedido.Parameters.Add("@CodigoVendedor", SqlDbType.NVarChar).Value = CodigoVendedor
@@ -591,6 +593,10 @@ Partial Public Class Service1
                         Return ex.Message
                     End Try
                 Next
+                CommandCabPedido.Transaction.Commit()
+                Finally
+                    CommandCabPedido.Connection.Close()
+                End Try
             End If
         End If
 
@@ -641,6 +647,8 @@ Partial Public Class Service1
                 cnx.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 CommandCabPedido.Connection = cnx
                 CommandCabPedido.Connection.Open()
+                CommandCabPedido.Transaction = CommandCabPedido.Connection.BeginTransaction()
+                Try
 
                 CommandCabPedido.CommandText = "DELETE NORVALOR_SAP_ALMACEN"
                 CommandCabPedido.ExecuteNonQuery()
@@ -673,6 +681,10 @@ Partial Public Class Service1
                     CommandCabPedido.ExecuteNonQuery()
 
                 Next
+                CommandCabPedido.Transaction.Commit()
+                Finally
+                    CommandCabPedido.Connection.Close()
+                End Try
             End If
         End If
 
