@@ -54,6 +54,8 @@ Partial Public Class Service1
                 command.Connection = conn
 
                 command.Connection.Open()
+                command.Transaction = command.Connection.BeginTransaction()
+                Try
                 command.CommandText = "DELETE NORVALOR_SAP_IMPUESTOS"
                 command.ExecuteNonQuery()
 
@@ -69,11 +71,15 @@ Partial Public Class Service1
                     command.ExecuteNonQuery()
                     command.Parameters.Clear()
                 Next
+                command.Transaction.Commit()
+                Finally
+                    command.Connection.Close()
+                End Try
 
             End If
         End If
-        command.Connection.Close()
-        command.Connection.Dispose()
+        conn.Close()
+        conn.Dispose()
 
         Return "SUCCESSFULL"
 
@@ -108,6 +114,8 @@ Partial Public Class Service1
                 command.Connection = conn
 
                 command.Connection.Open()
+                command.Transaction = command.Connection.BeginTransaction()
+                Try
                 command.CommandText = "DELETE NORVALOR_SAP_LISTAPRECIO"
                 command.ExecuteNonQuery()
 
@@ -127,11 +135,15 @@ Partial Public Class Service1
                     command.ExecuteNonQuery()
                     command.Parameters.Clear()
                 Next
+                command.Transaction.Commit()
+                Finally
+                    command.Connection.Close()
+                End Try
 
             End If
         End If
-        command.Connection.Close()
-        command.Connection.Dispose()
+        conn.Close()
+        conn.Dispose()
 
         Return "SUCCESSFULL"
 
@@ -167,6 +179,8 @@ Partial Public Class Service1
                 command.Connection = conn
 
                 command.Connection.Open()
+                command.Transaction = command.Connection.BeginTransaction()
+                Try
                 command.CommandText = "DELETE NORVALOR_SAP_LISTAPRECIO"
                 command.ExecuteNonQuery()
 
@@ -181,11 +195,15 @@ Partial Public Class Service1
                     command.ExecuteNonQuery()
                     command.Parameters.Clear()
                 Next
+                command.Transaction.Commit()
+                Finally
+                    command.Connection.Close()
+                End Try
 
             End If
         End If
-        command.Connection.Close()
-        command.Connection.Dispose()
+        conn.Close()
+        conn.Dispose()
 
         Return "SUCCESSFULL"
 
@@ -221,6 +239,8 @@ Partial Public Class Service1
                 command.Connection = conn
 
                 command.Connection.Open()
+                command.Transaction = command.Connection.BeginTransaction()
+                Try
                 command.CommandText = "DELETE NORVALOR_SAP_CUENTABANCO"
                 command.ExecuteNonQuery()
 
@@ -237,11 +257,15 @@ Partial Public Class Service1
                     command.ExecuteNonQuery()
                     command.Parameters.Clear()
                 Next
+                command.Transaction.Commit()
+                Finally
+                    command.Connection.Close()
+                End Try
 
             End If
         End If
-        command.Connection.Close()
-        command.Connection.Dispose()
+        conn.Close()
+        conn.Dispose()
 
         Return "SUCCESSFULL"
 
@@ -295,6 +319,8 @@ Partial Public Class Service1
                 command.Connection = conn
 
                 command.Connection.Open()
+                command.Transaction = command.Connection.BeginTransaction()
+                Try
                 command.CommandText = "DELETE NORVALOR_SAP_TARJETA"
                 command.ExecuteNonQuery()
 
@@ -311,11 +337,15 @@ Partial Public Class Service1
                     command.ExecuteNonQuery()
                     command.Parameters.Clear()
                 Next
+                command.Transaction.Commit()
+                Finally
+                    command.Connection.Close()
+                End Try
 
             End If
         End If
-        command.Connection.Close()
-        command.Connection.Dispose()
+        conn.Close()
+        conn.Dispose()
 
         Return "SUCCESSFULL"
 
@@ -351,6 +381,8 @@ Partial Public Class Service1
                 command.Connection = conn
 
                 command.Connection.Open()
+                command.Transaction = command.Connection.BeginTransaction()
+                Try
                 command.CommandText = "DELETE NORVALOR_SAP_BANCO"
                 command.ExecuteNonQuery()
 
@@ -366,11 +398,15 @@ Partial Public Class Service1
                     command.ExecuteNonQuery()
                     command.Parameters.Clear()
                 Next
+                command.Transaction.Commit()
+                Finally
+                    command.Connection.Close()
+                End Try
 
             End If
         End If
-        command.Connection.Close()
-        command.Connection.Dispose()
+        conn.Close()
+        conn.Dispose()
 
         Return "SUCCESSFULL"
 
@@ -407,6 +443,8 @@ Partial Public Class Service1
                 command.Connection = conn
 
                 command.Connection.Open()
+                command.Transaction = command.Connection.BeginTransaction()
+                Try
                 command.CommandText = "DELETE NORVALOR_SAP_PLANDECUENTA"
                 command.ExecuteNonQuery()
 
@@ -423,11 +461,15 @@ Partial Public Class Service1
                     command.ExecuteNonQuery()
                     command.Parameters.Clear()
                 Next
+                command.Transaction.Commit()
+                Finally
+                    command.Connection.Close()
+                End Try
 
             End If
         End If
-        command.Connection.Close()
-        command.Connection.Dispose()
+        conn.Close()
+        conn.Dispose()
 
         Return "SUCCESSFULL"
 
@@ -465,6 +507,8 @@ Partial Public Class Service1
                 command.Connection = conn
 
                 command.Connection.Open()
+                command.Transaction = command.Connection.BeginTransaction()
+                Try
                 command.CommandText = "DELETE NORVALOR_SAP_MONEDA"
                 command.ExecuteNonQuery()
 
@@ -485,11 +529,15 @@ Partial Public Class Service1
 
 
                 Next
+                command.Transaction.Commit()
+                Finally
+                    command.Connection.Close()
+                End Try
 
             End If
         End If
-        command.Connection.Close()
-        command.Connection.Dispose()
+        conn.Close()
+        conn.Dispose()
 
         Return "SUCCESSFULL"
 
