@@ -139,6 +139,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            connection.Close()
+            connection.Dispose()
         End Try
     End Function
 
@@ -236,6 +239,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            connection.Close()
+            connection.Dispose()
         End Try
     End Function
 
@@ -402,6 +408,8 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            command.Connection.Close()
+            command.Connection.Dispose()
             Return ex.Message
         End Try
     End Function
@@ -441,6 +449,8 @@ Partial Public Class Service1
                         command.CommandType = CommandType.StoredProcedure
                         command.ExecuteNonQuery()
                     Catch ex As Exception
+                        connection.Close()
+                        connection.Dispose()
                         Return ex.Message
                     End Try
                 Next
@@ -559,8 +569,8 @@ Partial Public Class Service1
                                                 ByVal LogErrorIntegrador As String) As String
 
         ' Here the open happens inside the Try, so connection failures also come back as text.
+        Dim connection As New SqlConnection
         Try
-            Dim connection As New SqlConnection
             Dim command As New SqlCommand
             Dim adapter As New SqlDataAdapter
             Dim dset As New DataSet
@@ -588,6 +598,9 @@ Partial Public Class Service1
         Catch
             ' In a bare Catch, Err.Description carries the caught exception's message.
             Return Err.Description
+        Finally
+            connection.Close()
+            connection.Dispose()
         End Try
     End Function
 
@@ -678,6 +691,8 @@ Partial Public Class Service1
                         command.CommandType = CommandType.StoredProcedure
                         command.ExecuteNonQuery()
                     Catch ex As Exception
+                        connection.Close()
+                        connection.Dispose()
                         Return ex.Message
                     End Try
                 Next
