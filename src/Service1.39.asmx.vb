@@ -92,8 +92,8 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Devuelve DataSet con todas las existencias de pos")>
     Public Function GetExistenciaTotalPOS() As DataSet
+        Dim cnn As New SqlConnection
         Try
-            Dim cnn As New SqlConnection
             Dim cmd As New SqlCommand
             Dim dta As New SqlDataAdapter
             Dim dts As New DataSet
@@ -111,6 +111,8 @@ Partial Public Class Service1
             Return dts
         Catch
             'quiere decir que no hay respuesta
+        Finally
+            cnn.Dispose()
         End Try
     End Function
     <WebMethod(Description:="Sincroniza las existencia en consolidado")>
@@ -118,6 +120,7 @@ Partial Public Class Service1
         Dim cnn As New SqlConnection
         Dim cmd As New SqlCommand
         Dim dta As New SqlDataAdapter
+        Try
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
                 cnn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
@@ -139,10 +142,12 @@ Partial Public Class Service1
                 Next
             End If
         End If
+        Finally
         If cmd.Connection IsNot Nothing Then
             cmd.Connection.Close()
             cmd.Connection.Dispose()
         End If
+        End Try
         Return "SUCCESSFULL"
     End Function
 
