@@ -116,8 +116,9 @@ Partial Public Class Service1
                                           ,:NO_COMPROBANTE, :IMPRESORA, :SERIAL, :TIPO_CLIENTE, :COD_IDENTIF
                                           ,:NO_ORDEN, :TOTAL_DESCUENTO_DOL, :TOTAL_DOL, :TOTAL_BRUTO_DOL, :PEND_POR_COBRAR)"
 
+        Dim Oconect As OracleConnection = Nothing
         Try
-            Dim Oconect As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Oconect = New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             Oconect.Open()
             Dim _Cmd As New OracleCommand(sqlstr, Oconect)
             AgregarParametroOracle(_Cmd, "NO_CIA", NO_CIA)
@@ -200,6 +201,8 @@ Partial Public Class Service1
         Catch ex As Exception
             errores = 1
             resp = ex.ToString
+        Finally
+            If Oconect IsNot Nothing Then Oconect.Close()
         End Try
 
         Return resp
@@ -307,8 +310,9 @@ Partial Public Class Service1
                                           ,:NO_COMPROBANTE, :IMPRESORA, :SERIAL, :TIPO_CLIENTE, :COD_IDENTIF
                                           ,:NO_ORDEN, :TOTAL_DESCUENTO_DOL, :TOTAL_DOL, :TOTAL_BRUTO_DOL, :PEND_POR_COBRAR)"
 
+        Dim Oconect As OracleConnection = Nothing
         Try
-            Dim Oconect As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Oconect = New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             Oconect.Open()
             Dim _Cmd As New OracleCommand(sqlstr, Oconect)
             AgregarParametroOracle(_Cmd, "NO_CIA", NO_CIA)
@@ -392,6 +396,8 @@ Partial Public Class Service1
         Catch ex As Exception
             errores = 1
             resp = ex.ToString
+        Finally
+            If Oconect IsNot Nothing Then Oconect.Close()
         End Try
 
         Return resp
@@ -446,8 +452,9 @@ Partial Public Class Service1
                                           ,:TSTAMP, :BODEGA, :UN_DEVUELTAS, :IND_PROCE_PRECIOSBAJOS, :TIPO_PRECIO, :PRECIO_SEGMENTO
                                           ,:PORC_IMPUESTO, :PRECIO_DOL, :MONTO_BRUTO_DOL, :DESCUENTO_DOL, :TOTAL_NETO_DOL)"
 
+        Dim Oconect As OracleConnection = Nothing
         Try
-            Dim Oconect As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Oconect = New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             Oconect.Open()
             Dim _Cmd As New OracleCommand(sqlstr, Oconect)
             AgregarParametroOracle(_Cmd, "NO_CIA", NO_CIA)
@@ -492,6 +499,8 @@ Partial Public Class Service1
         Catch ex As Exception
             errores = 1
             resp = ex.ToString
+        Finally
+            If Oconect IsNot Nothing Then Oconect.Close()
         End Try
 
         Return resp
@@ -501,9 +510,9 @@ Partial Public Class Service1
     <WebMethod(Description:="Actualiza el consecutivo utilizado en la integracion con ERP NAF")>
     Public Function UpdateDocEntryIntegracion() As String
 
+        Dim sqlConnec As New SqlConnection
         Try
 
-            Dim sqlConnec As New SqlConnection
             Dim sqlcomand As New SqlCommand
             Dim dataAd As New SqlDataAdapter
             Dim dataSt As New DataSet
@@ -536,6 +545,8 @@ Partial Public Class Service1
 
             Return Err.Description
 
+        Finally
+            sqlConnec.Dispose()
         End Try
 
     End Function
@@ -596,7 +607,7 @@ Partial Public Class Service1
         If valor Is Nothing OrElse CStr(valor) = "" Then
             cmd.Parameters.AddWithValue(nombre, DBNull.Value)
         Else
-            cmd.Parameters.AddWithValue(nombre, CStr(valor))
+            cmd.Parameters.AddWithValue(nombre, valor)
         End If
 
     End Sub
