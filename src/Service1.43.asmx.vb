@@ -201,6 +201,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Conn.Dispose()
         End Try
 
     End Function
@@ -260,6 +262,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Conn.Dispose()
         End Try
 
     End Function
@@ -268,9 +272,9 @@ Partial Public Class Service1
     <WebMethod(Description:="Crea el Cliente en el servidor central de POS")> _
     Public Function CreateUpdateClienteConsolidado(ByVal DatosCliente As DataSet) As String
 
+        Dim connect As New SqlConnection
         Try
 
-            Dim connect As New SqlConnection
             Dim comand As New SqlCommand
 
             connect.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -346,6 +350,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Throw (New Exception(Err.Description))
+        Finally
+            connect.Dispose()
         End Try
 
     End Function
@@ -505,6 +511,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Conn.Dispose()
         End Try
 
     End Function
