@@ -137,6 +137,9 @@ Partial Public Class Service1
 
             Return ex.Message
 
+        Finally
+            Conexion.Dispose()
+
         End Try
 
     End Function
@@ -149,7 +152,7 @@ Partial Public Class Service1
     Public Function CreateUpdateCobroConsolidado(ByVal Cobro As DataSet,
                                    ByVal IDSucursal As String,
                                    ByVal Sucursal As String) As String
-        Dim Conexion As SqlConnection
+        Dim Conexion As SqlConnection = Nothing
         Dim Comando As SqlCommand
         Dim strError As String = Nothing
 
@@ -166,6 +169,7 @@ Partial Public Class Service1
             strError = "COBROHDR"
             Comando.Connection = Conexion
             Comando.Connection.Open()
+            Comando.Transaction = Comando.Connection.BeginTransaction()
 
             Comando.Parameters.Add("@NroCobro", SqlDbType.NVarChar)
             Comando.Parameters.Add("@Fecha", SqlDbType.Date)
@@ -343,6 +347,7 @@ Partial Public Class Service1
 
             Next
 
+            Comando.Transaction.Commit()
             Comando.Connection.Close()
             Comando.Connection.Dispose()
 
@@ -351,6 +356,11 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Throw New Exception(Err.Description & " " & strError)
+
+        Finally
+            If Not Conexion Is Nothing Then
+                Conexion.Dispose()
+            End If
 
         End Try
 
