@@ -117,6 +117,8 @@ Partial Public Class Service1
             ' Errors come back as the message text instead of a SOAP fault. Callers must therefore
             ' treat any result other than exactly "SUCCESSFULL" as a failure.
             Return ex.Message
+        Finally
+            cnx.Dispose()
         End Try
     End Function
 
@@ -288,6 +290,8 @@ Partial Public Class Service1
             ' a timeout on the third line arrives as "<message> RECIBOCOBROLINE", while anything
             ' before the line stage ends with "RECIBOCOBROHDR".
             Throw New Exception(Err.Description & " " & NodoID)
+        Finally
+            If cn IsNot Nothing Then cn.Dispose()
         End Try
     End Function
 
@@ -392,6 +396,8 @@ Partial Public Class Service1
             ' As with receipts, failures return the message text, so only the exact string
             ' "SUCCESSFULL" means the refund was marked.
             Return ex.Message
+        Finally
+            cnx.Dispose()
         End Try
     End Function
 
