@@ -21,8 +21,8 @@ Partial Public Class Service1
         Dim strTable As String
 
 
+        Dim oConnection As System.Data.SqlClient.SqlConnection = New System.Data.SqlClient.SqlConnection
         Try
-            Dim oConnection As System.Data.SqlClient.SqlConnection = New System.Data.SqlClient.SqlConnection
             Dim oSqlCommand As New System.Data.SqlClient.SqlCommand
             oConnection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             ' strTable names the stage in progress so the Catch block can report it.
@@ -189,6 +189,8 @@ Partial Public Class Service1
             ' Err.Description holds the caught exception's message. The stage name is appended so
             ' the fault shows which insert failed, for example "<message> REINTEGROLINE".
             Throw New Exception(Err.Description & " " & strTable)
+        Finally
+            oConnection.Dispose()
         End Try
     End Function
 
@@ -277,6 +279,8 @@ Partial Public Class Service1
             ' Failures are returned as text rather than thrown, so callers must treat any reply
             ' other than the exact "SUCCESSFULL" as an error.
             strError = Err.Description
+        Finally
+            sqlConnection.Dispose()
         End Try
 
         Return strError
@@ -364,6 +368,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            sqlConnection.Dispose()
         End Try
     End Function
 
