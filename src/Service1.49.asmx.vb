@@ -94,6 +94,9 @@ Partial Public Class Service1
 
             Catch ex As Exception
                 Return Err.Description
+            Finally
+                con.Close()
+                con.Dispose()
             End Try
         End If
 
@@ -187,6 +190,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return Err.Description
+        Finally
+            con.Close()
+            con.Dispose()
         End Try
 
     End Function
@@ -214,6 +220,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            con.Close()
+            con.Dispose()
         End Try
 
     End Function
