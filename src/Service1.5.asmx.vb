@@ -41,7 +41,7 @@ Partial Public Class Service1
         Dim sSQLCommit = "COMMIT"
         Try
 
-            Dim conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conectOrcle.Open()
             Dim oracleCommand As New OracleClient.OracleCommand(sSQLCommit, conectOrcle)
             Dim TablaOracle As New OracleClient.OracleDataAdapter(oracleCommand)
@@ -49,6 +49,7 @@ Partial Public Class Service1
             Dim trasladosOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
 
             Return "SUCEFULL"
+            End Using
 
         Catch ex As Exception
 
@@ -98,7 +99,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conectOrcle.Open()
             Dim oracleCommand As New OracleClient.OracleCommand(sSQLUpdate, conectOrcle)
             oracleCommand.Parameters.AddWithValue("nrodocumento", If(String.IsNullOrEmpty(NRODOCUMENTO), CObj(DBNull.Value), NRODOCUMENTO))
@@ -158,6 +159,7 @@ Partial Public Class Service1
             COMMITORACLE()
 
             Return sSQLUpdateTraslado
+            End Using
 
 
         Catch ex As Exception
@@ -188,7 +190,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
 
             conectOrcle.Open()
 
@@ -211,6 +213,7 @@ Partial Public Class Service1
             conectOrcle.Close()
 
             Return JsonString
+            End Using
 
         Catch ex As Exception
 
@@ -269,7 +272,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
 
             conectOrcle.Open()
 
@@ -291,6 +294,7 @@ Partial Public Class Service1
             conectOrcle.Close()
 
             Return JsonString
+            End Using
 
         Catch ex As Exception
 
@@ -344,7 +348,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
 
             conectOrcle.Open()
 
@@ -367,6 +371,7 @@ Partial Public Class Service1
             conectOrcle.Close()
 
             Return JsonString
+            End Using
 
         Catch ex As Exception
 
@@ -413,7 +418,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
 
             conectOrcle.Open()
 
@@ -435,6 +440,7 @@ Partial Public Class Service1
             conectOrcle.Close()
 
             Return JsonString
+            End Using
 
         Catch ex As Exception
 
@@ -461,7 +467,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
 
             conectOrcle.Open()
 
@@ -483,6 +489,7 @@ Partial Public Class Service1
             conectOrcle.Close()
 
             Return JsonString
+            End Using
 
         Catch ex As Exception
 
@@ -511,7 +518,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
 
             conectOrcle.Open()
 
@@ -527,6 +534,7 @@ Partial Public Class Service1
             GetCategoriaOracle = Resultado
 
             Return GetCategoriaOracle
+            End Using
 
         Catch ex As Exception
 
@@ -556,7 +564,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
 
             conectOrcle.Open()
 
@@ -579,6 +587,7 @@ Partial Public Class Service1
             conectOrcle.Close()
 
             Return JsonString
+            End Using
 
         Catch ex As Exception
 
@@ -602,7 +611,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
 
             conectOrcle.Open()
 
@@ -624,6 +633,7 @@ Partial Public Class Service1
             conectOrcle.Close()
 
             Return JsonString
+            End Using
 
         Catch ex As Exception
 
@@ -648,7 +658,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
 
             conectOrcle.Open()
 
@@ -670,6 +680,7 @@ Partial Public Class Service1
             conectOrcle.Close()
 
             Return JsonString
+            End Using
 
         Catch ex As Exception
 
@@ -694,7 +705,7 @@ Partial Public Class Service1
 
         Try
 
-            Dim conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using conectOrcle As New OracleClient.OracleConnection(KLKPOS_ConnectionString_ORACLE)
 
             conectOrcle.Open()
 
@@ -716,6 +727,7 @@ Partial Public Class Service1
             conectOrcle.Close()
 
             Return JsonString
+            End Using
 
         Catch ex As Exception
 
