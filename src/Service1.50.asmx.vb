@@ -23,7 +23,7 @@ Partial Public Class Service1
 
             Else
 
-                Dim cn As New SqlClient.SqlConnection
+                Using cn As New SqlClient.SqlConnection
                 Dim cms As New SqlClient.SqlCommand
 
                 cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString_Sucursal
@@ -32,6 +32,7 @@ Partial Public Class Service1
 
                 cms.Connection = cn
                 cms.Connection.Open()
+                cms.Transaction = cn.BeginTransaction()
 
                 cms.Parameters.Add("@NroVale", SqlDbType.NVarChar)
                 cms.Parameters.Add("@TipoTransaccion", SqlDbType.NVarChar)
@@ -129,7 +130,11 @@ Partial Public Class Service1
 
                 Next
 
+                cms.Transaction.Commit()
+
                 Return "SUCCESSFULL"
+
+                End Using
 
             End If
 
@@ -203,6 +208,10 @@ Partial Public Class Service1
         Catch ex As Exception
 
             Return ex.Message
+
+        Finally
+
+            cn.Dispose()
 
         End Try
 
@@ -327,6 +336,10 @@ Partial Public Class Service1
         Catch ex As Exception
 
             Return ex.Message
+
+        Finally
+
+            cn.Dispose()
 
         End Try
 
