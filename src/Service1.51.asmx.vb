@@ -22,6 +22,8 @@ Partial Public Class Service1
 
         Dim DR As Integer
         Dim Tabla As String
+        Dim con As New SqlConnection
+        Dim cmd As New SqlCommand
 
         Try
 
@@ -31,13 +33,11 @@ Partial Public Class Service1
 
             End If
 
-            Dim con As New SqlConnection
-            Dim cmd As New SqlCommand
-
             con.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             Tabla = "MOVIMIENTOS_BOVEDAINGRESOS_HDR"
             cmd.Connection = con
             cmd.Connection.Open()
+            cmd.Transaction = con.BeginTransaction()
 
             cmd.Parameters.Add("@NroTransaccion", SqlDbType.NVarChar)
             cmd.Parameters.Add("@TipoTransaccion", SqlDbType.NVarChar)
@@ -137,10 +137,15 @@ Partial Public Class Service1
 
             Next
 
+            cmd.Transaction.Commit()
+
             Return "SUCCESSFULL"
 
         Catch ex As Exception
             Throw New Exception(Err.Description & " " & Tabla)
+        Finally
+            con.Close()
+            con.Dispose()
         End Try
 
     End Function
@@ -251,6 +256,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return Err.Description
+        Finally
+            con.Close()
+            con.Dispose()
         End Try
 
     End Function
@@ -281,6 +289,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            con.Close()
+            con.Dispose()
         End Try
 
     End Function
@@ -382,6 +393,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            con.Close()
+            con.Dispose()
         End Try
 
     End Function
