@@ -35,11 +35,14 @@ Partial Public Class Service1
         Dim MyCommand As SqlCommand = New SqlCommand
         Dim MyDataAdapter As SqlDataAdapter = New SqlDataAdapter
         Dim ds As DataSet = New DataSet
+        Try
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
                 MyConnection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 MyCommand.Connection = MyConnection
                 MyCommand.Connection.Open()
+                Dim MyTransaction As SqlTransaction = MyConnection.BeginTransaction()
+                MyCommand.Transaction = MyTransaction
 
                 MyCommand.Parameters.Add("@NrodocumentoSap", SqlDbType.NVarChar)
                 MyCommand.Parameters.Add("@Fecha", SqlDbType.Date)
@@ -123,12 +126,14 @@ Partial Public Class Service1
                         MyCommand.ExecuteNonQuery()
                     Next
                 End If
+                MyTransaction.Commit()
 
             End If
         End If
-
-        MyCommand.Connection.Close()
-        MyCommand.Connection.Dispose()
+        Finally
+            MyConnection.Close()
+            MyConnection.Dispose()
+        End Try
         Return "SUCCESSFULL"
 
     End Function
@@ -220,6 +225,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            oConexion.Close()
+            oConexion.Dispose()
         End Try
     End Function
 
@@ -230,11 +238,14 @@ Partial Public Class Service1
         Dim MyCommand As SqlCommand = New SqlCommand
         Dim MyDataAdapter As SqlDataAdapter = New SqlDataAdapter
         Dim ds As DataSet = New DataSet
+        Try
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
                 MyConnection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 MyCommand.Connection = MyConnection
                 MyCommand.Connection.Open()
+                Dim MyTransaction As SqlTransaction = MyConnection.BeginTransaction()
+                MyCommand.Transaction = MyTransaction
 
                 MyCommand.Parameters.Add("@DocEntry", SqlDbType.Int)
                 MyCommand.Parameters.Add("@DocNum", SqlDbType.Int)
@@ -294,12 +305,14 @@ Partial Public Class Service1
                     Next
                 End If
                 MyCommand.Parameters.Clear()
+                MyTransaction.Commit()
 
             End If
         End If
-
-        MyCommand.Connection.Close()
-        MyCommand.Connection.Dispose()
+        Finally
+            MyConnection.Close()
+            MyConnection.Dispose()
+        End Try
         Return "SUCCESSFULL"
 
     End Function
@@ -376,7 +389,7 @@ Partial Public Class Service1
             MyCommand.Connection.Dispose()
             Return ds
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Function
