@@ -17,6 +17,7 @@ Partial Public Class Service1
         Dim dataAdapter As New SqlDataAdapter()
 
         '-------------EN TABLAS DEL POS-------------
+        Try
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
                 conn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -48,10 +49,12 @@ Partial Public Class Service1
 
         End If
 
+        Finally
         If command.Connection IsNot Nothing Then
             command.Connection.Close()
             command.Connection.Dispose()
         End If
+        End Try
         Return "SUCCESSFULL"
 
     End Function
@@ -220,6 +223,8 @@ Partial Public Class Service1
         Catch ex As Exception
             Return (ex.Message)
         Finally
+            konn.Close()
+            konn.Dispose()
         End Try
 
     End Function
@@ -262,6 +267,8 @@ Partial Public Class Service1
         Catch ex As Exception
             Return (ex.Message)
         Finally
+            konn.Close()
+            konn.Dispose()
         End Try
 
     End Function
@@ -306,6 +313,8 @@ Partial Public Class Service1
         Catch ex As Exception
             Return (ex.Message)
         Finally
+            konn.Close()
+            konn.Dispose()
         End Try
 
     End Function
