@@ -33,6 +33,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Sql_Con.Dispose()
         End Try
     End Function
 
@@ -64,6 +66,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Sql_Con.Dispose()
         End Try
     End Function
 
@@ -89,6 +93,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Sql_Con.Dispose()
         End Try
     End Function
 
@@ -133,6 +139,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Sql_Con.Dispose()
         End Try
     End Function
 
@@ -169,6 +177,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Sql_Con.Dispose()
         End Try
     End Function
 
@@ -198,6 +208,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Sql_Con.Dispose()
         End Try
     End Function
 
@@ -227,6 +239,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Sql_Con.Dispose()
         End Try
     End Function
 
@@ -265,6 +279,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Sql_Con.Dispose()
         End Try
     End Function
 
@@ -294,6 +310,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Sql_Con.Dispose()
         End Try
     End Function
 
@@ -332,6 +350,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Sql_Con.Dispose()
         End Try
     End Function
 
@@ -357,6 +377,8 @@ Partial Public Class Service1
             Return "UNSUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Sql_Con.Dispose()
         End Try
     End Function
 
@@ -382,6 +404,8 @@ Partial Public Class Service1
             Return "UNSUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Sql_Con.Dispose()
         End Try
     End Function
 
@@ -407,6 +431,8 @@ Partial Public Class Service1
             Return "UNSUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Sql_Con.Dispose()
         End Try
     End Function
 
@@ -434,6 +460,8 @@ Partial Public Class Service1
             Return "UNSUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Sql_Con.Dispose()
         End Try
     End Function
 
@@ -469,7 +497,7 @@ Partial Public Class Service1
                 Return "E" & 1
             End If
         Else
-            Return 1
+            Return "E" & 1
         End If
     End Function
 
