@@ -21,8 +21,8 @@ Partial Public Class Service1
     Public Function CreateUpdateArticulos(CodArticulo As String, NomArticulo As String, GrpArticulo As String, ListaPrecio As String, _
         CodBarra As String, Existencia As Decimal, Precio As Decimal, _
         Estatus As Boolean, FechaCreacion As Date, FechaModificacion As Date, Usuario As String, Exento As Boolean) As String
+        Dim oSqlCn As New SqlConnection
         Try
-            Dim oSqlCn As New SqlConnection
             Dim oSqlCmd As New SqlCommand
             oSqlCn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             oSqlCmd.Connection = oSqlCn
@@ -58,6 +58,8 @@ Partial Public Class Service1
             ' exception text rather than a SOAP fault. Callers must therefore compare the result
             ' exactly with "SUCCESSFULL".
             Return ex.Message
+        Finally
+            oSqlCn.Dispose()
         End Try
     End Function
 
