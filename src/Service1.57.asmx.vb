@@ -272,9 +272,9 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Elimina un Elemento del Maestro apertura caja")> _
     Public Function DeleteAperturaCaja(CodApertura As String) As String
+        Dim DbConn As New SqlConnection
         Try
 
-            Dim DbConn As New SqlConnection
             Dim DbCmd As New SqlCommand
             DbConn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             DbCmd.Connection = DbConn
@@ -295,14 +295,15 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            DbConn.Close()
             Return ex.Message
         End Try
     End Function
 
     <WebMethod(Description:="Elimina un Elemento del Maestro apertura caja")> _
     Public Function AperturaCaja_VerifyTransactions(CodApertura As String) As Boolean
+        Dim DbConn As New SqlConnection
         Try
-            Dim DbConn As New SqlConnection
             Dim DbCmd As New SqlCommand
             Dim Da As New SqlDataAdapter
             Dim Ds As New DataSet
@@ -316,6 +317,8 @@ Partial Public Class Service1
             DbCmd.Connection.Open()
             Da.SelectCommand = DbCmd
             Da.Fill(Ds)
+            DbCmd.Connection.Close()
+            DbCmd.Connection.Dispose()
 
             If Ds.Tables.Count > 0 Then
 
@@ -331,13 +334,14 @@ Partial Public Class Service1
             End If
 
         Catch ex As Exception
-            Return ex.Message
+            DbConn.Close()
+            Throw
         End Try
     End Function
     <WebMethod(Description:="Elimina un Elemento del Maestro apertura caja")> _
     Public Function AperturaCaja_VerifyUserTransactions(CodApertura As String, CodigoVendedorPOS As String) As Boolean
+        Dim DbConn As New SqlConnection
         Try
-            Dim DbConn As New SqlConnection
             Dim DbCmd As New SqlCommand
             Dim Da As New SqlDataAdapter
             Dim Ds As New DataSet
@@ -352,6 +356,8 @@ Partial Public Class Service1
             DbCmd.Connection.Open()
             Da.SelectCommand = DbCmd
             Da.Fill(Ds)
+            DbCmd.Connection.Close()
+            DbCmd.Connection.Dispose()
 
             If Ds.Tables.Count > 0 Then
 
@@ -367,13 +373,14 @@ Partial Public Class Service1
             End If
 
         Catch ex As Exception
-            Return ex.Message
+            DbConn.Close()
+            Throw
         End Try
     End Function
     <WebMethod(Description:="Elimina un Elemento del Maestro apertura caja")> _
     Public Function ArqueoCaja_UserConnected(CodApertura As String, CodigoVendedorPOS As String) As Boolean
+        Dim DbConn As New SqlConnection
         Try
-            Dim DbConn As New SqlConnection
             Dim DbCmd As New SqlCommand
             Dim Da As New SqlDataAdapter
             Dim Ds As New DataSet
@@ -388,6 +395,8 @@ Partial Public Class Service1
             DbCmd.Connection.Open()
             Da.SelectCommand = DbCmd
             Da.Fill(Ds)
+            DbCmd.Connection.Close()
+            DbCmd.Connection.Dispose()
 
             If Ds.Tables.Count > 0 Then
 
@@ -403,15 +412,16 @@ Partial Public Class Service1
             End If
 
         Catch ex As Exception
-            Return ex.Message
+            DbConn.Close()
+            Throw
         End Try
     End Function
 
     <WebMethod(Description:="Elimina un Elemento del Maestro apertura caja")> _
     Public Function AperturaCaja_VerifyUserAllocate(CodigoVendedorPOS As String, Cerrado As Boolean) As DataSet
         Dim Ds As New DataSet
+        Dim DbConn As New SqlConnection
         Try
-            Dim DbConn As New SqlConnection
             Dim DbCmd As New SqlCommand
             Dim Da As New SqlDataAdapter
             DbConn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -424,8 +434,11 @@ Partial Public Class Service1
             DbCmd.Connection.Open()
             Da.SelectCommand = DbCmd
             Da.Fill(Ds)
+            DbCmd.Connection.Close()
+            DbCmd.Connection.Dispose()
             Return Ds
         Catch ex As Exception
+            DbConn.Close()
             Return Ds
         End Try
 
@@ -433,9 +446,9 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Elimina un Elemento del Maestro Clientes")> _
     Public Function DeleteCliente(CodCliente As String) As String
+        Dim DbConn As New SqlConnection
         Try
 
-            Dim DbConn As New SqlConnection
             Dim DbCmd As New SqlCommand
             DbConn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             DbCmd.Connection = DbConn
@@ -456,6 +469,7 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            DbConn.Close()
             Return ex.Message
         End Try
     End Function
@@ -474,10 +488,15 @@ Partial Public Class Service1
             DbCmd.Parameters.Add("@CodCliente", SqlDbType.NVarChar)
 
             DbCmd.Connection.Open()
-            For I As Integer = 0 To Data_Cliente.Tables(0).Rows.Count - 1
-                DbCmd.Parameters("@CodCliente").Value = Data_Cliente.Tables(0).Rows(I).Item(0)
-                DbCmd.ExecuteNonQuery()
-            Next
+            Try
+                For I As Integer = 0 To Data_Cliente.Tables(0).Rows.Count - 1
+                    DbCmd.Parameters("@CodCliente").Value = Data_Cliente.Tables(0).Rows(I).Item(0)
+                    DbCmd.ExecuteNonQuery()
+                Next
+            Finally
+                DbCmd.Connection.Close()
+                DbCmd.Connection.Dispose()
+            End Try
 
             Return "SUCCESSFULL"
 
@@ -488,9 +507,9 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Elimina un Elemento del Maestro Clientes")> _
     Public Function DeleteClienteFechaUltTrans(FechaUltimaTrans As Date) As String
+        Dim DbConn As New SqlConnection
         Try
 
-            Dim DbConn As New SqlConnection
             Dim DbCmd As New SqlCommand
             DbConn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             DbCmd.Connection = DbConn
@@ -511,6 +530,7 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            DbConn.Close()
             Return ex.Message
         End Try
     End Function
