@@ -171,6 +171,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Close()
+            cnn.Dispose()
         End Try
     End Function
 
@@ -194,6 +197,9 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Close()
+            cnn.Dispose()
         End Try
     End Function
     <WebMethod(Description:="Elimina vendedor de la caja")> _
@@ -216,6 +222,9 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Close()
+            cnn.Dispose()
         End Try
     End Function
 
@@ -325,6 +334,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Close()
+            cnn.Dispose()
         End Try
     End Function
     <WebMethod(Description:="Obtiene los montos para el arqueo por vendedor ya arqueado")> _
@@ -400,6 +412,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Close()
+            cnn.Dispose()
         End Try
 
     End Function
@@ -497,6 +512,7 @@ Partial Public Class Service1
         Try
             Dim cnn As New SqlConnection
             Dim cmd As New SqlCommand
+            Dim tran As SqlTransaction = Nothing
 
             'DB conn
             cnn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
@@ -507,13 +523,16 @@ Partial Public Class Service1
 
                 cmd.Connection = cnn
                 cmd.Connection.Open()
+                tran = cnn.BeginTransaction()
+                cmd.Transaction = tran
                 cmd.CommandText = "DELETE NORVALOR_GRUPOARTICULO_CARGOS WHERE Id_Cargo = @Id_Cargo"
                 cmd.CommandType = System.Data.CommandType.Text
                 cmd.Parameters.Add("@Id_Cargo", SqlDbType.NVarChar).Value = If(Id_Cargo, String.Empty)
 
-                cmd.ExecuteNonQuery()
+                Result = cmd.ExecuteNonQuery()
 
             Catch ex As Exception
+                cmd.Connection.Dispose()
                 Return ex.Message
             End Try
 
@@ -534,18 +553,15 @@ Partial Public Class Service1
                     cmd.Parameters.Add("@ActivarComision", SqlDbType.Bit).Value = ActivarComision
                     cmd.Parameters.Add("@PorcComision", SqlDbType.Decimal).Value = PorcComision
 
-                    cmd.ExecuteNonQuery()
+                    Result = cmd.ExecuteNonQuery()
 
                 Next
+                tran.Commit()
 
             Catch ex As Exception
+                cmd.Connection.Dispose()
                 Return ex.Message
             End Try
-
-
-            ' Execute the command
-
-            Result = cmd.ExecuteNonQuery()
 
             ' Check Result 
             If Result > 0 Then
