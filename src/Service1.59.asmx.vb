@@ -12,18 +12,23 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Crea o Actualiza un Registro en el Maestro de grupo de articulos por cargos")>
     Public Function CreateUpdateGrupoUsuarios(Id_Usuario As String, DatosServicio As DataSet, ActivarComision As Boolean, PorcComision As Decimal) As String
+        Dim connSQL As New SqlConnection
+        Dim Command As New SqlCommand
+        Dim Transaccion As SqlTransaction = Nothing
+        Dim Filas As Integer = 0
         Try
-            Dim connSQL As New SqlConnection
-            Dim Command As New SqlCommand
             connSQL.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             Try
                 Command.Connection = connSQL
                 Command.Connection.Open()
+                Transaccion = connSQL.BeginTransaction()
+                Command.Transaction = Transaccion
                 Command.CommandText = "DELETE NORVALOR_GRUPOARTICULO_USUARIOS WHERE Id_Usuario = @Id_Usuario"
                 Command.Parameters.Add("@Id_Usuario", SqlDbType.NVarChar).Value = If(Id_Usuario, String.Empty)
                 Command.CommandType = CommandType.Text
-                Command.ExecuteNonQuery()
+                Filas = Command.ExecuteNonQuery()
             Catch ex As Exception
+                connSQL.Dispose()
                 Return ex.Message
             End Try
             Command.Connection = connSQL
@@ -38,13 +43,15 @@ Partial Public Class Service1
                         Command.Parameters.Add("@NombreGrupo", SqlDbType.NVarChar).Value = DatosServicio.Tables("DatosServicio").Rows(i).Item("NombreGrupo")
                         Command.Parameters.Add("@ActivarComision", SqlDbType.Bit).Value = ActivarComision
                         Command.Parameters.Add("@PorcComision", SqlDbType.Decimal).Value = PorcComision
-                        Command.ExecuteNonQuery()
+                        Filas = Command.ExecuteNonQuery()
                     Next
                 Catch ex As Exception
+                    connSQL.Dispose()
                     Return ex.Message
                 End Try
             End If
-            If Command.ExecuteNonQuery > 0 Then
+            Transaccion.Commit()
+            If Filas > 0 Then
                 Command.Parameters.Clear()
                 Command.Connection.Close()
                 Command.Connection.Dispose()
@@ -56,25 +63,23 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            connSQL.Dispose()
             Return ex.Message
         End Try
     End Function
     <WebMethod(Description:="Crea o Actualiza un Registro en el Maestro Cargos")>
     Public Function CreateUpdateGruposDelete(Id_Cargo As String) As String
+        Dim connSQL As New SqlConnection
+        Dim Command As New SqlCommand
         Try
-            Dim connSQL As New SqlConnection
-            Dim Command As New SqlCommand
             connSQL.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             Command.Connection = connSQL
             Command.Connection.Open()
             Command.CommandText = "DELETE NORVALOR_GRUPOARTICULO_CARGOS WHERE Id_Cargo = @Id_Cargo"
             Command.Parameters.Add("@Id_Cargo", SqlDbType.NVarChar).Value = If(Id_Cargo, String.Empty)
             Command.CommandType = CommandType.Text
-            Command.ExecuteNonQuery()
-            Command.Parameters.Clear()
-            Command.Parameters.Add("@Id_Cargo", SqlDbType.NVarChar).Value = If(Id_Cargo, String.Empty)
-            Command.Connection = connSQL
-            If Command.ExecuteNonQuery > 0 Then
+            Dim Filas As Integer = Command.ExecuteNonQuery()
+            If Filas > 0 Then
                 Command.Parameters.Clear()
                 Command.Connection.Close()
                 Command.Connection.Dispose()
@@ -86,14 +91,15 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            connSQL.Dispose()
             Return ex.Message
         End Try
     End Function
     <WebMethod(Description:="Crea o Actualiza un Registro en el Maestro Cargos")>
     Public Function CreateUpdateCargos(Id_Cargo As String, Cargo As String, ActivarComision As Boolean, PorcComision As Decimal) As String
+        Dim connSQL As New SqlConnection
+        Dim Command As New SqlCommand
         Try
-            Dim connSQL As New SqlConnection
-            Dim Command As New SqlCommand
             connSQL.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             Command.Connection = connSQL
             Command.CommandText = "sp_NORVALOR_CARGOS_InsertOrUpdateCargos"
@@ -115,15 +121,16 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            connSQL.Dispose()
             Return ex.Message
         End Try
     End Function
 
     <WebMethod(Description:="Crea un Registro en la de reposicion de inventtario")>
     Public Function CreateUpdateReposicion(Codigo As String, CodigoBarra As String, Descripcion As String, Cantidad As Decimal, CantDias As Decimal, Enviado As Boolean, FechaReposicion As Date, Usuario As String) As String
+        Dim connSQL As New SqlConnection
+        Dim Command As New SqlCommand
         Try
-            Dim connSQL As New SqlConnection
-            Dim Command As New SqlCommand
             connSQL.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             Command.Connection = connSQL
             Command.CommandText = "NORVALOR_POS_InsertOrUpdateReposicion"
@@ -149,15 +156,16 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            connSQL.Dispose()
             Return ex.Message
         End Try
     End Function
 
     <WebMethod(Description:="Crea un Registro en la de reposicion de inventtario")>
     Public Function UpdateReposicion(Codigo As String, Cantidad As Decimal) As String
+        Dim connSQL As New SqlConnection
+        Dim Command As New SqlCommand
         Try
-            Dim connSQL As New SqlConnection
-            Dim Command As New SqlCommand
             connSQL.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             Command.Connection = connSQL
             Command.CommandText = "NORVALOR_POS_UpdateReposicion"
@@ -177,15 +185,16 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            connSQL.Dispose()
             Return ex.Message
         End Try
     End Function
 
     <WebMethod(Description:="Crea un Registro en la de reposicion de inventtario")>
     Public Function DeleteReposicion(Codigo As String) As String
+        Dim connSQL As New SqlConnection
+        Dim Command As New SqlCommand
         Try
-            Dim connSQL As New SqlConnection
-            Dim Command As New SqlCommand
             connSQL.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             Command.Connection = connSQL
             Command.CommandText = "NORVALOR_POS_DeleteReposicion"
@@ -204,6 +213,7 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            connSQL.Dispose()
             Return ex.Message
         End Try
     End Function
@@ -228,9 +238,9 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Elimina un Elemento del Maestro Cargos")>
     Public Function DeleteCargos(Id_Cargo As String) As String
+        Dim connSQL As New SqlConnection
+        Dim Command As New SqlCommand
         Try
-            Dim connSQL As New SqlConnection
-            Dim Command As New SqlCommand
             connSQL.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             Command.Connection = connSQL
             Command.CommandText = "sp_NORVALOR_CARGOS_DeleteRow"
@@ -249,15 +259,16 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            connSQL.Dispose()
             Return ex.Message
         End Try
     End Function
 
     <WebMethod(Description:="Elimina un Elemento del Maestro Cargos")>
     Public Function DeleteGrupoCargos(Id_Cargo As String) As String
+        Dim connSQL As New SqlConnection
+        Dim Command As New SqlCommand
         Try
-            Dim connSQL As New SqlConnection
-            Dim Command As New SqlCommand
             connSQL.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             Command.Connection = connSQL
             Command.CommandText = "sp_NORVALOR_GRUPO_CARGOS_DeleteRow"
@@ -276,6 +287,7 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            connSQL.Dispose()
             Return ex.Message
         End Try
     End Function
@@ -426,7 +438,10 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
-
+            Return ex.Message
+        Finally
+            connSQL.Close()
+            connSQL.Dispose()
         End Try
 
     End Function
@@ -458,7 +473,10 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
-
+            Return ex.Message
+        Finally
+            connSQL.Close()
+            connSQL.Dispose()
         End Try
 
     End Function
