@@ -50,6 +50,7 @@ Partial Public Class Service1
             cmd.Connection.Dispose()
             Return "SUCCESSFULL"
         Catch ex As Exception
+            conn.Close()
             Return ex.Message
         End Try
     End Function
@@ -115,6 +116,7 @@ Partial Public Class Service1
 
         cmd.Connection.Open()
 
+        Try
         For i As Integer = 0 To datostasa.Tables(0).Rows.Count - 1
             cmd.Parameters.Clear()
             cmd.Parameters.Add("@TipoTasaCambio", SqlDbType.NVarChar).Value = datostasa.Tables(0).Rows(i)("TipoTasaCambio")
@@ -127,9 +129,10 @@ Partial Public Class Service1
 
             cmd.ExecuteNonQuery()
         Next
-
-        cmd.Connection.Close()
-        cmd.Connection.Dispose()
+        Finally
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
+        End Try
 
         Return "SUCCESSFULL"
     End Function
@@ -202,6 +205,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            conn.Dispose()
         End Try
     End Function
 
@@ -235,6 +240,7 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
 
         Catch ex As Exception
+            conn.Close()
             Return ex.Message
         End Try
     End Function
@@ -527,7 +533,7 @@ Partial Public Class Service1
                 End If
             End If
         Catch ex As Exception
-            Return CBool(ex.Message)
+            Throw
         End Try
     End Function
 End Class
