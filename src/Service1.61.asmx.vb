@@ -28,12 +28,15 @@ Partial Public Class Service1
         cm.Parameters.Add("@UserID", SqlDbType.NVarChar).Value = UserID
 
         cm.Connection.Open()
+        Try
 
-        da.SelectCommand = cm
-        da.Fill(ds)
+            da.SelectCommand = cm
+            da.Fill(ds)
 
-        cm.Connection.Close()
-        cm.Connection.Dispose()
+        Finally
+            cm.Connection.Close()
+            cm.Connection.Dispose()
+        End Try
 
         Return ds
     End Function
@@ -45,8 +48,8 @@ Partial Public Class Service1
                                                ByVal ActivarComision As Boolean, ByVal PorcComision As Decimal, ByVal Id_Cargo As String,
                                                ByVal Cargo As String, ByVal Encargado As Boolean) As String
 
+        Dim cn As New SqlConnection
         Try
-            Dim cn As New SqlConnection
             Dim cm As New SqlCommand
 
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -93,6 +96,8 @@ Partial Public Class Service1
 
             Return ex.Message
 
+        Finally
+            cn.Dispose()
         End Try
     End Function
 
@@ -115,17 +120,20 @@ Partial Public Class Service1
         cm.Parameters.Add("@Id_Encargado", SqlDbType.NVarChar).Value = Id_Encargado
 
         cm.Connection.Open()
+        Try
 
-        da.SelectCommand = cm
-        da.Fill(ds)
+            da.SelectCommand = cm
+            da.Fill(ds)
 
-        ds.Tables(0).TableName = "ParametrGrupoArt"
-        ds.Tables(1).TableName = "GrupoArtCargos"
-        ds.Tables(2).TableName = "GrupoArtEncargado"
-        ds.Tables(3).TableName = "GrupoArtUsuarios"
+            ds.Tables(0).TableName = "ParametrGrupoArt"
+            ds.Tables(1).TableName = "GrupoArtCargos"
+            ds.Tables(2).TableName = "GrupoArtEncargado"
+            ds.Tables(3).TableName = "GrupoArtUsuarios"
 
-        cm.Connection.Close()
-        cm.Connection.Dispose()
+        Finally
+            cm.Connection.Close()
+            cm.Connection.Dispose()
+        End Try
 
         Return ds
 
@@ -196,12 +204,15 @@ Partial Public Class Service1
         cm.Parameters.Add("@Pass", SqlDbType.NVarChar).Value = Pass
 
         cm.Connection.Open()
+        Try
 
-        da.SelectCommand = cm
-        da.Fill(ds)
+            da.SelectCommand = cm
+            da.Fill(ds)
 
-        cm.Connection.Close()
-        cm.Connection.Dispose()
+        Finally
+            cm.Connection.Close()
+            cm.Connection.Dispose()
+        End Try
 
         Return ds
 
@@ -224,13 +235,16 @@ Partial Public Class Service1
         cm.Parameters.Add("@Id_Usuario", SqlDbType.NVarChar).Value = Id_Usuario
 
         cm.Connection.Open()
+        Try
 
-        da.SelectCommand = cm
-        da.Fill(ds)
+            da.SelectCommand = cm
+            da.Fill(ds)
 
 
-        cm.Connection.Close()
-        cm.Connection.Dispose()
+        Finally
+            cm.Connection.Close()
+            cm.Connection.Dispose()
+        End Try
 
         Return ds
 
@@ -254,12 +268,15 @@ Partial Public Class Service1
         cm.Parameters.Add("@NomVendSap", SqlDbType.NVarChar).Value = NomVendSap
 
         cm.Connection.Open()
+        Try
 
-        da.SelectCommand = cm
-        da.Fill(ds)
+            da.SelectCommand = cm
+            da.Fill(ds)
 
-        cm.Connection.Close()
-        cm.Connection.Dispose()
+        Finally
+            cm.Connection.Close()
+            cm.Connection.Dispose()
+        End Try
 
         Return ds
     End Function
@@ -346,9 +363,9 @@ Partial Public Class Service1
     <WebMethod(Description:="Devuelve DataSet con los articulos a facturar con su respectiva existencia en POS")>
     Public Function GetExistenciaPOS(ByVal DatosArticulo As DataSet) As DataSet
 
+        Dim cn As New SqlConnection
         Try
 
-            Dim cn As New SqlConnection
             Dim cm As New SqlCommand
             Dim da As New SqlDataAdapter
             Dim ds As New DataSet
@@ -380,6 +397,9 @@ Partial Public Class Service1
 
             Return ds
         Catch
+            Throw
+        Finally
+            cn.Dispose()
         End Try
 
 
@@ -392,8 +412,8 @@ Partial Public Class Service1
                                                          ByVal Existencia As Decimal, ByVal Fecha As Date, ByVal AprobadoPor As String,
                                                          ByVal Modulo As String, ByVal CodArticulo As String) As String
 
+        Dim cn As New SqlConnection
         Try
-            Dim cn As New SqlConnection
             Dim cm As New SqlCommand
 
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -436,15 +456,17 @@ Partial Public Class Service1
 
             Return ex.Message
 
+        Finally
+            cn.Dispose()
         End Try
     End Function
 
     <WebMethod(Description:="Elimina un Elemento del Maestro tipo de ingreso")>
     Public Function DeleteAuditoriaVentasExis(ByVal IdUsuario As String, ByVal NroDocumento As String) As String
 
+        Dim cn As New SqlConnection
         Try
 
-            Dim cn As New SqlConnection
             Dim cm As New SqlCommand
 
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -480,6 +502,8 @@ Partial Public Class Service1
 
             Return ex.Message
 
+        Finally
+            cn.Dispose()
         End Try
 
     End Function
