@@ -234,6 +234,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            ConexionLocal.Dispose()
         End Try
 
     End Function
@@ -322,8 +324,11 @@ Partial Public Class Service1
             Consulta.Parameters.Add("@TipoDocumento", SqlDbType.NVarChar).Value = DatosConfiguracionTickera.Tables(0).Rows(0).Item("TipoDocumento")
 
             Consulta.Connection.Open()
-            Consulta.ExecuteNonQuery()
-            Consulta.Connection.Close()
+            Try
+                Consulta.ExecuteNonQuery()
+            Finally
+                Consulta.Connection.Close()
+            End Try
             Return "SUCCESSFULL"
 
 
@@ -416,6 +421,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            ConexionLocal.Dispose()
         End Try
 
     End Function
