@@ -94,6 +94,7 @@ Partial Public Class Service1
             cmd.Parameters.Add("@PuertoBalanza", SqlDbType.NVarChar).Value = PuertoBalanza
             cmd.Parameters.Add("@RFID", SqlDbType.Bit).Value = RFID
             cmd.Connection.Open()
+            cmd.Transaction = cn.BeginTransaction()
             cmd.ExecuteNonQuery()
 
             cmd.Parameters.Clear()
@@ -143,18 +144,20 @@ Partial Public Class Service1
                 End If
             Next
 
+            cmd.Transaction.Commit()
             cmd.Connection.Close()
             cmd.Connection.Dispose()
             Return "SUCCESSFULL"
         Catch ex As Exception
+            cn.Dispose()
             Return ex.Message
         End Try
     End Function
 
     <WebMethod(Description:="Elimina un Elemento del Maestro de caja")>
     Public Function DeleteCaja(ByVal CodCaja As String) As String
+        Dim cn As New SqlConnection
         Try
-            Dim cn As New SqlConnection
             Dim cmd As New SqlCommand
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cmd.Connection = cn
@@ -183,6 +186,7 @@ Partial Public Class Service1
             cmd.Connection.Dispose()
             Return "SUCCESSFULL"
         Catch ex As Exception
+            cn.Dispose()
             Return ex.Message
         End Try
     End Function
@@ -322,8 +326,8 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Crea o Actualiza un Registro de Parametrizaciones para envio de notificaciones Email")>
     Public Function CreateUpdateParametrizacionNotificacionesEmail(ByVal DatosNotificacion As DataSet, ByVal IdUsuario As String) As String
+        Dim cn As New SqlConnection
         Try
-            Dim cn As New SqlConnection
             Dim cmd As New SqlCommand
             Dim ds As New DataSet
             Dim Filas As DataRow()
@@ -348,6 +352,7 @@ Partial Public Class Service1
                 End If
             Catch ex As Exception
                 cmd.Parameters.Clear()
+                Throw
             End Try
             cmd.CommandType = CommandType.StoredProcedure
             cmd.CommandText = "NORVALOR_POS_InsertOrUpdateNOTIFICACIONES_EMAIL"
@@ -379,6 +384,7 @@ Partial Public Class Service1
             cmd.Connection.Close()
             Return "SUCCESSFULL"
         Catch ex As Exception
+            cn.Dispose()
             Return ex.Message
         End Try
     End Function
