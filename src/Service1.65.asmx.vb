@@ -25,8 +25,8 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Crea o Actualiza un Registro de Parametrizaciones para envio de notificaciones SMS")> _
     Public Function CreateUpdateParametrizacionNotificacionesSMS(ByVal DatosNotificacion As DataSet, ByVal IdUsuario As String) As String
+        Dim SqlConn As New SqlClient.SqlConnection
         Try
-            Dim SqlConn As New SqlClient.SqlConnection
             Dim cmd As New SqlClient.SqlCommand
             Dim DatosBorrar As New DataSet
             SqlConn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
@@ -54,6 +54,7 @@ Partial Public Class Service1
                 End If
             Catch ex As Exception
                 cmd.Parameters.Clear()
+                Throw
             End Try
 
             cmd.CommandType = CommandType.StoredProcedure
@@ -89,6 +90,7 @@ Partial Public Class Service1
             cmd.Connection.Close()
             Return "SUCCESSFULL"
         Catch ex As Exception
+            SqlConn.Close()
             Return ex.Message
         End Try
     End Function
@@ -268,6 +270,7 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            SqlConn.Dispose()
             Return ex.Message
         End Try
     End Function
@@ -299,6 +302,7 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            SqlConn.Dispose()
             Return ex.Message
         End Try
     End Function
@@ -329,6 +333,7 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            SqlConn.Dispose()
             Return ex.Message
         End Try
     End Function
@@ -358,6 +363,7 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            SqlConn.Dispose()
             Return ex.Message
         End Try
     End Function
@@ -376,9 +382,12 @@ Partial Public Class Service1
         cmd.Parameters.Add("@Id_Usuario", SqlDbType.NVarChar).Value = Id_Usuario
         cmd.Connection.Open()
         adp.SelectCommand = cmd
-        adp.Fill(ds)
-        cmd.Connection.Close()
-        cmd.Connection.Dispose()
+        Try
+            adp.Fill(ds)
+        Finally
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
+        End Try
         If ds.Tables(0).Rows(0).Item(0) > 0 Then
             Return True
         Else
