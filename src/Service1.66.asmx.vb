@@ -43,6 +43,7 @@ Partial Public Class Service1
             cmdTrab.Connection.Dispose()
             Return "1"
         Catch ex As Exception
+            cnTrab.Dispose()
             Return ex.Message
         End Try
     End Function
@@ -79,6 +80,7 @@ Partial Public Class Service1
             cmdTrab.Connection.Dispose()
             Return "1"
         Catch ex As Exception
+            cnTrab.Dispose()
             Return ex.Message
         End Try
     End Function
@@ -139,9 +141,12 @@ Partial Public Class Service1
         cmdTrab.Parameters.Add("@Pass", SqlDbType.NVarChar).Value = Pass
         cmdTrab.Connection.Open()
         da.SelectCommand = cmdTrab
-        da.Fill(dt)
-        cmdTrab.Connection.Close()
-        cmdTrab.Connection.Dispose()
+        Try
+            da.Fill(dt)
+        Finally
+            cmdTrab.Connection.Close()
+            cmdTrab.Connection.Dispose()
+        End Try
         Return dt
     End Function
 
@@ -159,9 +164,12 @@ Partial Public Class Service1
         cmdTrab.Parameters.Add("@IdUsuario", SqlDbType.NVarChar).Value = Usuario
         cmdTrab.Connection.Open()
         da.SelectCommand = cmdTrab
-        da.Fill(dt)
-        cmdTrab.Connection.Close()
-        cmdTrab.Connection.Dispose()
+        Try
+            da.Fill(dt)
+        Finally
+            cmdTrab.Connection.Close()
+            cmdTrab.Connection.Dispose()
+        End Try
         Return dt
     End Function
 
@@ -237,6 +245,7 @@ Partial Public Class Service1
             cmdTrab.Connection.Dispose()
             Return "1"
         Catch ex As Exception
+            cnTrab.Dispose()
             Return ex.Message
         End Try
     End Function
@@ -270,6 +279,7 @@ Partial Public Class Service1
             cmdTrab.Connection.Dispose()
             Return "SUSSESFULL"
         Catch ex As Exception
+            cnTrab.Dispose()
             Return ex.Message
         End Try
     End Function
@@ -303,6 +313,7 @@ Partial Public Class Service1
             cmdTrab.Connection.Dispose()
             Return "SUSSESFULL"
         Catch ex As Exception
+            cnTrab.Dispose()
             Return ex.Message
         End Try
     End Function
@@ -343,7 +354,12 @@ Partial Public Class Service1
             Comm.CommandType = CommandType.StoredProcedure
             Comm.Parameters.Add("@UserId", SqlDbType.NVarChar).Value = Autorizacion
             Comm.Connection.Open()
-            Dim resultado As Integer = Comm.ExecuteNonQuery
+            Dim resultado As Integer
+            Try
+                resultado = Comm.ExecuteNonQuery
+            Finally
+                Conexion.Dispose()
+            End Try
             If resultado > 0 Then
                 Return "SUCCESSFULL"
             Else
@@ -391,7 +407,13 @@ Partial Public Class Service1
             Comm.Parameters.Add("@TipoAccion", SqlDbType.NVarChar).Value = TipoAccion
             Comm.Parameters.Add("@AprobadoPor", SqlDbType.NVarChar).Value = AprobadoPor
             Comm.Connection.Open()
-            Dim resultado As Integer = Comm.ExecuteNonQuery
+            Dim resultado As Integer
+            Try
+                resultado = Comm.ExecuteNonQuery
+            Catch
+                Conexion.Dispose()
+                Throw
+            End Try
             If resultado > 0 Then
                 Comm.Parameters.Clear()
                 Comm.Connection.Close()
@@ -427,7 +449,13 @@ Partial Public Class Service1
             Comm.Parameters.Add("@Diferencia", SqlDbType.Decimal).Value = Diferencia
             Comm.Parameters.Add("@Fecha", SqlDbType.Date).Value = Fecha
             Comm.Connection.Open()
-            Dim resultado As Integer = Comm.ExecuteNonQuery
+            Dim resultado As Integer
+            Try
+                resultado = Comm.ExecuteNonQuery
+            Catch
+                Conexion.Dispose()
+                Throw
+            End Try
             If resultado > 0 Then
                 Comm.Parameters.Clear()
                 Comm.Connection.Close()
