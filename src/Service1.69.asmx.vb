@@ -100,6 +100,8 @@ Partial Public Class Service1
 			End If
 		Catch ex As Exception
 			Return ex.Message
+		Finally
+			ConectarBD.Dispose()
 		End Try
 
 	End Function
@@ -151,6 +153,8 @@ Partial Public Class Service1
 			End If
 		Catch ex As Exception
 			Return ex.Message
+		Finally
+			ConectarBD.Dispose()
 		End Try
 
 	End Function
@@ -203,6 +207,8 @@ Partial Public Class Service1
 			End If
 		Catch ex As Exception
 			Return ex.Message
+		Finally
+			ConectarBD.Dispose()
 		End Try
 
 	End Function
@@ -252,6 +258,8 @@ Partial Public Class Service1
 			End If
 		Catch ex As Exception
 			Return ex.Message
+		Finally
+			ConectarBD.Dispose()
 		End Try
 
 	End Function
@@ -259,9 +267,9 @@ Partial Public Class Service1
 	<WebMethod(Description:="Elimina una factura en espera")> _
 	Function DeleteFacturasEnEspera(NumFactura As String, Rif As String, CodApertura As String) As String
 
+		Dim ConectarBD As New SqlConnection
 		Try
 
-			Dim ConectarBD As New SqlConnection
 			Dim MiComando As New SqlCommand
 
 			ConectarBD.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -280,6 +288,8 @@ Partial Public Class Service1
 
 		Catch ex As Exception
 			Return ex.Message
+		Finally
+			ConectarBD.Dispose()
 		End Try
 
 	End Function
