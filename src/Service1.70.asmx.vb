@@ -326,7 +326,10 @@ Partial Public Class Service1
         Catch ex As Exception
 
             If Not IsNothing(SqlTrans) Then
-                SqlTrans.Rollback()
+                Try
+                    SqlTrans.Rollback()
+                Catch
+                End Try
             End If
 
             If CnBBDD.State = ConnectionState.Open Then
@@ -334,7 +337,7 @@ Partial Public Class Service1
                 CmdBBDD.Connection.Dispose()
             End If
 
-            Throw New System.Exception(Err.Description & " " & strError)
+            Throw New System.Exception(ex.Message & " " & strError)
         End Try
 
 
