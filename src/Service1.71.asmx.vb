@@ -61,6 +61,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
     End Function
 
@@ -125,14 +127,16 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
     End Function
 
     <WebMethod(Description:="Elimina una forma de pago")>
     Public Function DeleteFormaPago(ByVal CodFPago As String) As String
+        Dim cn As System.Data.SqlClient.SqlConnection = New System.Data.SqlClient.SqlConnection
+        Dim cmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand
         Try
-            Dim cn As System.Data.SqlClient.SqlConnection = New System.Data.SqlClient.SqlConnection
-            Dim cmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand
 
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cmd.Connection = cn
@@ -155,6 +159,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
     End Function
 #End Region
@@ -282,14 +288,16 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
     End Function
 
     <WebMethod(Description:="Elimina una forma de pago")>
     Public Function DeleteFormaReintegro(ByVal CodFPago As String) As String
+        Dim cn As System.Data.SqlClient.SqlConnection = New System.Data.SqlClient.SqlConnection
+        Dim cmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand
         Try
-            Dim cn As System.Data.SqlClient.SqlConnection = New System.Data.SqlClient.SqlConnection
-            Dim cmd As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand
 
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cmd.Connection = cn
@@ -312,6 +320,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
     End Function
 #End Region
@@ -517,6 +527,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
 
     End Function
