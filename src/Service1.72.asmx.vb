@@ -20,9 +20,10 @@ Partial Public Class Service1
     <WebMethod(Description:="Envia Recibo de Cobro al POS")>
     Public Function CreateUpdateReciboCobroTrans(ReciboCobro As DataSet, TasaDolar As Decimal) As String
 
+        Dim cn As New SqlConnection
+
         Try
 
-            Dim cn As New SqlConnection
             Dim cmd As New SqlCommand
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             Dim da As New SqlDataAdapter
@@ -33,6 +34,7 @@ Partial Public Class Service1
             cmd.Connection = cn
             ' The connection is opened once, and the header and all lines share it.
             cmd.Connection.Open()
+            cmd.Transaction = cn.BeginTransaction()
 
             'Inserta la cabecera de la nota
             cmd.Parameters.Add("@NroRecibo", SqlDbType.NVarChar)
@@ -95,8 +97,8 @@ Partial Public Class Service1
 
             cmd.CommandType = CommandType.StoredProcedure
             cmd.CommandText = "NORVALOR_INSERTAR_RECIBOCOBROHDR"
-            ' Each ExecuteNonQuery commits on its own, since no transaction is opened. If a later
-            ' line fails, the header and any lines already written stay in the table.
+            ' The header and lines share one transaction. If a later line fails, the header and
+            ' any lines already written are rolled back.
             cmd.ExecuteNonQuery()
 
             ' The line procedure takes a different parameter set (it has @NFactura and @NroCobro
@@ -184,7 +186,7 @@ Partial Public Class Service1
 
             Next
 
-            ' Close and Dispose are reached only on success.
+            cmd.Transaction.Commit()
             cmd.Connection.Close()
             cmd.Connection.Dispose()
 
@@ -194,6 +196,8 @@ Partial Public Class Service1
             ' Only the message text travels back to the caller as a SOAP fault. The original
             ' exception type, stack trace and inner exception are not kept.
             Throw New Exception(Err.Description)
+        Finally
+            cn.Dispose()
         End Try
 
     End Function
@@ -272,6 +276,8 @@ Partial Public Class Service1
             ' Errors are returned as the message text instead of being thrown. Callers must
             ' compare the result with "SUCCESSFULL" exactly.
             UpdateCorrelativoReciboCobro = ex.Message
+        Finally
+            cn.Dispose()
         End Try
 
     End Function
@@ -412,9 +418,10 @@ Partial Public Class Service1
     <WebMethod(Description:="Crea el registros de los vueltos")>
     Public Function CreateVueltosOM(Cobro As DataSet) As String
 
+        Dim cn As New SqlConnection
+
         Try
 
-            Dim cn As New SqlConnection
             Dim cmd As New SqlCommand
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cmd.Connection = cn
@@ -487,6 +494,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Throw New Exception(Err.Description)
+        Finally
+            cn.Dispose()
         End Try
 
     End Function
