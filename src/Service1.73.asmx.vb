@@ -89,15 +89,18 @@ Partial Public Class Service1
     <WebMethod(Description:="Envia cobro al POS")> _
     Public Function CreateUpdateReintegroTrans(ByVal Reintegro As DataSet, ByVal Denominacion As DataSet) As String
         Dim stab As String
+        Dim cn As New SqlConnection
+        Dim tr As SqlTransaction = Nothing
         Try
 
-            Dim cn As New SqlConnection
             Dim cms As New SqlCommand
 
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cms.Parameters.Clear()
             cms.Connection = cn
             cms.Connection.Open()
+            tr = cn.BeginTransaction()
+            cms.Transaction = tr
 
             If Denominacion.Tables.Count > 0 Then
                 If Denominacion.Tables(0).Rows.Count > 0 Then
@@ -279,11 +282,13 @@ Partial Public Class Service1
                 End If
             Next
 
+            tr.Commit()
             cms.Connection.Close()
             cms.Connection.Dispose()
 
             Return "SUCCESSFULL"
         Catch ex As Exception
+            cn.Dispose()
             Throw New Exception(Err.Description & " " & stab)
         End Try
     End Function
