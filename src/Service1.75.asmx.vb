@@ -37,6 +37,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Result = ex.Message
+        Finally
+            cn.Close()
+            cn.Dispose()
         End Try
         Return Result
 
@@ -66,7 +69,7 @@ Partial Public Class Service1
             End If
             NumActualNCPOS = NumPTO + "-" + NumSeriePos + "-" + NumNCpos
         Catch ex As Exception
-
+            Return ex.Message
         End Try
 
         Try
@@ -89,6 +92,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Result = ex.Message
+        Finally
+            cn.Close()
+            cn.Dispose()
         End Try
         Return Result
 
@@ -119,7 +125,7 @@ Partial Public Class Service1
             End If
             NumActualNCPOS = NumPTO + "-" + NumSeriePos + "-" + NumNCpos
         Catch ex As Exception
-
+            Return ex.Message
         End Try
 
 
@@ -143,6 +149,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Result = ex.Message
+        Finally
+            cn.Close()
+            cn.Dispose()
         End Try
         Return Result
 
@@ -180,6 +189,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             result = ex.Message
+        Finally
+            cn.Close()
+            cn.Dispose()
         End Try
 
         Return result
@@ -213,6 +225,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             result = ex.Message
+        Finally
+            cn.Close()
+            cn.Dispose()
         End Try
 
         Return result
@@ -246,6 +261,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             result = ex.Message
+        Finally
+            cn.Close()
+            cn.Dispose()
         End Try
 
         Return result
@@ -338,6 +356,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Result = ex.Message
+        Finally
+            cn.Close()
+            cn.Dispose()
         End Try
         Return Result
 
@@ -406,8 +427,8 @@ Partial Public Class Service1
 
     <WebMethod(Description:="CREA REGISTRO EN TABLA NORVALOR_ANTICIPOCLIENTE")>
     Public Function CreateAnticipoCliente(ByVal datos As DataSet) As String
+        Dim cn As SqlConnection = New SqlConnection
         Try
-            Dim cn As SqlConnection = New SqlConnection
             Dim cm As SqlCommand = New SqlCommand
 
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -461,6 +482,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Throw New Exception(Err.Description)
+        Finally
+            cn.Dispose()
         End Try
     End Function
 
