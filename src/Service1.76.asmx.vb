@@ -40,6 +40,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            dbConexion.Close()
+            dbConexion.Dispose()
         End Try
 
     End Function
@@ -80,6 +83,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            dbConexion.Close()
+            dbConexion.Dispose()
         End Try
     End Function
 
@@ -144,9 +150,9 @@ Partial Public Class Service1
     End Function
 
     <WebMethod(Description:="Crea un Registro en la Tabla de arreglo detalles ")> Public Function DeleteCotizacionHDRCodigo(ByVal Codigo As String) As String
+        Dim dbConexion As New SqlConnection()
+        Dim Comando As New SqlCommand()
         Try
-            Dim dbConexion As New SqlConnection()
-            Dim Comando As New SqlCommand()
 
             dbConexion.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             Comando.Connection = dbConexion
@@ -171,6 +177,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            dbConexion.Close()
+            dbConexion.Dispose()
         End Try
     End Function
 
@@ -327,9 +336,9 @@ Partial Public Class Service1
     End Function
 
     <WebMethod(Description:="Elimina una cotizacion en espera")> Public Function DeletecotizacionEnEspera(ByVal NumFactura As String, ByVal Rif As String, ByVal CodApertura As String) As String
+        Dim dbConexion As New SqlConnection()
+        Dim Comando As New SqlCommand()
         Try
-            Dim dbConexion As New SqlConnection()
-            Dim Comando As New SqlCommand()
 
             dbConexion.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             Comando.Connection = dbConexion
@@ -347,13 +356,16 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            dbConexion.Close()
+            dbConexion.Dispose()
         End Try
     End Function
 
     <WebMethod(Description:="Elimina una cotizacion en espera")> Public Function UpdateCotizacionEnEspera(ByVal NumFactura As String, ByVal CodCaja As String, ByVal Rif As String, ByVal CodApertura As String) As String
+        Dim dbConexion As New SqlConnection()
+        Dim Comando As New SqlCommand()
         Try
-            Dim dbConexion As New SqlConnection()
-            Dim Comando As New SqlCommand()
 
             dbConexion.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             Comando.Connection = dbConexion
@@ -372,13 +384,16 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            dbConexion.Close()
+            dbConexion.Dispose()
         End Try
     End Function
 
     <WebMethod(Description:="Marcca como procesada una cotizacion en espera")> Public Function UpdateCotizacionProcesada(ByVal NCotizacion As String, ByVal CodCaja As String, ByVal Rif As String, ByVal CodApertura As String) As String
+        Dim dbConexion As New SqlConnection()
+        Dim Comando As New SqlCommand()
         Try
-            Dim dbConexion As New SqlConnection()
-            Dim Comando As New SqlCommand()
 
             dbConexion.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             Comando.Connection = dbConexion
@@ -397,6 +412,9 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            dbConexion.Close()
+            dbConexion.Dispose()
         End Try
     End Function
 
@@ -446,6 +464,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            dbConexion.Close()
+            dbConexion.Dispose()
         End Try
 
     End Function
@@ -476,9 +497,9 @@ Partial Public Class Service1
 
 
     <WebMethod(Description:="Crea un Registro en la Tabla de arreglo detalles ")> Public Function DeleteCotizacionLINECodigo(ByVal NumDoc As String, ByVal CodCaja As String, ByVal CodApertura As String) As String
+        Dim dbConexion As New SqlConnection()
+        Dim Comando As New SqlCommand()
         Try
-            Dim dbConexion As New SqlConnection()
-            Dim Comando As New SqlCommand()
 
             dbConexion.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             Comando.Connection = dbConexion
@@ -505,6 +526,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            dbConexion.Close()
+            dbConexion.Dispose()
         End Try
     End Function
 
