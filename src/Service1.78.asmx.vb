@@ -80,16 +80,18 @@ Partial Public Class Service1
 
         Dim TablaFondoCajaError As String
 
+        Dim cn As New SqlClient.SqlConnection
+        Dim cmd As New SqlClient.SqlCommand
+
         Try
 
-            Dim cn As New SqlClient.SqlConnection
-            Dim cmd As New SqlClient.SqlCommand
 
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
 
             TablaFondoCajaError = "FONDOCAJAHDR"
             cmd.Connection = cn
             cmd.Connection.Open()
+            cmd.Transaction = cn.BeginTransaction()
 
             cmd.Parameters.Add("@NroFDC", SqlDbType.NVarChar)
             cmd.Parameters.Add("@CodApertura", SqlDbType.NVarChar)
@@ -174,6 +176,7 @@ Partial Public Class Service1
 
             End If
 
+            cmd.Transaction.Commit()
             cmd.Connection.Close()
             cmd.Connection.Dispose()
 
@@ -183,6 +186,8 @@ Partial Public Class Service1
 
             Throw New Exception(Err.Description & " " & TablaFondoCajaError)
 
+        Finally
+            cn.Dispose()
         End Try
 
     End Function
@@ -345,6 +350,8 @@ Partial Public Class Service1
             Return "UNSUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Dispose()
         End Try
 
     End Function
