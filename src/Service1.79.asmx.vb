@@ -161,8 +161,8 @@ Partial Public Class Service1
                 End If
             End If
 
-            comando.Connection.Open()
-            If comando.ExecuteNonQuery() > 0 Then
+            If comando.Connection IsNot Nothing Then comando.Connection.Open()
+            If comando.Connection IsNot Nothing AndAlso comando.ExecuteNonQuery() > 0 Then
                 respuesta = "SUCCESSFULL"
             Else
                 respuesta = "UNSUCCESSFULL"
@@ -171,6 +171,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             respuesta = Err.Description
+        Finally
+            comando.Dispose()
+            conexion.Dispose()
         End Try
 
         Return respuesta
