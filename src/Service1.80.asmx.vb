@@ -80,6 +80,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            conne.Dispose()
         End Try
     End Function
 
@@ -104,6 +106,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            conne.Dispose()
         End Try
     End Function
 
@@ -255,6 +259,8 @@ Partial Public Class Service1
             ' Failures here carry the "UNSUCCESSFULL " prefix before the message. The other
             ' methods return the bare message, so callers cannot use one test for all of them.
             Return "UNSUCCESSFULL " & ex.Message
+        Finally
+            conn.Dispose()
         End Try
     End Function
 
@@ -313,6 +319,8 @@ Partial Public Class Service1
         Catch ex As Exception
             ' Inside this Catch, Err.Description holds the message of the exception just caught.
             Return Err.Description
+        Finally
+            conn.Dispose()
         End Try
     End Function
 
@@ -333,6 +341,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return Err.Description
+        Finally
+            conn.Dispose()
         End Try
     End Function
 
@@ -366,6 +376,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return Err.Description
+        Finally
+            conn.Dispose()
         End Try
     End Function
 
