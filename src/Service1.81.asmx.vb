@@ -95,6 +95,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            sqlConn2.Close()
+            sqlConn2.Dispose()
         End Try
     End Function
     <WebMethod(Description:="Crea o Actualiza un Clientes")>
@@ -144,6 +147,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            sqlConn2.Close()
+            sqlConn2.Dispose()
         End Try
     End Function
     '#############################################################################################################
@@ -200,6 +206,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            sqlConn2.Close()
+            sqlConn2.Dispose()
         End Try
     End Function
 
@@ -341,15 +350,18 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            sqlConn2.Close()
+            sqlConn2.Dispose()
         End Try
     End Function
     '############################################################################################################
     <WebMethod(Description:="Elimina un Elemento del Maestro proveedores")>
     Public Function DeleteProveedor(ByVal Rif As String) As String
+        Dim objConn As New SqlConnection()
+        Dim objCmd As New SqlCommand()
         Try
 
-            Dim objConn As New SqlConnection()
-            Dim objCmd As New SqlCommand()
 
             objConn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             objCmd.Connection = objConn
@@ -374,6 +386,7 @@ Partial Public Class Service1
             End If
 
         Catch ex As Exception
+            objConn.Dispose()
             Return ex.Message
         End Try
 
