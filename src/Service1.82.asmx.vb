@@ -486,6 +486,7 @@ Partial Public Class Service1
 
             If DatosGrpUndMed.Tables.Count > 0 Then
                 If DatosGrpUndMed.Tables(0).Rows.Count > 0 Then
+                    comando.Transaction = comando.Connection.BeginTransaction()
                     'Actualizo o inserto HDR
                     comando.Parameters.Clear()
                     comando.Parameters.Add("@Id_GrpUndMd", SqlDbType.NVarChar)
@@ -528,6 +529,7 @@ Partial Public Class Service1
                         comando.ExecuteNonQuery()
                     Next
 
+                    comando.Transaction.Commit()
                     comando.Connection.Close()
                     comando.Connection.Dispose()
                     Return "1"
@@ -553,8 +555,8 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Elimina un Elemento del Maestro articulos")>
     Public Function DeleteGrupoUndMedida(ByVal CodGrpUndMed As String) As String
+        Dim cnn As New SqlConnection
         Try
-            Dim cnn As New SqlConnection
             Dim comando As New SqlCommand
             cnn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             comando.Connection = cnn
@@ -579,6 +581,8 @@ Partial Public Class Service1
             End If
 
         Catch ex As Exception
+            cnn.Close()
+            cnn.Dispose()
             Return ex.Message
         End Try
     End Function
