@@ -154,9 +154,9 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Elimina un Elemento del Maestro de unidades de medida")>
     Public Function DeleteUndMedida(ByVal CodUndMed As String) As String
+        Dim cn As New SqlConnection
+        Dim cmd As New SqlCommand
         Try
-            Dim cn As New SqlConnection
-            Dim cmd As New SqlCommand
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cmd.Connection = cn
 
@@ -176,6 +176,8 @@ Partial Public Class Service1
                 Return "0"
             End If
         Catch ex As Exception
+            cn.Close()
+            cn.Dispose()
             Return ex.Message
         End Try
     End Function
@@ -193,7 +195,6 @@ Partial Public Class Service1
 
         cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
         cmd.Connection = cn
-        cmd.Connection.Open()
 
         cmd.CommandText = "NORVALOR_SAP_LISTAPRECIO_GetNextCodListaPrecio"
         cmd.CommandType = CommandType.StoredProcedure
@@ -225,7 +226,6 @@ Partial Public Class Service1
 
         cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
         cmd.Connection = cn
-        cmd.Connection.Open()
 
         cmd.CommandText = "NORVALOR_PARAMETRIZACION_GetListaPrecioDefault"
         cmd.CommandType = CommandType.StoredProcedure
@@ -275,6 +275,8 @@ Partial Public Class Service1
 
             Return salida
         Catch ex As Exception
+            cn.Close()
+            cn.Dispose()
             salida = String.Format("Error {0}", ex.Message)
         End Try
         Return salida
@@ -289,7 +291,6 @@ Partial Public Class Service1
 
         cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
         cmd.Connection = cn
-        cmd.Connection.Open()
 
         cmd.Parameters.Add("@CodigoListaPrecio", SqlDbType.NVarChar).Value = CodigoListaPrecio
 
@@ -316,7 +317,6 @@ Partial Public Class Service1
 
         cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
         cmd.Connection = cn
-        cmd.Connection.Open()
 
         cmd.CommandText = "NORVALOR_SAP_LISTAPRECIO_SelectAll_ListasBase"
         cmd.CommandType = CommandType.StoredProcedure
@@ -339,7 +339,6 @@ Partial Public Class Service1
         Dim ds As New DataSet
         cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
         cmd.Connection = cn
-        cmd.Connection.Open()
 
         cmd.CommandText = "sp_NORVALOR_SAP_LISTAPRECIO_SelectAll"
         cmd.CommandType = CommandType.StoredProcedure
@@ -358,7 +357,6 @@ Partial Public Class Service1
         Dim ds As New DataSet
         cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
         cmd.Connection = cn
-        cmd.Connection.Open()
 
         cmd.CommandText = "NORVALOR_SAP_LISTAPRECIO_SelectListasPrecioVentaFront"
         cmd.CommandType = CommandType.StoredProcedure
@@ -401,6 +399,8 @@ Partial Public Class Service1
 
             Return salida
         Catch ex As Exception
+            cn.Close()
+            cn.Dispose()
             salida = String.Format("Error in: CreatePreciosArticulosByListaBase {0}", ex.Message)
         End Try
         Return salida
@@ -438,6 +438,8 @@ Partial Public Class Service1
 
             Return salida
         Catch ex As Exception
+            cn.Close()
+            cn.Dispose()
             salida = String.Format("Error in: UpdatePreciosArticulosByListaBase {0}", ex.Message)
         End Try
         Return salida
@@ -451,7 +453,6 @@ Partial Public Class Service1
         Dim ds As New DataSet
         cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
         cmd.Connection = cn
-        cmd.Connection.Open()
 
         cmd.Parameters.Add("@CodListaPrecio", SqlDbType.NVarChar).Value = CodListaPrecio
         cmd.CommandText = "NORVALOR_SAP_PRECIOS_SelectArticulosByListaPrecio"
@@ -474,7 +475,6 @@ Partial Public Class Service1
         Dim ds As New DataSet
         cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
         cmd.Connection = cn
-        cmd.Connection.Open()
 
         cmd.Parameters.Add("@CodListaPrecio", SqlDbType.NVarChar).Value = CodListaPrecio
         cmd.CommandText = "NORVALOR_SAP_PRECIOS_SelectArticulosPreciosByListaPrecio"
@@ -510,7 +510,7 @@ Partial Public Class Service1
                 cmd.CommandText = "NORVALOR_SAP_PRECIOS_Update_Precios"
                 cmd.CommandType = CommandType.StoredProcedure
                 If cmd.ExecuteNonQuery > 0 Then
-                    salida = "0"
+                    If salida Is Nothing Then salida = "0"
                 Else
                     salida = "1"
                 End If
@@ -522,6 +522,8 @@ Partial Public Class Service1
 
             Return salida
         Catch ex As Exception
+            cn.Close()
+            cn.Dispose()
             salida = String.Format("Error in: Update_Precios {0}", ex.Message)
         End Try
         Return salida
@@ -546,7 +548,7 @@ Partial Public Class Service1
                 cmd.CommandText = "NORVALOR_SAP_ARTICULO_UpdatePrecioByLista"
                 cmd.CommandType = CommandType.StoredProcedure
                 If cmd.ExecuteNonQuery > 0 Then
-                    salida = "0"
+                    If salida Is Nothing Then salida = "0"
                 Else
                     salida = "1"
                 End If
@@ -558,6 +560,8 @@ Partial Public Class Service1
 
             Return salida
         Catch ex As Exception
+            cn.Close()
+            cn.Dispose()
             salida = String.Format("Error in: Update_PreciosSAPARTICULOS {0}", ex.Message)
         End Try
         Return salida
