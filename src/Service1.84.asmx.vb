@@ -86,6 +86,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlConecction1.Close()
+            SqlConecction1.Dispose()
         End Try
 
 
@@ -178,10 +181,11 @@ Partial Public Class Service1
     <WebMethod(Description:="Elimina un Elemento del Maestro Departamento")>
     Public Function DeleteDepartamento(CodDepartamento As String) As String
 
+        Dim SqlConecction1 As New SqlClient.SqlConnection
+        Dim SqlCommand1 As New SqlClient.SqlCommand
+
         Try
 
-            Dim SqlConecction1 As New SqlClient.SqlConnection
-            Dim SqlCommand1 As New SqlClient.SqlCommand
 
             SqlConecction1.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
 
@@ -211,6 +215,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
 
+            SqlConecction1.Close()
+            SqlConecction1.Dispose()
             Return ex.Message
         End Try
 
@@ -255,6 +261,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlConecction1.Close()
+            SqlConecction1.Dispose()
         End Try
 
 
@@ -320,6 +329,9 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlConecction1.Close()
+            SqlConecction1.Dispose()
         End Try
 
     End Function
@@ -480,10 +492,11 @@ Partial Public Class Service1
     <WebMethod(Description:="Elimina un Elemento del Maestro de Categorias")>
     Public Function DeleteCategoria(Codigo As String) As String
 
+        Dim SqlConecction1 As New SqlClient.SqlConnection
+        Dim SqlCommand1 As New SqlClient.SqlCommand
+
         Try
 
-            Dim SqlConecction1 As New SqlClient.SqlConnection
-            Dim SqlCommand1 As New SqlClient.SqlCommand
 
             SqlConecction1.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
 
@@ -514,6 +527,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
 
+            SqlConecction1.Close()
+            SqlConecction1.Dispose()
             Return ex.Message
         End Try
 
@@ -674,10 +689,11 @@ Partial Public Class Service1
     <WebMethod(Description:="Elimina un Elemento del Maestro de Texturas")>
     Public Function DeleteTextura(Codigo As String) As String
 
+        Dim SqlConecction1 As New SqlClient.SqlConnection
+        Dim SqlCommand1 As New SqlClient.SqlCommand
+
         Try
 
-            Dim SqlConecction1 As New SqlClient.SqlConnection
-            Dim SqlCommand1 As New SqlClient.SqlCommand
 
             SqlConecction1.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
 
@@ -708,6 +724,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
 
+            SqlConecction1.Close()
+            SqlConecction1.Dispose()
             Return ex.Message
         End Try
 
