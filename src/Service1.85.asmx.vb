@@ -11,9 +11,9 @@ Partial Public Class Service1
 
 
     <WebMethod(Description:="Elimina un Elemento del Maestro de Composicion")> Public Function DeleteComposicion(ByVal Codigo As String) As String
+        Dim cn = New SqlConnection
+        Dim cms As New SqlCommand
         Try
-            Dim cn = New SqlConnection
-            Dim cms As New SqlCommand
             cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             cms.Connection = cn
             cms.CommandText = "NORVALOR_COMPOSICION_DeleteRow"
@@ -34,6 +34,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Dim message = ex.Message
+            cn.Close()
+            cn.Dispose()
             Return message
         End Try
     End Function
@@ -132,9 +134,9 @@ Partial Public Class Service1
     End Function
 
     <WebMethod(Description:="Elimina un Elemento del Maestro de FormaGeometrica")> Public Function DeleteFormaGeometrica(ByVal Codigo As String) As String
+        Dim cn = New SqlConnection
+        Dim cms As New SqlCommand
         Try
-            Dim cn = New SqlConnection
-            Dim cms As New SqlCommand
             cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             cms.Connection = cn
             cms.CommandText = "NORVALOR_FORMAGEOMETRICA_DeleteRow"
@@ -155,6 +157,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Dim message = ex.Message
+            cn.Close()
+            cn.Dispose()
             Return message
         End Try
     End Function
@@ -253,9 +257,9 @@ Partial Public Class Service1
     End Function
 
     <WebMethod(Description:="Elimina un Elemento del Maestro de Colores")> Public Function DeleteColores(ByVal Codigo As String) As String
+        Dim cn = New SqlConnection
+        Dim cms As New SqlCommand
         Try
-            Dim cn = New SqlConnection
-            Dim cms As New SqlCommand
             cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             cms.Connection = cn
             cms.CommandText = "NORVALOR_COLORES_DeleteRow"
@@ -276,6 +280,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Dim message = ex.Message
+            cn.Close()
+            cn.Dispose()
             Return message
         End Try
     End Function
@@ -374,9 +380,9 @@ Partial Public Class Service1
     End Function
 
     <WebMethod(Description:="Elimina un Elemento del Maestro de TipoArticulo")> Public Function DeleteTipoArticulo(ByVal Codigo As String) As String
+        Dim cn = New SqlConnection
+        Dim cms As New SqlCommand
         Try
-            Dim cn = New SqlConnection
-            Dim cms As New SqlCommand
             cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             cms.Connection = cn
             cms.CommandText = "NORVALOR_TIPOARTICULO_DeleteRow"
@@ -397,6 +403,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Dim message = ex.Message
+            cn.Close()
+            cn.Dispose()
             Return message
         End Try
     End Function
@@ -420,9 +428,9 @@ Partial Public Class Service1
     End Function
 
     <WebMethod(Description:="Elimina un Elemento del Maestro articulos")> Public Function DeleteArticulos(ByVal CodArticulo As String) As String
+        Dim cn = New SqlConnection
+        Dim cms As New SqlCommand
         Try
-            Dim cn = New SqlConnection
-            Dim cms As New SqlCommand
             cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             cms.Connection = cn
             cms.CommandText = "NORVALOR_Articulo_DeleteRow"
@@ -443,14 +451,16 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Dim message = ex.Message
+            cn.Close()
+            cn.Dispose()
             Return message
         End Try
     End Function
 
     <WebMethod> Public Function VerificaExistenciaCero(ByVal CodArticulo As String) As Boolean
+        Dim cn = New SqlConnection
+        Dim cms As New SqlCommand
         Try
-            Dim cn = New SqlConnection
-            Dim cms As New SqlCommand
             Dim SqlDa = New SqlDataAdapter
             Dim dt = New DataSet
             cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
@@ -487,14 +497,16 @@ Partial Public Class Service1
                 Return True
             End If
         Catch ex As Exception
+            cn.Close()
+            cn.Dispose()
             Return False
         End Try
     End Function
 
     <WebMethod(Description:="Verifica si  el articulo a tenido cualquier tipo de movimiento")> Public Function GetVerifacaAnyTransactionArticulo(ByVal CodArticulo As String) As Integer
+        Dim cn = New SqlConnection
+        Dim cms As New SqlCommand
         Try
-            Dim cn = New SqlConnection
-            Dim cms As New SqlCommand
             Dim SqlDa = New SqlDataAdapter
             Dim dt = New DataSet
             cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
@@ -527,6 +539,8 @@ Partial Public Class Service1
                 Return 0
             End If
         Catch ex As Exception
+            cn.Close()
+            cn.Dispose()
             Return 2
         End Try
     End Function
