@@ -115,7 +115,7 @@ Partial Public Class Service1
                         UMVenta = Datos.Tables(0).Rows(i).Item("uni_venta").ToString.Trim()
                         FactorUM = Datos.Tables(0).Rows(i).Item("equivalencia")
                         If Not IsDBNull(Datos.Tables(0).Rows(i).Item("uni_venta")) Then
-                            Pesable = IIf(Datos.Tables(0).Rows(i).Item("uni_venta") = "KG", "SI", "NO")
+                            Pesable = IIf(UMVenta = "KG", "SI", "NO")
                         Else
                             Pesable = "NO"
                         End If
@@ -269,6 +269,8 @@ Partial Public Class Service1
                             End If
                         End If
                     Catch ex As Exception
+                        CommandCabPedido.Connection.Close()
+                        CommandCabPedido.Connection.Dispose()
                         Return "" & Datos.Tables(0).Rows(i).Item("co_art").ToString.Trim & ": " & ex.Message
                     End Try
                 Next
@@ -357,6 +359,8 @@ Partial Public Class Service1
                         CommandCabPedido.CommandType = CommandType.StoredProcedure
                         CommandCabPedido.ExecuteNonQuery()
                     Catch ex As Exception
+                        CommandCabPedido.Connection.Close()
+                        CommandCabPedido.Connection.Dispose()
                         Return ex.Message
                     End Try
                 Next
@@ -501,6 +505,8 @@ Partial Public Class Service1
                         CommandCabPedido.CommandType = CommandType.StoredProcedure
                         CommandCabPedido.ExecuteNonQuery()
                     Catch ex As Exception
+                        CommandCabPedido.Connection.Close()
+                        CommandCabPedido.Connection.Dispose()
                         Return ex.Message
                     End Try
                 Next
