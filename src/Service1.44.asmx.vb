@@ -13,18 +13,19 @@ Partial Public Class Service1
     <WebMethod(Description:="Envia factura al POS")>
     Public Function CreateUpdateFacturaTransConsolidado(ByVal Factura As DataSet, IDSucursal As String, Sucursal As String) As String
         Dim Tabla As String
+        Dim cnn As New SqlConnection
         Try
             If GetFacturaExisteConsolidado(Factura.Tables(0).Rows(0).Item("NumFactura"), Factura.Tables(0).Rows(0).Item("CodCaja"), Factura.Tables(0).Rows(0).Item("CodApertura"), IDSucursal) Then
                 Return ("SUCCESSFULL")
             End If
 
-            Dim cnn As New SqlConnection
             Dim cmd As New SqlCommand
 
             cnn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             Tabla = "FACTURAHDR"
             cmd.Connection = cnn
             cmd.Connection.Open()
+            cmd.Transaction = cnn.BeginTransaction()
 
             cmd.Parameters.Add("@NumFactura", SqlDbType.NVarChar)
             cmd.Parameters.Add("@NumTicketFiscal", SqlDbType.NVarChar)
@@ -351,6 +352,7 @@ Partial Public Class Service1
                 cmd.Parameters("@PrecioUntUSD_UM").Value = Factura.Tables(1).Rows(n).Item("PrecioUntUSD_UM")
                 cmd.ExecuteNonQuery()
             Next
+            cmd.Transaction.Commit()
             Try
                 Dim msg As String
 
@@ -365,6 +367,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Throw New Exception(Err.Description + " " + Tabla)
+        Finally
+            cnn.Dispose()
         End Try
     End Function
 
