@@ -87,12 +87,12 @@ Partial Public Class Service1
                     DatosIVA = GetImpuestoPos()
 
                     If Datos.Tables(0).Rows(indice)("APLICA_IMPUESTO") = "G" Then
-                        Precio = FormatNumber(Replace(Datos.Tables(0).Rows(indice)("PRECIO"), ".", ", ") / FormatNumber(((CDec(DatosIVA.Tables(0).Rows(0)(0)) / 100) + 1), 2), 2)
+                        Precio = FormatNumber(Replace(Datos.Tables(0).Rows(indice)("PRECIO"), ".", ",") / FormatNumber(((CDec(DatosIVA.Tables(0).Rows(0)(0)) / 100) + 1), 2), 2)
 
                         SapCmd.Parameters.Add("@Impuesto", SqlDbType.NVarChar).Value = "IVA"
                         SapCmd.Parameters.Add("@Exento", SqlDbType.Bit).Value = False
                     Else
-                        Precio = Replace(Datos.Tables(0).Rows(indice)("PRECIO"), ".", ", ")
+                        Precio = Replace(Datos.Tables(0).Rows(indice)("PRECIO"), ".", ",")
                         SapCmd.Parameters.Add("@Impuesto", SqlDbType.NVarChar).Value = "IVA_EXE"
                         SapCmd.Parameters.Add("@Exento", SqlDbType.Bit).Value = True
                     End If
@@ -164,6 +164,8 @@ Partial Public Class Service1
                 Ds.Tables.Clear()
 
             Catch ex As Exception
+                SapCmd.Connection.Close()
+                SapCmd.Connection.Dispose()
                 Return "UNSUCCESSFULL" + ex.ToString
             End Try
         End If
@@ -232,12 +234,13 @@ Partial Public Class Service1
                 NORVALOR_BACKOFICE.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 SqlCmd.Connection = NORVALOR_BACKOFICE
                 SqlCmd.Connection.Open()
+                Try
 
                 For indice As Decimal = 0 To Datos.Tables(0).Rows.Count - 1 Step 1
                     SqlCmd.Parameters.Clear()
                     SqlCmd.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("No_Arti")
                     SqlCmd.Parameters.Add("@CodigoAlmacen", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("Bodega")
-                    SqlCmd.Parameters.Add("@Existencia", SqlDbType.Decimal).Value = Replace(Datos.Tables(0).Rows(indice)("Existencia"), ".", ", ")
+                    SqlCmd.Parameters.Add("@Existencia", SqlDbType.Decimal).Value = Replace(Datos.Tables(0).Rows(indice)("Existencia"), ".", ",")
                     SqlCmd.Parameters.Add("@FechaCreacion", SqlDbType.Date).Value = Date.Today
                     SqlCmd.Parameters.Add("@FechaModificacion", SqlDbType.Date).Value = Date.Today
                     SqlCmd.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = usuario
@@ -245,6 +248,10 @@ Partial Public Class Service1
                     SqlCmd.CommandType = CommandType.StoredProcedure
                     SqlCmd.ExecuteNonQuery()
                 Next
+                Finally
+                    SqlCmd.Connection.Close()
+                    SqlCmd.Connection.Dispose()
+                End Try
 
             End If
 
@@ -310,9 +317,9 @@ Partial Public Class Service1
 
 
                         If Datos.Tables(0).Rows(indice)("APLICA_IMPUESTO") = "G" Then
-                            Precio = FormatNumber(Replace(Datos.Tables(0).Rows(indice)("PRECIO"), ".", ", ") / FormatNumber(((CDec(DatosIVA.Tables(0).Rows(0)(0)) / 100) + 1), 2), 2)
+                            Precio = FormatNumber(Replace(Datos.Tables(0).Rows(indice)("PRECIO"), ".", ",") / FormatNumber(((CDec(DatosIVA.Tables(0).Rows(0)(0)) / 100) + 1), 2), 2)
                         Else
-                            Precio = Replace(Datos.Tables(0).Rows(indice)("PRECIO"), ".", ", ")
+                            Precio = Replace(Datos.Tables(0).Rows(indice)("PRECIO"), ".", ",")
 
                         End If
 
@@ -335,6 +342,8 @@ Partial Public Class Service1
                     Ds.Tables.Clear()
 
                 Catch ex As Exception
+                    SapCmd.Connection.Close()
+                    SapCmd.Connection.Dispose()
                     Return "UNSUCCESSFULL" + ex.ToString
                 End Try
             End If
