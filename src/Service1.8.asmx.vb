@@ -14,7 +14,7 @@ Partial Public Class Service1
     <WebMethod(Description:="Actualiza el campo de artículo trasladado 'EnviadoaSAP' ")>
     Public Function UpdateCampoTrasladoOficina(ByVal NDocumento As String) As String
         Try
-            Dim cn As New SqlConnection
+            Using cn As New SqlConnection
             Dim cmd As New SqlCommand
             cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             cmd.Connection = cn
@@ -29,6 +29,7 @@ Partial Public Class Service1
             cmd.Connection.Dispose()
 
             Return "SUCCESSFULL"
+            End Using
 
         Catch ex As Exception
 
@@ -104,7 +105,7 @@ Partial Public Class Service1
     <WebMethod(Description:="Actuliza la existencia y la auditoria stock en sucursal origen")>
     Public Function UpdateTrasladoNAFRechazado(NDocumento As String) As String
         Try
-            Dim cn As New SqlConnection
+            Using cn As New SqlConnection
             Dim cmd As New SqlCommand
             cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             cmd.Connection = cn
@@ -118,6 +119,7 @@ Partial Public Class Service1
             cmd.Connection.Dispose()
 
             Return "SUCCESSFULL"
+            End Using
 
         Catch ex As Exception
 
@@ -129,7 +131,7 @@ Partial Public Class Service1
     <WebMethod(Description:="Actuliza la existencia y la auditoria stock en sucursal origen")>
     Public Function UpdateTrasladoNAFRecibido(NDocumento As String) As String
         Try
-            Dim cn As New SqlConnection
+            Using cn As New SqlConnection
             Dim cmd As New SqlCommand
             cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             cmd.Connection = cn
@@ -143,6 +145,7 @@ Partial Public Class Service1
             cmd.Connection.Dispose()
 
             Return "SUCCESSFULL"
+            End Using
 
         Catch ex As Exception
 
@@ -182,7 +185,7 @@ Partial Public Class Service1
 
         Try
             Dim connString As String = Globales.KLKPOS_ConnectionString_ORACLE
-            Dim myConnection As New OracleClient.OracleConnection(connString)
+            Using myConnection As New OracleClient.OracleConnection(connString)
             myConnection.Open()
             Dim myCommand As New OracleClient.OracleCommand(sql, myConnection)
             myCommand.Parameters.AddWithValue("CodSucursal", If(CodSucursal, ""))
@@ -194,6 +197,7 @@ Partial Public Class Service1
             ds.Tables.Add(tabla)
 
             Return ds
+            End Using
 
         Catch ex As Exception
             Return ds
@@ -221,7 +225,7 @@ Partial Public Class Service1
 
         Try
             Dim connString As String = Globales.KLKPOS_ConnectionString_ORACLE
-            Dim myConnection As New OracleClient.OracleConnection(connString)
+            Using myConnection As New OracleClient.OracleConnection(connString)
             myConnection.Open()
             Dim myCommand As New OracleClient.OracleCommand(sql, myConnection)
             myCommand.Parameters.AddWithValue("CodSucursal", If(CodSucursal, ""))
@@ -233,6 +237,7 @@ Partial Public Class Service1
             ds.Tables.Add(tabla)
 
             Return ds
+            End Using
 
         Catch ex As Exception
             Return ds
@@ -258,13 +263,14 @@ Partial Public Class Service1
 
         Try
             Dim connString As String = Globales.KLKPOS_ConnectionString_ORACLE
-            Dim myConnection As New OracleClient.OracleConnection(connString)
+            Using myConnection As New OracleClient.OracleConnection(connString)
             myConnection.Open()
             Dim myCommand As New OracleClient.OracleCommand(sql, myConnection)
             myCommand.Parameters.AddWithValue("Sucursal", If(Sucursal, ""))
             myCommand.Parameters.AddWithValue("CodOferta", If(CodOferta, ""))
             Dim myDA As New OracleClient.OracleDataAdapter(myCommand)
             Dim myDR As OracleClient.OracleDataReader = myCommand.ExecuteReader()
+            myDR.Close()
             Dim cmd As New OracleClient.OracleCommand()
             cmd.Connection = myConnection
             With cmd
@@ -292,6 +298,7 @@ Partial Public Class Service1
             COMMITORACLE()
             myConnection.Close()
             Return resoult
+            End Using
 
         Catch ex As Exception
             errores = 1
