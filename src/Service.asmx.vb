@@ -46,6 +46,7 @@ Partial Public Class Service1
 
             Cmm.Connection = Cnx
             Cmm.Connection.Open()
+            Cmm.Transaction = Cnx.BeginTransaction()
 
             'Guardar Cabecera
 
@@ -363,6 +364,7 @@ Partial Public Class Service1
 
                 Cmm.ExecuteNonQuery()
             Next ci
+            Cmm.Transaction.Commit()
 
             ' Stock is adjusted only after every line insert has returned without error, so a
             ' failure while saving lines leaves stock untouched. An exception during adjustment
