@@ -15,6 +15,7 @@ Partial Public Class Service1
     <WebMethod(Description:="Envia MOVIMIENTOS DE BOVEDA al consolidado")>
     Public Function CreateUpdateMovimientosBovedaTransConsolidado(Boveda As System.Data.DataSet, IDSucursal As String, Sucursal As String) As String
         Dim Tabla As String
+        Dim SQLConn As New SqlConnection
         Try
             ' A resend of a transaction already in the consolidated database returns success
             ' without inserting the header or any line again. The key is the header's
@@ -22,13 +23,13 @@ Partial Public Class Service1
             If GetBovedaExisteConsolidado(Boveda.Tables(0).Rows(0)("NroTransaccion"), IDSucursal) = True Then
                 Return "SUCCESSFULL"
             End If
-            Dim SQLConn As New SqlConnection
             Dim SQLComm As New SqlCommand
             SQLConn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             ' Tabla names the step in progress for the error message in the catch.
             Tabla = "MOVIMIENTOS_BOVEDA_HDR"
             SQLComm.Connection = SQLConn
             SQLComm.Connection.Open()
+            SQLComm.Transaction = SQLConn.BeginTransaction()
             SQLComm.Parameters.Add("@NroTransaccion", SqlDbType.NVarChar)
             SQLComm.Parameters.Add("@TipoTransaccion", SqlDbType.NVarChar)
             SQLComm.Parameters.Add("@Motivo", SqlDbType.NVarChar)
@@ -114,9 +115,7 @@ Partial Public Class Service1
             ' The command type is still StoredProcedure and the connection is still open from the
             ' header step.
             SQLComm.CommandText = "NORVALOR_INSERTAR_MOVIMIENTOS_BOVEDALINE_CONSOLIDADO"
-            ' Each line is a separate call with no transaction around it. If a call fails part
-            ' way, the header and earlier lines stay stored, and a resend then stops at the
-            ' existence check above. With zero line rows, only the header is written.
+            ' With zero line rows, only the header is written.
             For i As Integer = 0 To Boveda.Tables(1).Rows.Count - 1
                 SQLComm.Parameters("@NroTransaccion").Value = Boveda.Tables(1).Rows(i)("NroTransaccion")
                 SQLComm.Parameters("@NroLinea").Value = Boveda.Tables(1).Rows(i)("NroLinea")
@@ -136,6 +135,7 @@ Partial Public Class Service1
                 SQLComm.Parameters("@Sucursal").Value = Sucursal
                 SQLComm.ExecuteNonQuery()
             Next
+            SQLComm.Transaction.Commit()
 
 
             Return "SUCCESSFULL"
@@ -144,6 +144,8 @@ Partial Public Class Service1
             ' caller can tell whether the header or the line step failed. The original exception
             ' type and stack trace are not passed on.
             Throw New Exception(Err.Description & " " & Tabla)
+        Finally
+            SQLConn.Dispose()
         End Try
     End Function
 
