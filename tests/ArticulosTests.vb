@@ -89,6 +89,11 @@ Public Class ArticulosTests
         Datos.Tables(1).Rows.RemoveAt(1)
         Assert.Equal("1", Servicio.Valor("CreateUpdateGrupoUndMedida", "DatosGrpUndMed", Datos))
         Assert.Equal(1, Tabla("GetUnidadesMedidaByGrupoUM", "CodGrpUM", Grupo).Rows.Count)
+        ' Without its lines table the call fails and the group keeps its unit.
+        Dim SinLineas As DataSet = Datos.Copy()
+        SinLineas.Tables.RemoveAt(1)
+        Assert.NotEqual("1", Servicio.Valor("CreateUpdateGrupoUndMedida", "DatosGrpUndMed", SinLineas))
+        Assert.Equal(1, Tabla("GetUnidadesMedidaByGrupoUM", "CodGrpUM", Grupo).Rows.Count)
         Assert.Equal("1", Servicio.Valor("DeleteGrupoUndMedida", "CodGrpUndMed", Grupo))
         Assert.Equal(0, Servicio.Tablas("GetGrupoUndMedidaMaestroByCodigo", "CodGrpUM", Grupo).Tables(0).Rows.Count)
     End Sub
@@ -104,6 +109,12 @@ Public Class ArticulosTests
         Precios.Rows(0)("PrecioBsNuevo") = 12D
         Assert.Equal("0", Servicio.Valor("Update_Precios", "Datos", Precios.DataSet))
         Assert.Equal("0", Servicio.Valor("Update_PreciosSAPARTICULOS", "Datos", Precios.DataSet))
+        ' A row that matches no article is reported, even when a later row updates.
+        Dim Ninguno As DataRow = Precios.NewRow()
+        Ninguno.ItemArray = Precios.Rows(0).ItemArray
+        Ninguno("CodArticulo") = "NINGUNO" & K
+        Precios.Rows.InsertAt(Ninguno, 0)
+        Assert.Equal("1", Servicio.Valor("Update_PreciosSAPARTICULOS", "Datos", Precios.DataSet))
         Assert.Equal("0", Servicio.Valor("UpdatePreciosArticulosByListaBase", "CodListaPrecio", Derivada, "CodListaPrecioBase", Base, "Factor", 0.8D))
         Dim Maestro As DataRow = Tabla("GetMaestroArticuloByCodigo", "CodArticulo", Art, "CodListaPrecio", Derivada).Rows(0)
         Assert.Equal(12D, CDec(Maestro("Precio")))

@@ -185,6 +185,11 @@ Public Class CobrosNotasCreditoTests
         Dim Recibo As New DataSet
         Tabla(Recibo, ReciboHdr, "NroRecibo", Numero, "CodCliente", "C72", "CodCaja", "R72", "CodApertura", "AP72", "TotalAbonado", 40D)
         Tabla(Recibo, ReciboLine, "NroRecibo", Numero, "NFactura", "F72", "CodCaja", "R72", "CodApertura", "AP72", "TotalAbonado", 40D)
+        ' A line that fails leaves no header behind.
+        Dim Roto As DataSet = Recibo.Copy()
+        Roto.Tables(1).Columns.Remove("TotalAbonado")
+        Assert.ThrowsAny(Of Exception)(Function() Servicio.Llamar("CreateUpdateReciboCobroTrans", "ReciboCobro", Roto, "TasaDolar", 1D))
+        Assert.Empty(Servicio.Tablas("GetTablasReciboCobroByCodigoReimpresion", "NDocumento", Numero, "CodCaja", "R72", "CodApertura", "AP72").Tables("HDR").Rows)
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateReciboCobroTrans", "ReciboCobro", Recibo, "TasaDolar", 1D).Value)
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("UpdateCorrelativoReciboCobro", "Correlativo", Numero, "CodCaja", "R72").Value)
         Assert.NotEqual(Numero, Servicio.Llamar("GetNextCorrelativoReciboCobro", "CodCaja", "R72").Value)

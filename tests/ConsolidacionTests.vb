@@ -28,6 +28,10 @@ Public Class ConsolidacionTests
         ' Each line keeps its own special-discount flag and its technician's name.
         Assert.Equal({False, True}, Copia.Tables(1).Rows.Cast(Of DataRow).Select(Function(f) CBool(f("AplicoDescuentoEspecial"))))
         Assert.Equal("Juan", Copia.Tables(1).Rows(1)("NomTecnico"))
+        ' A line that fails leaves no header behind, so the resend stores the whole invoice.
+        Dim Rota As DataSet = Copia.Copy()
+        Rota.Tables(1).Columns.Remove("PrecioUntUSD_UM")
+        Assert.ThrowsAny(Of Exception)(Function() Servicio.Llamar("CreateUpdateFacturaTransConsolidado", "Factura", Rota, "IDSucursal", "K17", "Sucursal", "Sucursal K"))
         Assert.Equal("false", Servicio.Valor("GetFacturaExisteConsolidado", "Factura", Numero, "Caja", "K1", "CodApertura", "KA", "Sucursal", "K17"))
         Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateFacturaTransConsolidado", "Factura", Copia, "IDSucursal", "K17", "Sucursal", "Sucursal K"))
         Assert.Equal("true", Servicio.Valor("GetFacturaExisteConsolidado", "Factura", Numero, "Caja", "K1", "CodApertura", "KA", "Sucursal", "K17"))

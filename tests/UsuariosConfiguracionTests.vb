@@ -57,6 +57,8 @@ Public Class UsuariosConfiguracionTests
         Grupos.Tables(0).TableName = "DatosServicio"
         Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateGrupoCargos", "Id_Cargo", "U4C", "Cargo", "Cajero", "DatosServicio", Grupos, "ActivarComision", True, "PorcComision", 2.5D))
         Assert.Equal({"U4G1", "U4G2"}, Filas("GetGrupoArticulosCargos", "Id_Cargo", "U4C").Cast(Of DataRow).Select(Function(r) CStr(r("CodigoGrupo"))).ToArray())
+        Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateGruposDelete", "Id_Cargo", "U4C"))
+        Assert.Equal(0, Filas("GetGrupoArticulosCargos", "Id_Cargo", "U4C").Count)
     End Sub
 
     <Fact>
