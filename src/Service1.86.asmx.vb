@@ -147,6 +147,7 @@ Partial Public Class Service1
                             Catch ex As Exception
 
                                 resultado = ex.Message
+                                cmddel.Connection.Dispose()
                                 Return resultado
 
                             End Try
@@ -255,10 +256,13 @@ Public Function GetCodBarrasByCodArticulo(ByVal CodArticulo As String) As DataSe
             cmd.CommandType = CommandType.StoredProcedure
             cmd.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = CodArticulo
             cmd.Connection.Open()
-            cmd.ExecuteNonQuery()
-            cmd.Parameters.Clear()
-            cmd.Connection.Close()
-            cmd.Connection.Dispose()
+            Try
+                cmd.ExecuteNonQuery()
+                cmd.Parameters.Clear()
+            Finally
+                cmd.Connection.Close()
+                cmd.Connection.Dispose()
+            End Try
 
             Return "SUCCESSFULL"
 
@@ -279,6 +283,8 @@ Public Function GetCodBarrasByCodArticulo(ByVal CodArticulo As String) As DataSe
             conndel.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cmddel.Connection = conndel
             cmddel.Connection.Open()
+            cmddel.Transaction = conndel.BeginTransaction()
+            Try
 
             cmddel.Parameters.Add("@CodArticulo", SqlDbType.NVarChar)
             cmddel.Parameters.Add("@CodBarra", SqlDbType.NVarChar)
@@ -300,8 +306,11 @@ Public Function GetCodBarrasByCodArticulo(ByVal CodArticulo As String) As DataSe
                 End If
             End If
 
-            cmddel.Connection.Close()
-            cmddel.Connection.Dispose()
+            cmddel.Transaction.Commit()
+            Finally
+                cmddel.Connection.Close()
+                cmddel.Connection.Dispose()
+            End Try
 
             Return "SUCCESSFULL"
 
@@ -375,9 +384,12 @@ Public Function GetBarrasAll() As DataSet
             cmd.Parameters.Add("@Codigo", SqlDbType.NVarChar).Value = Codigo
             cmd.Connection.Open()
             da.SelectCommand = cmd
-            da.Fill(ds)
-            cmd.Connection.Close()
-            cmd.Connection.Dispose()
+            Try
+                da.Fill(ds)
+            Finally
+                cmd.Connection.Close()
+                cmd.Connection.Dispose()
+            End Try
 
             If ds.Tables.Count > 0 Then
                 If ds.Tables(0).Rows.Count > 0 Then
@@ -408,9 +420,12 @@ Public Function GetBarrasAll() As DataSet
         cmd.CommandType = CommandType.StoredProcedure
         cmd.Connection.Open()
         da.SelectCommand = cmd
-        da.Fill(ds)
-        cmd.Connection.Close()
-        cmd.Connection.Dispose()
+        Try
+            da.Fill(ds)
+        Finally
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
+        End Try
 
         'Me retorna el DataSet con los datos encontrados o el DataSet Vacio
         Return ds
