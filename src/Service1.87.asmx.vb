@@ -68,8 +68,8 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Crea la cabecera de una Orden de compra en la tabla NORVALOR_ORDENHDR")>
     Public Function CreateOrdenHDR(ByVal Id_Transaccion As String, ByVal Id_Proveedor As String, ByVal NombreProvedor As String, ByVal FechaModificacion As Date, ByVal FechaCreacion As Date, ByVal CodSucursal As String, ByVal Sucursal As String, ByVal Comentario As String, ByVal Referencia As String, ByVal Enviado As Boolean, ByVal Id_Entrega As String, ByVal TotalBs As Decimal, ByVal TotalOM As Decimal, ByVal Moneda As String, ByVal Tasa As Decimal) As String
+        Dim objConnection As New SqlConnection
         Try
-            Dim objConnection As New SqlConnection
             Dim objCommand As New SqlCommand()
             objConnection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             objCommand.Connection = objConnection
@@ -117,14 +117,15 @@ Partial Public Class Service1
             objCommand.Connection.Dispose()
             Return regi
         Catch ex As Exception
+            objConnection.Dispose()
             Return ex.ToString
         End Try
     End Function
     <WebMethod(Description:="Crea las Lineas de una Orden de compra en la tabla NORVALOR_ORDENLINE")>
     Public Function CreateOrdenLINE(ByVal Id_Transaccion As String, ByVal NroLinea As String, ByVal CodSucursal As String, ByVal Sucursal As String, ByVal CodArticulo As String, ByVal NombreArticulo As String, ByVal Cantidad As Decimal, ByVal PrecioBs As Decimal, ByVal PrecioOM As Decimal, ByVal TotalBs As Decimal, ByVal TotalOM As Decimal, _
                                ByVal AlicuotaTransporte As Decimal, ByVal AlicuotaImpuesto As Decimal, ByVal AlicuotaOtros As Decimal, ByVal CostoUnitarioTotalBs As Decimal, ByVal CostoUnitarioTotalOM As Decimal, ByVal FechaExpiracion As Date, ByVal Lote As String) As String
+        Dim objConnection As New SqlConnection
         Try
-            Dim objConnection As New SqlConnection
             Dim objCommand As New SqlCommand()
             objConnection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             objCommand.Connection = objConnection
@@ -179,6 +180,7 @@ Partial Public Class Service1
             objCommand.Connection.Dispose()
             Return regi
         Catch ex As Exception
+            objConnection.Dispose()
             Return ex.ToString
         End Try
 
@@ -228,8 +230,8 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Ws en donde Actualizamos la existencia en los lotes")>
     Public Function InsertUpdateExistenciaLotes(ByVal CodArticulo As String, ByVal Lote As String, ByVal Existencia As Decimal, ByVal FechaExpiracion As Date, ByVal UltimaFechaCompra As Date, ByVal FechaCreacion As Date, ByVal FechaModificacion As Date, ByVal Usuario As String) As String
+        Dim objConnection As New SqlConnection
         Try
-            Dim objConnection As New SqlConnection
             Dim objCommand As New SqlCommand()
             objConnection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             objCommand.Connection = objConnection
@@ -264,6 +266,7 @@ Partial Public Class Service1
             objCommand.Connection.Dispose()
             Return regi
         Catch ex As Exception
+            objConnection.Dispose()
             Return ex.ToString
         End Try
 
@@ -272,8 +275,8 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Ws en donde Actualizamos la existencia en los lotes")>
     Public Function UpdateLotesFechaExpiracionNORVALOR_SAP_ARTICULO(ByVal CodArticulo As String, ByVal Lote As String, ByVal FechaExpiracion As Date) As String
+        Dim objConnection As New SqlConnection
         Try
-            Dim objConnection As New SqlConnection
             Dim objCommand As New SqlCommand()
             objConnection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             objCommand.Connection = objConnection
@@ -297,6 +300,7 @@ Partial Public Class Service1
             objCommand.Connection.Dispose()
             Return regi
         Catch ex As Exception
+            objConnection.Dispose()
             Return ex.ToString
         End Try
 
@@ -305,8 +309,8 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Ws en donde guardamos HDR y LINE, usando dos Procedure ")>
     Public Function CreateEntradaHDR(ByVal Id_Transaccion As String, ByVal Id_Proveedor As String, ByVal NombreProvedor As String, ByVal FechaModificacion As Date, ByVal FechaCreacion As Date, ByVal CodSucursal As String, ByVal Sucursal As String, ByVal Comentario As String, ByVal Referencia As String, ByVal Enviado As Boolean, ByVal Id_Orden As String, ByVal TotalBs As Decimal, ByVal TotalOM As Decimal, ByVal Moneda As String, ByVal Tasa As Decimal, ByVal Anulado As String) As String
+        Dim objConnection As New SqlConnection
         Try
-            Dim objConnection As New SqlConnection
             Dim objCommand As New SqlCommand()
             objConnection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             objCommand.Connection = objConnection
@@ -356,6 +360,7 @@ Partial Public Class Service1
             objCommand.Connection.Dispose()
             Return regi
         Catch ex As Exception
+            objConnection.Dispose()
             Return ex.ToString
         End Try
 
@@ -365,8 +370,8 @@ Partial Public Class Service1
     <WebMethod(Description:="Ws en donde guardamos HDR y LINE, usando dos Procedure ")>
     Public Function CreateEntradaLINE(ByVal Id_Transaccion As String, ByVal NroLinea As String, ByVal CodSucursal As String, ByVal Sucursal As String, ByVal CodArticulo As String, ByVal NombreArticulo As String, ByVal Cantidad As Decimal, ByVal Estatus As Boolean, ByVal CantPedido As Decimal, ByVal PrecioBs As Decimal, ByVal PrecioOM As Decimal, ByVal TotalBs As Decimal, ByVal TotalOM As Decimal, _
                                ByVal AlicuotaTransporte As Decimal, ByVal AlicuotaImpuesto As Decimal, ByVal AlicuotaOtros As Decimal, ByVal CostoUnitarioTotalBs As Decimal, ByVal CostoUnitarioTotalOM As Decimal, ByVal FechaExpiracion As Date, ByVal Lote As String) As String
+        Dim objConnection As New SqlConnection
         Try
-            Dim objConnection As New SqlConnection
             Dim objCommand As New SqlCommand()
             objConnection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             objCommand.Connection = objConnection
@@ -426,6 +431,7 @@ Partial Public Class Service1
             objCommand.Connection.Dispose()
             Return regi
         Catch ex As Exception
+            objConnection.Dispose()
             Return ex.ToString
         End Try
 
@@ -458,6 +464,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            objConnection.Dispose()
         End Try
     End Function
 
