@@ -60,6 +60,7 @@ Partial Public Class Service1
 
         Catch ex As Exception
 
+            cn.Close()
             resultado = ex.Message
         End Try
 
@@ -110,6 +111,7 @@ Partial Public Class Service1
 
         Catch ex As Exception
 
+            cn.Close()
             resultado = ex.Message
         End Try
 
@@ -119,10 +121,10 @@ Partial Public Class Service1
     <WebMethod(Description:="Ws en donde Actualizamos status en ENTRADALINE")> _
     Public Function UpdateStatusEntradaLINE(ByVal CodArticulo As String) As String
 
+        Dim connection As New SqlConnection
         Try
 
 
-            Dim connection As New SqlConnection
             Dim command As New SqlCommand
 
 
@@ -154,6 +156,7 @@ Partial Public Class Service1
             Return FilasAfectadas
 
         Catch ex As Exception
+            connection.Close()
             Return ex.ToString
         End Try
 
@@ -192,6 +195,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             UpdateCostoArticulo = ex.Message
+        Finally
+            cn.Dispose()
         End Try
 
     End Function
@@ -245,6 +250,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             UpdateKLKENTRADAHDRAnuladoById = ex.Message
+        Finally
+            cn.Dispose()
         End Try
 
     End Function
@@ -305,9 +312,12 @@ Partial Public Class Service1
         cm.CommandType = CommandType.StoredProcedure
         cm.Connection.Open()
         da.SelectCommand = cm
-        da.Fill(ds)
-        cm.Connection.Close()
-        cm.Connection.Dispose()
+        Try
+            da.Fill(ds)
+        Finally
+            cm.Connection.Close()
+            cm.Connection.Dispose()
+        End Try
         Return ds
     End Function
     <WebMethod(Description:="Verifica si el traslado existe en el consolidado")> _
@@ -350,6 +360,8 @@ Partial Public Class Service1
         'Definimos argumentos de Session, conexiones comandos, consultas
         cm.Connection = cnApoyo
         cm.Connection.Open()
+        cm.Transaction = cnApoyo.BeginTransaction()
+        Try
         'HDR
         cm.Parameters.Add("@NDocumento", SqlDbType.NVarChar)
         cm.Parameters.Add("@CodAlmOrigen", SqlDbType.NVarChar)
@@ -397,6 +409,11 @@ Partial Public Class Service1
                 cm.ExecuteNonQuery()
             End If
         Next i
+        cm.Transaction.Commit()
+        Catch
+            cnApoyo.Close()
+            Throw
+        End Try
 
         cm.Connection.Close()
         cm.Connection.Dispose()
@@ -527,6 +544,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             UpdateTrasladoSAPEnviadoCons = ex.Message
+        Finally
+            cn.Dispose()
         End Try
 
     End Function
@@ -556,6 +575,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             UpdateTrasladoSAPEnviado = ex.Message
+        Finally
+            cn.Dispose()
         End Try
 
     End Function
@@ -578,6 +599,8 @@ Partial Public Class Service1
         'Definimos argumentos de Session, conexiones comandos, consultas
         cm.Connection = cnApoyo
         cm.Connection.Open()
+        cm.Transaction = cnApoyo.BeginTransaction()
+        Try
         'HDR
         cm.Parameters.Add("@NDocumento", SqlDbType.NVarChar)
         cm.Parameters.Add("@CodAlmOrigen", SqlDbType.NVarChar)
@@ -625,6 +648,11 @@ Partial Public Class Service1
                 cm.ExecuteNonQuery()
             End If
         Next i
+        cm.Transaction.Commit()
+        Catch
+            cnApoyo.Close()
+            Throw
+        End Try
 
         cm.Connection.Close()
         cm.Connection.Dispose()
