@@ -151,6 +151,7 @@ Partial Public Class Service1
             cmd.CommandText = "NORVALOR_POS_UpdateExistenciaDestinoTraslado"
 
             For a As Integer = 0 To Datos.Tables(1).Rows.Count - 1
+                If Datos.Tables(1).Rows(a).RowState = DataRowState.Deleted Then Continue For
                 cmd.Parameters("@CodArticulo").Value = Datos.Tables(1).Rows(a).Item("CodArticulo")
                 cmd.Parameters("@CodigoAlmacen").Value = Datos.Tables(0).Rows(0).Item("CodAlDestino")
                 cmd.Parameters("@Existencia").Value = Datos.Tables(1).Rows(a).Item("Cantidad")
@@ -182,7 +183,7 @@ Partial Public Class Service1
             cmd.CommandText = "NORVALOR_INSERT_AUDITORIA_STOCK"
 
             For a As Integer = 0 To Datos.Tables(1).Rows.Count - 1
-
+                If Datos.Tables(1).Rows(a).RowState = DataRowState.Deleted Then Continue For
                 cmd.Parameters("@ObjType").Value = "67"
                 cmd.Parameters("@DocNum").Value = NDocumento
                 cmd.Parameters("@DocDate").Value = DateTime.Today
