@@ -193,6 +193,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            objConnection.Close()
+            objConnection.Dispose()
         End Try
     End Function
 
@@ -283,9 +286,12 @@ Partial Public Class Service1
             objCommand.Parameters("@WhsCodeDest").Value = WhsCodeDest
             objCommand.CommandText = "NORVALOR_INSERT_AUDITORIA_STOCK"
             objCommand.CommandType = CommandType.StoredProcedure
-            objCommand.ExecuteNonQuery()
-            objCommand.Connection.Close()       '****** SE CIERRA LA CONEXION PORQUE ESTABA ABIERTA ********
-            objCommand.Connection.Dispose()
+            Try
+                objCommand.ExecuteNonQuery()
+            Finally
+                objCommand.Connection.Close()       '****** SE CIERRA LA CONEXION PORQUE ESTABA ABIERTA ********
+                objCommand.Connection.Dispose()
+            End Try
             Return "1"
 
         Catch ex As Exception
@@ -343,9 +349,12 @@ Partial Public Class Service1
             objCommand.Parameters("@WhsCodeDest").Value = WhsCodeDest
             objCommand.CommandText = "NORVALOR_INSERT_AUDITORIA_STOCK"
             objCommand.CommandType = CommandType.StoredProcedure
-            objCommand.ExecuteNonQuery()
-            objCommand.Connection.Close()       '****** SE CIERRA LA CONEXION PORQUE ESTABA ABIERTA ********
-            objCommand.Connection.Dispose()
+            Try
+                objCommand.ExecuteNonQuery()
+            Finally
+                objCommand.Connection.Close()       '****** SE CIERRA LA CONEXION PORQUE ESTABA ABIERTA ********
+                objCommand.Connection.Dispose()
+            End Try
             Return "1"
         Catch ex As Exception
             Return "0"
@@ -400,10 +409,13 @@ Partial Public Class Service1
             objCommand.CommandText = "sp_UPDATE_NORVALOR_TRASLADOHDR_Recibido"
             objCommand.CommandType = CommandType.StoredProcedure
             objCommand.Connection.Open()
-            objCommand.ExecuteNonQuery()
+            Try
+                objCommand.ExecuteNonQuery()
+            Finally
+                objCommand.Connection.Close()       '****** SE CIERRA LA CONEXION PORQUE ESTABA ABIERTA ********
+                objCommand.Connection.Dispose()
+            End Try
             Dim strResult = "SUCCESSFULL"
-            objCommand.Connection.Close()       '****** SE CIERRA LA CONEXION PORQUE ESTABA ABIERTA ********
-            objCommand.Connection.Dispose()
             Return strResult
         Catch ex As Exception
             Return "UNSUCCESSFULL"
