@@ -42,13 +42,14 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Devuelve DataSet con Estructura de la Tabla traslado HDR, Recibe como Parametro el numero de documento")> _
     Public Function CreateUpdateAjusteInventario(ByVal Codigo As String, ByVal Fecha As String, ByVal Comentario As String, ByVal Tipo As String, ByVal CodigoAlmacen As String, ByVal Datos As Data.DataSet) As String
+        Dim MyConnection As SqlConnection = New SqlConnection
+        Dim Mycommand As SqlCommand = New SqlCommand
         Try
-            Dim MyConnection As SqlConnection = New SqlConnection
-            Dim Mycommand As SqlCommand = New SqlCommand
 
             MyConnection.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             Mycommand.Connection = MyConnection
             Mycommand.Connection.Open()
+            Mycommand.Transaction = MyConnection.BeginTransaction()
 
             Mycommand.Parameters.Add("@Codigo", SqlDbType.NVarChar)
             Mycommand.Parameters.Add("@Fecha", SqlDbType.Date)
@@ -94,11 +95,14 @@ Partial Public Class Service1
                 Mycommand.ExecuteNonQuery()
             Next
 
+            Mycommand.Transaction.Commit()
             Mycommand.Connection.Close()
             Mycommand.Connection.Dispose()
 
             Return "SUCCESSFULL"
         Catch ex As Exception
+            MyConnection.Close()
+            MyConnection.Dispose()
             Return "UNSUCCESSFULL"
         End Try
     End Function
@@ -107,12 +111,11 @@ Partial Public Class Service1
     Public Function IntegradorAuditoriaStockAjusteInventario(ByVal CodArticulo As String, ByVal CodAlmOrigen As String, ByVal CodAlDestino As String, ByVal CantidadEntrada As Decimal, ByVal CantidadSalida As Decimal, ByVal NDocumento As String, ByVal NomArticulo As String, ByVal BplId As String, ByVal BplName As String, ByVal NumLine As Integer, ByVal CodAlmDestino As String) As String
 
 
+        Dim MyConnection As SqlConnection = New SqlConnection
+        Dim Mycommand As SqlCommand = New SqlCommand
         Try
 
 
-
-            Dim MyConnection As SqlConnection = New SqlConnection
-            Dim Mycommand As SqlCommand = New SqlCommand
 
             MyConnection.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             Mycommand.Connection = MyConnection
@@ -174,6 +177,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
 
         Catch ex As Exception
+            MyConnection.Close()
+            MyConnection.Dispose()
             Return "UNSUCCESSFULL"
         End Try
     End Function
@@ -245,10 +250,10 @@ Partial Public Class Service1
     <WebMethod(Description:="Inserta registro de auditoria a la auditoria de stock")> _
     Public Function InsertarAuditoriaStockKLKPOS(ByVal ObjectType As String, ByVal NDocumento As String, ByVal CodArticulo As String, ByVal NomArticulo As String, ByVal InQty As Decimal, ByVal OuQty As Decimal, ByVal CodAlmacen As String, ByVal CodSucursal As String, ByVal Sucursal As String, ByVal GrupoArticulo As String, ByVal TipoDoc As String, ByVal NumLine As Integer, ByVal WhsCodeHome As String, ByVal WhsCodeDest As String) As String
 
+        Dim MyConnection As SqlConnection = New SqlConnection
+        Dim Mycommand As SqlCommand = New SqlCommand
         Try
 
-            Dim MyConnection As SqlConnection = New SqlConnection
-            Dim Mycommand As SqlCommand = New SqlCommand
 
             MyConnection.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             Mycommand.Connection = MyConnection
@@ -307,6 +312,8 @@ Partial Public Class Service1
             Return "1"
 
         Catch ex As Exception
+            MyConnection.Close()
+            MyConnection.Dispose()
             Return "0 " & ex.Message
         End Try
 
