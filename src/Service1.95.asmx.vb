@@ -244,8 +244,11 @@ Partial Public Class Service1
             .CommandType = CommandType.StoredProcedure
         End With
         norvalor_da.SelectCommand = norvalor_cmd
-        norvalor_da.Fill(dts)
-        norvalor_cmd.Connection.Close()
+        Try
+            norvalor_da.Fill(dts)
+        Finally
+            norvalor_cmd.Connection.Close()
+        End Try
         norvalor_cmd.Connection.Dispose()
         HttpContext.Current.Response.ContentType = "application/json"
         HttpContext.Current.Response.Write(JsonConvert.SerializeObject(dts))
@@ -270,8 +273,11 @@ Partial Public Class Service1
         norvalor_cmd.Parameters.Add("@UserID", SqlDbType.NVarChar).Value = UserID
         norvalor_cmd.Connection.Open()
         norvalor_da.SelectCommand = norvalor_cmd
-        norvalor_da.Fill(dts)
-        norvalor_cmd.Connection.Close()
+        Try
+            norvalor_da.Fill(dts)
+        Finally
+            norvalor_cmd.Connection.Close()
+        End Try
         norvalor_cmd.Connection.Dispose()
 
         HttpContext.Current.Response.ContentType = "application/json"
@@ -301,8 +307,11 @@ Partial Public Class Service1
         norvalor_da.SelectCommand = norvalor_cmd
 
 
-        norvalor_da.Fill(dts)
-        norvalor_cmd.Connection.Close()
+        Try
+            norvalor_da.Fill(dts)
+        Finally
+            norvalor_cmd.Connection.Close()
+        End Try
 
         norvalor_cmd.Connection.Dispose()
 
@@ -448,8 +457,11 @@ Partial Public Class Service1
         norvalor_cmd.Parameters.Add("@WindowName", SqlDbType.NVarChar).Value = WindowName
         norvalor_cmd.Connection.Open()
         norvalor_da.SelectCommand = norvalor_cmd
-        norvalor_da.Fill(dts)
-        norvalor_cmd.Connection.Close()
+        Try
+            norvalor_da.Fill(dts)
+        Finally
+            norvalor_cmd.Connection.Close()
+        End Try
         norvalor_cmd.Connection.Dispose()
         HttpContext.Current.Response.ContentType = "application/json"
         HttpContext.Current.Response.Write(JsonConvert.SerializeObject(dts))
@@ -479,9 +491,12 @@ Partial Public Class Service1
         norvalor_cmd.Connection.Open()
 
         norvalor_da.SelectCommand = norvalor_cmd
-        norvalor_da.Fill(ds)
+        Try
+            norvalor_da.Fill(ds)
+        Finally
+            norvalor_cmd.Connection.Close()
+        End Try
 
-        norvalor_cmd.Connection.Close()
         norvalor_cmd.Connection.Dispose()
         Dim resp As String
         If ds.Tables.Count > 0 Then
