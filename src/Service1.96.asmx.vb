@@ -66,8 +66,8 @@ Partial Public Class Service1
     <WebMethod(Description:="Devuelve DataSet con los articulos a facturar con su respectiva existencia en POS")>
     Public Function GetExistenciaPOSArticulo(CodArticulo As String) As DataSet
 
+        Dim cn As New SqlClient.SqlConnection
         Try
-            Dim cn As New SqlClient.SqlConnection
             Dim cmd As New SqlClient.SqlCommand
             Dim da As New SqlClient.SqlDataAdapter
             Dim ds As New DataSet()
@@ -91,7 +91,7 @@ Partial Public Class Service1
             Return ds
         Catch
         Finally
-
+            cn.Dispose()
         End Try
 
     End Function
@@ -229,13 +229,13 @@ Partial Public Class Service1
     <ScriptMethod(ResponseFormat:=ResponseFormat.Json, UseHttpGet:=False, XmlSerializeString:=False)> _
     Public Function EliminarPedido(NumFactura As String, CodCliente As String) As String
 
+        Dim cn As New SqlClient.SqlConnection
         Try
             Dim dsAlmacen As New DataSet
             Dim dsSerie As New DataSet
             Dim dsCajero As New DataSet
             dsCajero = GetParametrizacionSelectAll()
 
-            Dim cn As New SqlClient.SqlConnection
             Dim cmd As New SqlClient.SqlCommand
             cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             cmd.Connection = cn
@@ -278,6 +278,8 @@ Partial Public Class Service1
             HttpContext.Current.Response.SuppressContent = True
             HttpContext.Current.ApplicationInstance.CompleteRequest()
 
+        Finally
+            cn.Dispose()
         End Try
     End Function
     <WebMethod(Description:="Devuelve DataSet con la consulta con los almacenes de SAP B1")>
@@ -313,12 +315,12 @@ Partial Public Class Service1
     <ScriptMethod(ResponseFormat:=ResponseFormat.Json, UseHttpGet:=False, XmlSerializeString:=False)> _
     Public Function EliminarPedidoMovil(NumFactura As String) As String
 
+        Dim cn As New SqlClient.SqlConnection
         Try
             Dim dsAlmacen As New DataSet
             Dim dsSerie As New DataSet
             Dim dsCajero As New DataSet
 
-            Dim cn As New SqlClient.SqlConnection
             Dim cmd As New SqlClient.SqlCommand
             cn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
             cmd.Connection = cn
@@ -359,6 +361,8 @@ Partial Public Class Service1
             HttpContext.Current.Response.SuppressContent = True
             HttpContext.Current.ApplicationInstance.CompleteRequest()
 
+        Finally
+            cn.Dispose()
         End Try
     End Function
 
