@@ -57,10 +57,10 @@ Partial Public Class Service1
     <WebMethod(Description:="Actualiza un Registro en la tabla de saldo")>
     Public Function CreateUpdateSaldoDisponibleResta(ByVal CodigoTipoCaja As String, ByVal TipoCaja As String, ByVal CodigoMoneda As String, ByVal TipoMoneda As String, ByVal MontoApertura As Decimal, ByVal SaldoDisponible As Decimal, ByVal FechaCreacion As Date, ByVal FechaModificacion As Date, ByVal Usuario As String, ByVal EnviadoASAP As Boolean) As String
 
-        Try
-            Dim cn As New SqlConnection
-            Dim cm As New SqlCommand
+        Dim cn As New SqlConnection
+        Dim cm As New SqlCommand
 
+        Try
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cm.Connection = cn
             cm.CommandText = "sp_NORVALOR_SALDODISPONIBLE_Resta_InsertOrUpdate"
@@ -91,6 +91,7 @@ Partial Public Class Service1
             End If
 
         Catch ex As Exception
+            cn.Dispose()
             Return ex.Message
 
         End Try
@@ -98,10 +99,10 @@ Partial Public Class Service1
     <WebMethod(Description:="Actualiza un Registro en la tabla de saldo (Suma)")>
     Public Function CreateUpdateSaldoDisponibleSuma(ByVal CodigoTipoCaja As String, ByVal TipoCaja As String, ByVal CodigoMoneda As String, ByVal TipoMoneda As String, ByVal MontoApertura As Decimal, ByVal SaldoDisponible As Decimal, ByVal FechaCreacion As Date, ByVal FechaModificacion As Date, ByVal Usuario As String, ByVal EnviadoASAP As Boolean) As String
 
-        Try
-            Dim cn As New SqlConnection
-            Dim cm As New SqlCommand
+        Dim cn As New SqlConnection
+        Dim cm As New SqlCommand
 
+        Try
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cm.Connection = cn
             cm.CommandText = "sp_NORVALOR_SALDODISPONIBLE_Suma_InsertOrUpdate"
@@ -132,6 +133,7 @@ Partial Public Class Service1
             End If
 
         Catch ex As Exception
+            cn.Dispose()
             Return ex.Message
 
         End Try
@@ -139,10 +141,10 @@ Partial Public Class Service1
     <WebMethod(Description:="Crea o Actualiza un Registro en el Maestro Caja Operativa")>
     Public Function CreateUpdateSaldoDisponible(ByVal CodigoTipoCaja As String, ByVal TipoCaja As String, ByVal CodigoMoneda As String, ByVal TipoMoneda As String, ByVal MontoApertura As Decimal, ByVal SaldoDisponible As Decimal, ByVal FechaCreacion As Date, ByVal FechaModificacion As Date, ByVal Usuario As String, ByVal EnviadoASAP As Boolean) As String
 
-        Try
-            Dim cn As New SqlConnection
-            Dim cm As New SqlCommand
+        Dim cn As New SqlConnection
+        Dim cm As New SqlCommand
 
+        Try
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cm.Connection = cn
             cm.CommandText = "sp_NORVALOR_SALDODISPONIBLE_InsertOrUpdate"
@@ -173,6 +175,7 @@ Partial Public Class Service1
             End If
 
         Catch ex As Exception
+            cn.Dispose()
             Return ex.Message
 
         End Try
@@ -223,6 +226,7 @@ Partial Public Class Service1
             Return "0"
 
         Catch ex As Exception
+            cn.Dispose()
             Return ex.Message
         End Try
 
@@ -386,10 +390,10 @@ Partial Public Class Service1
     <WebMethod(Description:="Crea o Actualiza un Registro en el Maestro Caja Operativa")>
     Public Function CreateUpdateCajaOperativa(ByVal Id_CajaOperativa As String, ByVal Descripcion As String, ByVal Fecha_Creacion As Date, ByVal Fecha_Modificacion As Date, ByVal Usuario As String, ByVal CuentaContable As String, ByVal ContraPartida As String, ByVal NombreCuenta As String, ByVal NombreCuenta1 As String, ByVal Tipocaja As Byte) As String
 
-        Try
-            Dim cn As New SqlConnection
-            Dim cm As New SqlCommand
+        Dim cn As New SqlConnection
+        Dim cm As New SqlCommand
 
+        Try
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cm.Connection = cn
             cm.CommandText = "sp_NORVALOR_CAJAOPERATIVA_InsertOrUpdateCajaOperativa"
@@ -419,6 +423,7 @@ Partial Public Class Service1
             End If
 
         Catch ex As Exception
+            cn.Dispose()
             Return ex.Message
 
         End Try
@@ -467,10 +472,10 @@ Partial Public Class Service1
     <WebMethod(Description:="Actualiza el saldo anterior de la caja operativa - egresos")>
     Public Function UpdateCajaSaldoAnterior(ByVal codigo As String, ByVal Monto As Decimal) As String
 
-        Try
-            Dim cn As New SqlConnection
-            Dim cm As New SqlCommand
+        Dim cn As New SqlConnection
+        Dim cm As New SqlCommand
 
+        Try
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cm.Connection = cn
             cm.CommandText = "sp_APERTURACAJA_UpdateSALDOANTERIOR"
@@ -493,6 +498,7 @@ Partial Public Class Service1
             End If
 
         Catch ex As Exception
+            cn.Dispose()
             Return ex.Message
 
         End Try
