@@ -208,11 +208,14 @@ Partial Public Class Service1
             Dim sal As Decimal = CType(ValCompleto, Decimal)
             Return sal
         Catch ex As Exception
+            Dim SepDecimal As String = System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator
+            vec = CType(valor, String).Split(CChar(SepDecimal))
             ValEntero = vec(0)
+            MoneyDec = If(vec.Length > 1, Mid(vec(1), 1, CantDecimal), "")
             Do While MoneyDec.Length < CantDecimal
                 MoneyDec = MoneyDec & "0"
             Loop
-            ValCompleto = ValEntero & "," & MoneyDec
+            ValCompleto = ValEntero & SepDecimal & MoneyDec
             Dim sal As Decimal = CType(ValCompleto, Decimal)
             Return sal
         End Try
@@ -315,6 +318,7 @@ Partial Public Class Service1
         Dim SQLConnCredencialesSAP As SqlConnection = New SqlConnection()
         Dim SQLCmdCredencialesSAP As SqlCommand = New SqlCommand
         Dim SQLAdpCredencialesSAP As SqlDataAdapter = New SqlDataAdapter()
+        Try
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
                 SQLConnCredencialesSAP.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
@@ -354,12 +358,14 @@ Partial Public Class Service1
                 Next
             End If
         End If
+        Finally
         ' Connection is assigned only when the table has rows. An empty or table-less DataSet
         ' returns "SUCCESSFULL" without touching the database.
         If SQLCmdCredencialesSAP.Connection IsNot Nothing Then
             SQLCmdCredencialesSAP.Connection.Close()
             SQLCmdCredencialesSAP.Connection.Dispose()
         End If
+        End Try
         Return "SUCCESSFULL"
 
     End Function
@@ -397,7 +403,7 @@ Partial Public Class Service1
         Dim Consulta As String = "select * FROM ARINAJU_TXT WHERE CENTRO=:CentroD AND IND_PROCESADO='N'"
 
         Try
-            Dim Coneccion_oracle As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using Coneccion_oracle As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             Coneccion_oracle.Open()
             Dim Cmd_oracle As New OracleCommand(Consulta, Coneccion_oracle)
             ' A Nothing centre is bound as an empty string. Oracle treats that as NULL, so CENTRO
@@ -408,10 +414,12 @@ Partial Public Class Service1
 
 
             Dtb_ajustes.Load(dr)
+            dr.Close()
             Dtb_ajustes.TableName = "TABLA"
             Dst_ajustes.Tables.Add(Dtb_ajustes)
 
             Return Dst_ajustes
+            End Using
 
         Catch ex As Exception
             ' On failure the DataSet has no tables, while an empty result still holds the "TABLA"
@@ -431,7 +439,7 @@ Partial Public Class Service1
     Public Function InsertAuditoriaStockAjuste(ByVal CodArticulo As String, ByVal CodAlmOrigen As String, ByVal CodAlDestino As String, ByVal CantidadEntrada As Decimal, ByVal CantidadSalida As Decimal, ByVal NDocumento As String, ByVal NomArticulo As String, ByVal BplId As String, ByVal BplName As String) As String
 
         Try
-            Dim SQLConnCredencialesSAP As SqlConnection = New SqlConnection()
+            Using SQLConnCredencialesSAP As SqlConnection = New SqlConnection()
             Dim SQLCmdCredencialesSAP As SqlCommand = New SqlCommand
 
             SQLConnCredencialesSAP.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
@@ -484,6 +492,7 @@ Partial Public Class Service1
             SQLCmdCredencialesSAP.Connection.Dispose()
 
             Return "SUCCESSFULL"
+            End Using
 
         Catch ex As Exception
             ' Every failure, including connection errors, returns this same text with no detail.
@@ -545,6 +554,8 @@ Partial Public Class Service1
         Catch ex As Exception
             ' Errors return the exception text, so callers must compare the result exactly with
             ' "SUCCESSFULL".
+            sqlcmd_Inserta_Ajuste.Connection.Close()
+            sqlcmd_Inserta_Ajuste.Connection.Dispose()
             Return ex.Message
         End Try
 
@@ -599,7 +610,7 @@ Partial Public Class Service1
                                 end;"
 
         Try
-            Dim Coneccion_oracle As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
+            Using Coneccion_oracle As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             Coneccion_oracle.Open()
             Dim Cmd_oracle As New OracleCommand(Consulta, Coneccion_oracle)
             Cmd_oracle.Parameters.Add("Compania", OracleType.VarChar).Value = If(Compania, "")
@@ -645,9 +656,11 @@ Partial Public Class Service1
 
             COMMITORACLE()
 
+            dr.Close()
             Coneccion_oracle.Close()
 
             Return TextoResp
+            End Using
 
         Catch ex As Exception
             errores = 1
