@@ -24,6 +24,7 @@ Partial Public Class Service1
                 _SqlConnection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 _SqlCommand.Connection = _SqlConnection
                 _SqlCommand.Connection.Open()
+                Try
                 For i = 0 To Datos.Tables(0).Rows.Count - 1
                     _SqlCommand.Parameters.Clear()
                     _SqlCommand.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(i).Item("itemcode")
@@ -36,11 +37,14 @@ Partial Public Class Service1
                     _SqlCommand.CommandType = CommandType.StoredProcedure
                     _SqlCommand.ExecuteNonQuery()
                 Next
+                Finally
+                    _SqlConnection.Close()
+                End Try
             End If
         End If
 
-        _SqlCommand.Connection.Close()
-        _SqlCommand.Connection.Dispose()
+        _SqlConnection.Close()
+        _SqlConnection.Dispose()
         Return "SUCCESSFULL"
     End Function
 
@@ -74,6 +78,7 @@ Partial Public Class Service1
                 _SqlConnection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 _SqlCommand.Connection = _SqlConnection
                 _SqlCommand.Connection.Open()
+                Try
                 For i = 0 To Datos.Tables(0).Rows.Count - 1
                     _SqlCommand.Parameters.Clear()
                     _SqlCommand.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(i).Item("itemcode")
@@ -86,11 +91,14 @@ Partial Public Class Service1
                     _SqlCommand.CommandType = CommandType.StoredProcedure
                     _SqlCommand.ExecuteNonQuery()
                 Next
+                Finally
+                    _SqlConnection.Close()
+                End Try
             End If
         End If
 
-        _SqlCommand.Connection.Close()
-        _SqlCommand.Connection.Dispose()
+        _SqlConnection.Close()
+        _SqlConnection.Dispose()
         Return "SUCCESSFULL"
     End Function
 
@@ -106,6 +114,7 @@ Partial Public Class Service1
                 _SqlCommand.Connection = _SqlConnection
                 _SqlCommand.Connection.Open()
                 Dim i As Decimal
+                Try
                 For i = 0 To Datos.Tables(0).Rows.Count - 1
 
                     _SqlCommand.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(i)("itemcode")
@@ -119,11 +128,14 @@ Partial Public Class Service1
                     _SqlCommand.ExecuteNonQuery()
                     _SqlCommand.Parameters.Clear()
                 Next
+                Finally
+                    _SqlConnection.Close()
+                End Try
             End If
         End If
 
-        _SqlCommand.Connection.Close()
-        _SqlCommand.Connection.Dispose()
+        _SqlConnection.Close()
+        _SqlConnection.Dispose()
         Return "SUCCESSFULL"
     End Function
 
@@ -138,6 +150,7 @@ Partial Public Class Service1
                 _SqlConnection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
                 _SqlCommand.Connection = _SqlConnection
                 _SqlCommand.Connection.Open()
+                Try
                 For i = 0 To Datos.Tables(0).Rows.Count - 1
                     _SqlCommand.Parameters.Clear()
                     _SqlCommand.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(i).Item("itemcode")
@@ -150,11 +163,14 @@ Partial Public Class Service1
                     _SqlCommand.CommandType = CommandType.StoredProcedure
                     _SqlCommand.ExecuteNonQuery()
                 Next
+                Finally
+                    _SqlConnection.Close()
+                End Try
             End If
         End If
 
-        _SqlCommand.Connection.Close()
-        _SqlCommand.Connection.Dispose()
+        _SqlConnection.Close()
+        _SqlConnection.Dispose()
         Return "SUCCESSFULL"
     End Function
 
@@ -248,6 +264,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return (ex.Message)
+        Finally
+            _SqlConnection.Close()
+            _SqlConnection.Dispose()
         End Try
     End Function
 
@@ -270,6 +289,9 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return (ex.Message)
+        Finally
+            _SqlConnection.Close()
+            _SqlConnection.Dispose()
         End Try
     End Function
 
@@ -300,8 +322,11 @@ Partial Public Class Service1
         Dim _DsDatos As New DataSet()
         Dim VecRetorno(1) As String
         Dim CodAlmacen As String = ""
+        Dim ParamsAlmacen As New StringBuilder("@CodAlmacen")
         For i = 0 To Almacen.Tables("Almacenes").Rows.Count - 1
-            CodAlmacen = (Almacen.Tables(0).Rows(i)("CodigoAlmacen"))
+            CodAlmacen = (Almacen.Tables("Almacenes").Rows(i)("CodigoAlmacen"))
+            _SqlCommand.Parameters.Add("@CodAlmacen" & i, SqlDbType.NVarChar).Value = CodAlmacen
+            ParamsAlmacen.Append(", @CodAlmacen" & i)
         Next
         _SqlConnection.ConnectionString = KLKPOS_ConnectionStringSAP
         _SqlCommand.Connection = _SqlConnection
@@ -372,7 +397,7 @@ Partial Public Class Service1
 	   on OITM.U_NIV_IV=TEX.Code
 	   left join [dbo].[@NIVVI] as COL
 	   on OITM.U_NIV_VI=COL.Code
-       where itm1.pricelist = @CodListaPrecioPrincipal and Owhs.BPLid = @CodigoSucursal and Oitw.WhsCode= @CodAlmacen and oitm.itemcode = @Articulo"
+       where itm1.pricelist = @CodListaPrecioPrincipal and Owhs.BPLid = @CodigoSucursal and Oitw.WhsCode in (" & ParamsAlmacen.ToString() & ") and oitm.itemcode = @Articulo"
         _SqlCommand.CommandType = CommandType.Text
         _SqlDataAdapter.SelectCommand = _SqlCommand
         _SqlDataAdapter.Fill(_DsDatos)
