@@ -111,6 +111,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlCon.Close()
         End Try
     End Function
 
@@ -254,10 +256,10 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Elimina el registro del maestro de grupo de articulos segun el id suministrado")>
     Public Function DeleteGrupoArticulo(ByVal CodGrpArt As String) As String
-        Try
+        Dim SqlCon As New SqlConnection
+        Dim SqlComando As New SqlCommand
 
-            Dim SqlCon As New SqlConnection
-            Dim SqlComando As New SqlCommand
+        Try
 
             SqlCon.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             SqlComando.Connection = SqlCon
@@ -284,6 +286,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlCon.Close()
         End Try
 
     End Function
@@ -317,6 +321,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlCon.Close()
         End Try
 
     End Function
@@ -435,10 +441,10 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Elimina un Elemento del Maestro Clientes")>
     Public Function DeleteSUBGRUPO(ByVal CodServicio As String) As String
-        Try
+        Dim SqlCon As New SqlConnection
+        Dim SqlComando As New SqlCommand
 
-            Dim SqlCon As New SqlConnection
-            Dim SqlComando As New SqlCommand
+        Try
 
             SqlCon.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             SqlComando.Connection = SqlCon
@@ -464,6 +470,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlCon.Close()
         End Try
 
     End Function
@@ -494,6 +502,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlCon.Close()
         End Try
 
     End Function
@@ -567,6 +577,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlCon.Close()
         End Try
 
     End Function
@@ -594,6 +606,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlCon.Close()
         End Try
 
     End Function
@@ -620,6 +634,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            SqlCon.Close()
         End Try
 
     End Function
