@@ -130,7 +130,13 @@ Partial Public Class Service1
         comand.CommandType = CommandType.Text
         ' Unlike Fill, ExecuteNonQuery needs the connection open first.
         comand.Connection.Open()
-        Dim salida = comand.ExecuteNonQuery
+        Dim salida As Integer
+        Try
+            salida = comand.ExecuteNonQuery
+        Catch
+            comand.Connection.Dispose()
+            Throw
+        End Try
         ' Any deleted row counts as success. A code with no matching record returns
         ' "UNSUCCESSFULL", so the caller cannot tell "nothing to delete" from a failed delete by
         ' this text.
