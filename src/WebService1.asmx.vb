@@ -114,6 +114,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            conn.Dispose()
         End Try
     End Function
     <WebMethod(Description:="Devuelve DataSet con la consulta con los almacenes de SAP B1")>
@@ -184,6 +186,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            conn.Dispose()
         End Try
     End Function
 
@@ -248,6 +252,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return ex.Message
+        Finally
+            conn.Dispose()
         End Try
     End Function
 
@@ -280,6 +286,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            conn.Dispose()
         End Try
     End Function
 
@@ -316,6 +324,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            conn.Dispose()
         End Try
     End Function
 
@@ -349,6 +359,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            conn.Dispose()
         End Try
     End Function
 
@@ -551,10 +563,9 @@ Partial Public Class Service1
             adaptadorSql.SelectCommand = comandoSql
             adaptadorSql.Fill(dsResultado)
             For i = 0 To dsResultado.Tables(0).Rows.Count - 1 Step 1
-                ' The test uses the invoice date (DocDate), not FechaVencimiento, so "SI" means
-                ' dated before today even when the due date is later. DiasVencido is worked out
-                ' from DocDueDate in SQL, so the two columns can disagree for the same row.
-                If dsResultado.Tables(0).Rows(i).Item("FechaFactura") < Date.Today() Then
+                ' The test uses the due date (FechaVencimiento), so "SI" means the due date is
+                ' before today. DiasVencido is also worked out from DocDueDate in SQL.
+                If dsResultado.Tables(0).Rows(i).Item("FechaVencimiento") < Date.Today() Then
                     dsResultado.Tables(0).Rows(i).Item("Vencida") = "SI"
                 Else
                     dsResultado.Tables(0).Rows(i).Item("Vencida") = "NO"
