@@ -58,9 +58,10 @@ Partial Public Class Service1
         ' Logs the block text with its bind placeholders only, so the values actually sent do not
         ' appear in it.
         GuardarTxt(Query)
+        Dim oracleConn As OracleConnection = Nothing
         Try
 
-            Dim oracleConn As New OracleConnection(Globales.KLKPOS_ConnectionString_ORACLE)
+            oracleConn = New OracleConnection(Globales.KLKPOS_ConnectionString_ORACLE)
             oracleConn.Open()
             Dim dr As OracleDataReader
             Dim oracleTodosCmd As OracleCommand = New OracleCommand(Query, oracleConn)
@@ -81,6 +82,7 @@ Partial Public Class Service1
             End With
             Dim TodosDA As OracleDataAdapter = New OracleDataAdapter(oracleTodosCmd)
             dr = oracleTodosCmd.ExecuteReader()
+            dr.Close()
             ' DBMS_OUTPUT keeps its buffer per session, so this read must run on the same open
             ' connection as the block above. A different connection would find an empty buffer.
             Dim oraCmd As OracleCommand = New OracleCommand()
@@ -159,6 +161,7 @@ Partial Public Class Service1
                 End With
                 TodosDA = New OracleDataAdapter(oracleTodosCmd)
                 dr = oracleTodosCmd.ExecuteReader()
+                dr.Close()
                 Dim oraCmdLinea As OracleCommand = New OracleCommand()
                 oraCmdLinea.Connection = oracleConn
                 With oraCmdLinea
@@ -200,6 +203,7 @@ Partial Public Class Service1
             oracleTodosCmd.Parameters.AddWithValue("no_cia", No_cia)
             TodosDA = New OracleDataAdapter(oracleTodosCmd)
             dr = oracleTodosCmd.ExecuteReader()
+            dr.Close()
             Dim oraCmdFinal As OracleCommand = New OracleCommand()
             oraCmdFinal.Connection = oracleConn
             With oraCmdFinal
@@ -232,6 +236,8 @@ Partial Public Class Service1
             ' caller gets the exception message in place of the success text.
             errores = 1
             Return ex.Message
+        Finally
+            If oracleConn IsNot Nothing Then oracleConn.Dispose()
         End Try
     End Function
 
@@ -272,6 +278,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Conection.Dispose()
         End Try
     End Function
 
@@ -444,6 +452,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Conection.Dispose()
         End Try
     End Function
 
@@ -455,9 +465,9 @@ Partial Public Class Service1
     Public Function IntegradorAuditoriaStockTransferenciaOrigen2(ByVal CodArticulo As String, ByVal CodAlmOrigen As String,
                                                                      ByVal CodAlDestino As String, ByVal Cantidad As Decimal, ByVal NDocumento As String, ByVal NomArticulo As String, ByVal BplId As String,
                                                                      ByVal BplName As String) As String
+        Dim Conexion As New SqlConnection
         Try
 
-            Dim Conexion As New SqlConnection
             Dim Comando As New SqlCommand
             Conexion.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             Comando.Connection = Conexion
@@ -516,6 +526,8 @@ Partial Public Class Service1
             ' Any failure, including a failed connection, is reduced to UNSUCCESSFULL with no
             ' message.
             Return "UNSUCCESSFULL"
+        Finally
+            Conexion.Dispose()
         End Try
     End Function
     ''' <summary>
@@ -526,9 +538,9 @@ Partial Public Class Service1
     Public Function InsertAuditoriaStockTrasladoOficina(ByVal CodArticulo As String, ByVal CodAlmOrigen As String,
                                                             ByVal CodAlDestino As String, ByVal Cantidad As Decimal, ByVal NDocumento As String, ByVal NomArticulo As String, ByVal BplId As String,
                                                             ByVal BplName As String) As String
+        Dim Conexion As New SqlConnection
         Try
 
-            Dim Conexion As New SqlConnection
             Dim Comando As New SqlCommand
             Conexion.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             Comando.Connection = Conexion
@@ -580,6 +592,8 @@ Partial Public Class Service1
         Catch ex As Exception
             ' Any failure is reduced to UNSUCCESSFULL with no message.
             Return "UNSUCCESSFULL"
+        Finally
+            Conexion.Dispose()
         End Try
     End Function
 #End Region
