@@ -106,6 +106,8 @@ Partial Public Class Service1
             ' Errors come back as the exception text instead of being thrown, so callers must
             ' compare against the exact string SUCCESSFULL.
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
     End Function
 
@@ -190,6 +192,8 @@ Public Function GetListadoNotasPorEnviarSAPLine(ByVal Caja As String, ByVal Aper
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cn.Dispose()
         End Try
     End Function
 
