@@ -156,6 +156,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            cnn.Dispose()
         End Try
     End Function
 
@@ -538,8 +540,8 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Actuliza la existencia y la auditoria stock en sucursal origen")>
     Public Function UpdateRecibidoEntregaSap(ByVal NDocumento As String) As String
+        Dim cnn As New SqlConnection
         Try
-            Dim cnn As New SqlConnection
             Dim cmd As New SqlCommand
             cnn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cmd.Connection = cnn
@@ -554,13 +556,15 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return "UNSUCCESSFULL"
+        Finally
+            cnn.Dispose()
         End Try
     End Function
 
     <WebMethod(Description:="Actuliza la existencia y la auditoria stock en sucursal origen")> _
     Public Function UpdateRechazadoEntregaSap(ByVal NDocumento As String) As String
+        Dim cnn As New SqlConnection
         Try
-            Dim cnn As New SqlConnection
             Dim cmd As New SqlCommand
             cnn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             cmd.Connection = cnn
@@ -575,6 +579,8 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
         Catch ex As Exception
             Return "UNSUCCESSFULL"
+        Finally
+            cnn.Dispose()
         End Try
     End Function
 End Class
