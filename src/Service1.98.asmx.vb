@@ -32,9 +32,9 @@ Partial Public Class Service1
                                                    ByVal Estatus1 As Boolean,
                                                    ByVal Transferencia As Decimal,
                                                    ByVal Transferido As Decimal) As String
+        Dim objconection As New SqlConnection
+        Dim objcommand As New SqlCommand
         Try
-            Dim objconection As New SqlConnection
-            Dim objcommand As New SqlCommand
             objconection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             objcommand.Connection = objconection
             objcommand.CommandText = "sp_APERTURACAJA_InsertOrUpdateAperturaCajaEgresos"
@@ -71,6 +71,7 @@ Partial Public Class Service1
             End If
 
         Catch ex As Exception
+            objconection.Dispose()
             Return ex.Message
         End Try
 
@@ -168,6 +169,7 @@ Partial Public Class Service1
             Dim tablesTMP As String = "NORVALOR_MOVIMIENTOS_BOVEDAHDR"
             objcommand.Connection = objconection
             objcommand.Connection.Open()
+            objcommand.Transaction = objconection.BeginTransaction()
             objcommand.Parameters.Add("@NroTransaccion", SqlDbType.NVarChar)
             objcommand.Parameters.Add("@TipoTransaccion", SqlDbType.NVarChar)
             objcommand.Parameters.Add("@Motivo", SqlDbType.NVarChar)
@@ -261,10 +263,12 @@ Partial Public Class Service1
                 End If
             Next
 
+            objcommand.Transaction.Commit()
             objcommand.Connection.Close()
             objcommand.Connection.Dispose()
             Return "SUCCESSFULL"
         Catch ex As Exception
+            objconection.Dispose()
             Return ex.Message
         End Try
     End Function
@@ -273,9 +277,9 @@ Partial Public Class Service1
     Public Function UpdateMoviminetoBovedaEgresoAnulado(ByVal NroTransaccion As String, _
                                             ByVal FechaTransaccion As Date, _
                                             ByVal NReferencia As String) As String
+        Dim objconection As New SqlConnection
+        Dim objcommand As New SqlCommand
         Try
-            Dim objconection As New SqlConnection
-            Dim objcommand As New SqlCommand
             objconection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             objcommand.Connection = objconection
             objcommand.CommandText = "NORVALOR_MOVIMIENTOS_BOVEDAHDR_Update_TransaccionAnulada"
@@ -298,6 +302,7 @@ Partial Public Class Service1
                 Return "-1"
             End If
         Catch ex As Exception
+            objconection.Dispose()
             Return ex.Message
         End Try
     End Function
