@@ -20,6 +20,7 @@ Partial Public Class Service1
             cmd.Connection = cn
             ''open sql connection
             cmd.Connection.Open()
+            cmd.Transaction = cn.BeginTransaction()
 
 
             cmd.Parameters.Add("@NroTransaccion", SqlDbType.NVarChar)
@@ -123,6 +124,7 @@ Partial Public Class Service1
                 End If
             Next
 
+            cmd.Transaction.Commit()
             cmd.Connection.Close()
 
             cmd.Connection.Dispose()
@@ -130,6 +132,7 @@ Partial Public Class Service1
             Return "SUCCESSFULL"
 
         Catch ex As Exception
+            cn.Dispose()
             Return ex.Message
         End Try
 
@@ -138,8 +141,8 @@ Partial Public Class Service1
     <WebMethod(Description:="Actualiza un Registro en la tabla de saldo")> _
     Public Function UpdateMoviminetoBovedaIngresoAnulado(ByVal NroTransaccion As String, ByVal FechaTransaccion As DateTime, ByVal NReferencia As String) As String
         Dim estado As String
+        Dim cn As New SqlClient.SqlConnection
         Try
-            Dim cn As New SqlClient.SqlConnection
             Dim cmd As New SqlClient.SqlCommand
 
             cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -169,6 +172,7 @@ Partial Public Class Service1
 
         Catch ex As Exception
             estado = ex.Message
+            cn.Dispose()
         End Try
         Return estado
     End Function
