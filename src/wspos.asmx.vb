@@ -295,6 +295,8 @@ Partial Public Class Service1
             ' Errors come back as the message string rather than a SOAP fault, so callers must
             ' compare the result with "SUCCESSFULL" exactly.
             Return ex.Message
+        Finally
+            SQLConn.Dispose()
         End Try
     End Function
 #End Region
