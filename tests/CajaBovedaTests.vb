@@ -224,6 +224,11 @@ Public Class CajaBovedaTests
         For Each Nombre As String In {"HDR", "LINE"}
             Tabla(Mov, Nombre, Movimiento, "NroTransaccion", Numero, "NroLinea", 1, "TipoMoneda", "USD", "Monto", 70D, "Anulado", "0", "Motivo", "Deposito")
         Next
+        ' A line that fails leaves no header behind.
+        Dim Rota As DataSet = Mov.Copy()
+        Rota.Tables("LINE").Columns.Remove("Monto")
+        Assert.NotEqual("SUCCESSFULL", Servicio.Valor(Crear, "datos", Rota))
+        Assert.Empty(Servicio.Tablas(Leer, "Nrodoc", Numero, "fecha", Date.Today).Tables("HDR").Rows)
         Assert.Equal("SUCCESSFULL", Servicio.Valor(Crear, "datos", Mov))
         Assert.NotEqual(Numero, Servicio.Valor(Correlativo))
         Assert.Equal("-1", Servicio.Valor(Anular, "NroTransaccion", Numero, "FechaTransaccion", Date.Today.AddDays(-1), "NReferencia", "R0"))

@@ -98,6 +98,11 @@ Public Class ConsolidacionTests
         Dim Traslado As DataSet = Servicio.Tablas("GetTablasTrasladoBySucursalCons", "NDocumento", "-").Clone()
         Servicio.Fila(Traslado.Tables(0), "NDocumento", Numero, "CodAlmOrigen", "KA1", "CodAlDestino", "KA2", "CodSucursalOrigen", "K17", "CodSucursalDestino", "K18")
         Servicio.Fila(Traslado.Tables(1), "NDocumento", Numero, "CodArticulo", "K-ART", "Cantidad", 3D)
+        ' A line that fails leaves no header behind to be posted to SAP.
+        Dim Rota As DataSet = Traslado.Copy()
+        Rota.Tables(1).Columns.Remove("Cantidad")
+        Assert.ThrowsAny(Of Exception)(Function() Servicio.Llamar("CreateUpdateTrasladosConsolidado", "Datos", Rota, "Ndocumento", Numero))
+        Assert.DoesNotContain(Numero, Columna(Servicio.Tablas("GetTrasladosPorEnviarCons"), "NDocumento"))
         Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateTrasladosConsolidado", "Datos", Traslado, "Ndocumento", Numero))
         Assert.Contains(Numero, Columna(Servicio.Tablas("GetTrasladosPorEnviarCons"), "NDocumento"))
         Dim Leido As DataSet = Servicio.Tablas("GetTablasTrasladoBySucursalCons", "NDocumento", Numero)

@@ -64,19 +64,23 @@ Public Class InventarioTests
 
     <Fact>
     Public Sub UnTrasladoSacaDelOrigenYElSincronizadorLoEntraEnElDestino()
-        Dim Articulo As String = Nuevo(), Origen As String = Nuevo(), Destino As String = Nuevo()
+        Dim Articulo As String = Nuevo(), Quitado As String = Nuevo(), Origen As String = Nuevo(), Destino As String = Nuevo()
         Servicio.Llamar("CreateUpdateExistencia", "CodArticulo", Articulo, "CodigoAlmacen", Origen, "Existencia", 10D, "FechaCreacion", Date.Today, "FechaModificacion", Date.Today)
         Dim Numero As String = Servicio.Llamar("GetNextTrasladoNumber", "CodAlmOrigen", Origen).Value
         Assert.Equal(Origen & "-000001", Numero)
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateTrasladoHdrLine", "NDocumento", Numero, "CodSucursalOrigen", "S1", "NomSucOrigen", "S1", "CodAlmOrigen", Origen, "NomAlmOrigen", "O",
-            "CodSucursalDestino", "S2", "NomSucDestino", "S2", "CodigoAlmDestino", Destino, "NomAlmDestino", "D", "Datos", Lineas("CodArticulo NomArticulo Cantidad Lote NroLinea", New Object() {Articulo, "Art", 3D, "", 1})).Value)
+            "CodSucursalDestino", "S2", "NomSucDestino", "S2", "CodigoAlmDestino", Destino, "NomAlmDestino", "D", "Datos", Lineas("CodArticulo NomArticulo Cantidad Lote NroLinea", New Object() {Articulo, "Art", 3D, "", 1}, New Object() {Quitado, "Art", 2D, "", 2})).Value)
         Assert.Equal(7D, Existencia(Articulo, Origen))
         Assert.Equal(Origen & "-000002", Servicio.Llamar("GetNextTrasladoNumber", "CodAlmOrigen", Origen).Value)
 
         Dim Traslado As DataSet = Servicio.Tablas("GetTablasTrasladoBySucursal", "NDocumento", Numero)
         Assert.Equal(Destino, Traslado.Tables("HDR").Rows(0)("CodAlDestino"))
+        ' A line removed from the transfer before it is synced enters nothing.
+        Traslado.AcceptChanges()
+        Traslado.Tables("LINE").Select("CodArticulo = '" & Quitado & "'")(0).Delete()
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateTrasladoSincronizadorNORVALOR", "Datos", Traslado, "NDocumento", Numero).Value)
         Assert.Equal(3D, Existencia(Articulo, Destino))
+        Assert.Equal(0D, Existencia(Quitado, Destino))
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("UPDATE_NORVALOR_TRASLADOHDR_Recibido", "NDocumento", Numero).Value)
         Assert.Equal("true", Servicio.Llamar("GetTRASLADOSHDR_Select", "NDocumento", Numero).Descendants("Recibido").Single().Value)
     End Sub
@@ -142,6 +146,11 @@ Public Class InventarioTests
         Assert.Equal(3D, Existencia(Articulo, Almacen))
         Assert.NotEqual(Codigo, Servicio.Llamar("GetNextAjusteInventarioNumber").Value)
         Assert.Single(Servicio.Tablas("GetAjusteInventarioLineSelectRow", "Codigo", Codigo).Tables(0).Rows)
+        ' Lines that fail leave no header behind.
+        Dim Otro As String = Servicio.Llamar("GetNextAjusteInventarioNumber").Value
+        Datos.Tables("LINE").Columns.Remove("NomArticulo")
+        Assert.Equal("UNSUCCESSFULL", Servicio.Llamar("CreateUpdateAjusteInventario", "Codigo", Otro, "Fecha", Date.Today.ToString("yyyy-MM-dd"), "Comentario", "", "Tipo", "S", "CodigoAlmacen", Almacen, "Datos", Datos).Value)
+        Assert.Equal(Otro, Servicio.Llamar("GetNextAjusteInventarioNumber").Value)
     End Sub
 
     <Fact>

@@ -35,6 +35,19 @@ Public Class SapSincronizacionTests
     End Sub
 
     <Fact>
+    Public Sub UnaFacturaPorCobrarDeSapVenceConSuFechaDeVencimiento()
+        Dim Cliente As String = "S5C" & Nuevo()
+        For Each Dias As Integer In {30, -1}
+            Dim Doc As Integer = Nuevo()
+            Servicio.EnCatalogo("SAP", "INSERT INTO OINV (DocEntry, DocNum, DocStatus, DocSubType, CardCode, DocDate, DocDueDate, DocTotal, PaidToDate, WTSum, WTApplied, U_NumFacturaPOS) VALUES (@p0, @p0, 'O', '--', @p1, @p2, @p3, 10, 0, 0, 0, @p4)",
+                Doc, Cliente, Date.Today.AddDays(-1), Date.Today.AddDays(Dias), "F" & Doc)
+        Next
+        ' An invoice of yesterday is overdue only once its due date has passed.
+        Dim Facturas As DataTable = Servicio.Tablas("SincronizarDocumentosPorCobrarSAPB1All", "CardCode", Cliente).Tables(0)
+        Assert.Equal({"NO", "SI"}, Facturas.Rows.Cast(Of DataRow).Select(Function(f) CStr(f("Vencida"))).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub LosArticulosYCodigosDeBarraDeSapPasanAlPos()
         Ajustes()
         Dim n As Integer = Nuevo(), Articulo As String = "S5A" & n, Barra As String = "S5B" & n
@@ -60,6 +73,17 @@ Public Class SapSincronizacionTests
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("DeleteBarCodeSapArticuloIntegrador", "CodArticulo", Articulo, "CodBarra", Barra).Value)
         Assert.Equal("UNSUCCESSFULL", Servicio.Llamar("DeleteBarCodeSapArticuloIntegrador", "CodArticulo", Articulo, "CodBarra", Barra).Value)
         Assert.Equal(0, Servicio.Tablas("GetItemCodeByCodeBarPOS", "CodBarra", Barra).Tables(0).Rows.Count)
+
+        ' The integrator finds the article in any of the branch's warehouses, not only in the last one sent.
+        For Each Almacen As String In {"S5W1", "S5W2"}
+            Servicio.EnCatalogo("SAP", "INSERT INTO OWHS (WhsCode, BPLid) SELECT @p0, 95 WHERE NOT EXISTS (SELECT 1 FROM OWHS WHERE WhsCode = @p0)", Almacen)
+        Next
+        Servicio.EnCatalogo("SAP", "INSERT INTO OITW (ItemCode, WhsCode) VALUES (@p0, 'S5W1')", Articulo)
+        Dim Almacenes As New DataSet
+        Almacenes.Tables.Add("Almacenes").Columns.Add("CodigoAlmacen")
+        Almacenes.Tables(0).Rows.Add("S5W1") : Almacenes.Tables(0).Rows.Add("S5W2")
+        Dim DeSucursal As XElement = Servicio.Llamar("GetArticulosSAPSucursalIntegrador", "CodListaPrecioPrincipal", "95", "CodigoSucursal", "95", "Almacen", Almacenes, "Articulo", Articulo, "ListasPreciosPOS", "95")
+        Assert.Single(Newtonsoft.Json.JsonConvert.DeserializeObject(Of DataSet)(DeSucursal.Elements().First().Value).Tables(0).Rows)
     End Sub
 
     <Fact>
