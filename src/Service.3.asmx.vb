@@ -157,8 +157,8 @@ Partial Public Class Service1
     End Function
     <WebMethod(Description:="Elimina un Elemento del Maestro Usuarios")>
     Public Function DeleteCtaMerchant(ByVal Codigo As String) As String
+        Dim objcn As New SqlConnection
         Try
-            Dim objcn As New SqlConnection
             Dim objCommand As New SqlCommand
             objcn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             objCommand.Connection = objcn
@@ -178,6 +178,7 @@ Partial Public Class Service1
                 Return "UNSUCCESSFULL"
             End If
         Catch ex As Exception
+            objcn.Dispose()
             Return ex.Message
         End Try
     End Function
@@ -223,6 +224,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            objcn.Dispose()
         End Try
     End Function
 #End Region
@@ -278,6 +281,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            objcn.Dispose()
         End Try
     End Function
 #End Region
@@ -356,14 +361,16 @@ Partial Public Class Service1
         objCommand.CommandType = CommandType.StoredProcedure
 
         Dim retorno As String
-        If objCommand.ExecuteNonQuery > 0 Then
-            retorno = "0"
-        Else
-            retorno = "1"
-        End If
-
-        objCommand.Connection.Close()
-        objCommand.Connection.Dispose()
+        Try
+            If objCommand.ExecuteNonQuery > 0 Then
+                retorno = "0"
+            Else
+                retorno = "1"
+            End If
+        Finally
+            objCommand.Connection.Close()
+            objCommand.Connection.Dispose()
+        End Try
         Return retorno
 
     End Function
@@ -399,8 +406,8 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Actualiza los estatus de entrega en la factura de los articulos despachados")>
     Public Function EntregaMercanciaPorLinea(ByVal NumFactura As String, ByVal CodCaja As String, ByVal CodArticulo As String, ByVal Despachado As Boolean) As String
+        Dim objcn As New SqlConnection
         Try
-            Dim objcn As New SqlConnection
             Dim objCommand As New SqlCommand
             Dim ObjDataAdapter As New SqlDataAdapter
             Dim ds As New DataSet
@@ -421,13 +428,15 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            objcn.Dispose()
         End Try
     End Function
 
     <WebMethod(Description:="Guarda un registro en la tabla de Despacho")>
     Public Function InsertUpdateDespacho(ByVal NumFactura As String, ByVal CodArticulo As String, ByVal CodCaja As String, ByVal CodApertura As String, ByVal CantFacturada As Decimal, CantContada As Decimal, CantDespachada As Decimal) As String
+        Dim objcn As New SqlConnection
         Try
-            Dim objcn As New SqlConnection
             Dim objCommand As New SqlCommand
             Dim ObjDataAdapter As New SqlDataAdapter
             Dim ds As New DataSet
@@ -451,6 +460,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            objcn.Dispose()
         End Try
     End Function
 
@@ -492,6 +503,8 @@ Partial Public Class Service1
             End If
         Catch ex As Exception
             Return ex.Message
+        Finally
+            objcn.Dispose()
         End Try
     End Function
 
