@@ -359,9 +359,12 @@ Partial Public Class Service1
         Command.Parameters.Add("@NCorteZ", SqlDbType.NVarChar).Value = NCorteZ
         Command.Connection.Open()
         Adapter.SelectCommand = Command
-        Adapter.Fill(Ds)
-        Command.Connection.Close()
-        Command.Connection.Dispose()
+        Try
+            Adapter.Fill(Ds)
+        Finally
+            Command.Connection.Close()
+            Command.Connection.Dispose()
+        End Try
         Return Ds
     End Function
 
