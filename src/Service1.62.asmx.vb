@@ -163,6 +163,7 @@ Partial Public Class Service1
 
         Catch ex As Exception
             MSG = Err.Description + " " + Etapa
+            sqlConn.Close()
         End Try
         Return MSG
     End Function
@@ -193,6 +194,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             MSG = Err.Description + " " + Etapa
+        Finally
+            sqlConn.Close()
         End Try
         Return MSG
     End Function
