@@ -19,8 +19,8 @@ Partial Public Class Service1
     <WebMethod(Description:="Envia factura en espera al POS")> _
     Public Function CreateUpdateFacturaenEsperaTrans(Factura As DataSet) As String
         Dim Ubicacion As String
+        Dim sql1 As New SqlClient.SqlConnection
         Try
-            Dim sql1 As New SqlClient.SqlConnection
             Dim SQLComm As New SqlClient.SqlCommand
             sql1.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
 
@@ -311,6 +311,8 @@ Partial Public Class Service1
             Return ("SUCCESSFULL")
         Catch ex As Exception
             Throw New Exception(Err.Description + " " + Ubicacion)
+        Finally
+            sql1.Dispose()
         End Try
 
     End Function
