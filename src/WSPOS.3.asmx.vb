@@ -10,8 +10,8 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Envia factura en espera al POS")>
     Public Function CreateUpdateFacturaenEsperaPreTrans(ByVal Factura As DataSet) As String
+        Dim conn As SqlConnection = New SqlConnection()
         Try
-            Dim conn As SqlConnection = New SqlConnection()
             Dim cmd As SqlCommand = New SqlCommand()
             conn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             Dim Tabla As String = "FACTURAHDR"
@@ -286,6 +286,7 @@ Partial Public Class Service1
             cmd.Connection.Dispose()
             Return "SUCCESSFULL"
         Catch ex As Exception
+            conn.Dispose()
             Return ex.Message
         End Try
     End Function
