@@ -328,6 +328,8 @@ Partial Public Class Service1
 
             ValorRetorno = ex.Message
 
+        Finally
+            cn.Dispose()
         End Try
 
         Return ValorRetorno
