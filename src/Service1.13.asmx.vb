@@ -124,6 +124,8 @@ Partial Public Class Service1
 
         Catch ex As Exception
             Return ex.Message
+        Finally
+            Conn.Dispose()
         End Try
     End Function
 
