@@ -356,7 +356,6 @@ Partial Public Class Service1
         Dim _DataSet As New DataSet
         _SqlConnection.ConnectionString = NORVALOR_BACKOFICE_ConnectionString()
         _SqlCommand.Connection = _SqlConnection
-        _SqlCommand.Connection.Open()
         _SqlCommand.CommandText = "NORVALOR_PROMOCIONHDR_COMBOHDR_SelectCantidadPromoyCombosActivos"
         _SqlCommand.CommandType = CommandType.StoredProcedure
         _DataAdapter.SelectCommand = _SqlCommand
