@@ -1,4 +1,4 @@
--- Procedures that the web methods of src/Service1.4.asmx.vb call (the NAF integration consecutive, invoices to send).
+-- Procedures that the web methods of src/Service1.OracleEncabezadosPVH.asmx.vb call (the NAF integration consecutive, invoices to send).
 CREATE PROCEDURE NORVALOR_UPDATE_DocEntryIntegracion @DocEntryIntegracion NVARCHAR(50) AS
 UPDATE NORVALOR_DOCENTRYINTEGRACION SET DocEntryIntegracion = @DocEntryIntegracion;
 INSERT INTO NORVALOR_DOCENTRYINTEGRACION (DocEntryIntegracion)

@@ -1,4 +1,4 @@
--- Procedures that the web methods of src/Service1.2.asmx.vb call (NAF integration log on payments and invoices).
+-- Procedures that the web methods of src/Service1.OracleFacturasYCobros.asmx.vb call (NAF integration log on payments and invoices).
 CREATE PROCEDURE NORVALOR_COBRO_LogIntegrador @NCobro NVARCHAR(50), @LogErrorIntegrador NVARCHAR(250) AS
 UPDATE NORVALOR_COBROSHDR SET LogErrorIntegrador = @LogErrorIntegrador WHERE NroCobro = @NCobro
 GO

@@ -1,4 +1,4 @@
--- Procedures that the web methods of src/Service1.6.asmx.vb call (NAF articles, stock, prices, accounts).
+-- Procedures that the web methods of src/Service1.OracleSincronizacion.asmx.vb call (NAF articles, stock, prices, accounts).
 
 -- One NAF article into the POS master, its price in the list it names.
 CREATE PROCEDURE NORVALOR_POS_InsertOrUpdateArticulosOracle @CodArticulo NVARCHAR(100),

@@ -1,4 +1,4 @@
--- Procedures that the web methods of src/Service1.7.asmx.vb call (taxes, documents to send to the ERP,
+-- Procedures that the web methods of src/Service1.TrasladosOficina.asmx.vb call (taxes, documents to send to the ERP,
 -- transfers to the office, reprint button).
 CREATE PROCEDURE NORVALOR_IMPUESTOS_Select AS
 SELECT PorcImpuesto, CodigoImpuesto, NombreImpuesto FROM NORVALOR_SAP_IMPUESTOS
