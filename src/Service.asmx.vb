@@ -198,9 +198,8 @@ Partial Public Class Service1
             Cmm.Parameters("@Retencion").Value = NotaCredito.Tables(0).Rows(0).Item("Retencion")
             Cmm.Parameters("@PorcRetencion").Value = NotaCredito.Tables(0).Rows(0).Item("PorcRetencion")
 
-            ' 4 is CommandType.StoredProcedure, so CommandText names the procedure and the
-            ' parameters are matched to it by name.
-            Cmm.CommandType = 4
+            ' CommandText names the procedure, and the parameters are matched to it by name.
+            Cmm.CommandType = CommandType.StoredProcedure
             Cmm.CommandText = "NORVALOR_INSERTAR_NCREDITOHDR_CONSOLIDADO"
             ' The header is written before any line, so the line procedure runs only after the
             ' header call has returned without error.
