@@ -287,8 +287,8 @@ Partial Public Class Service1
     Public Function GetCorreoNotificacion(ByVal Caso As String) As DataSet
         Dim cn As New SqlConnection
         Dim cmd As New SqlCommand
-        Dim da As New SqlCommand
-        Dim cmd2 As New SqlDataAdapter
+        Dim cmd2 As New SqlCommand
+        Dim da As New SqlDataAdapter
         Dim ds As New DataSet
 
         cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -297,8 +297,8 @@ Partial Public Class Service1
         cmd.CommandType = CommandType.StoredProcedure
         cmd.Parameters.Add("@Caso", SqlDbType.NVarChar).Value = Caso
 
-        cmd2.SelectCommand = cmd
-        cmd2.Fill(ds)
+        da.SelectCommand = cmd
+        da.Fill(ds)
         cmd.Connection.Close()
         cmd.Connection.Dispose()
         Return ds
@@ -308,8 +308,8 @@ Partial Public Class Service1
     Public Function GetCorreoNotificacionAll() As DataSet
         Dim cn As New SqlConnection
         Dim cmd As New SqlCommand
-        Dim da As New SqlCommand
-        Dim cmd2 As New SqlDataAdapter
+        Dim cmd2 As New SqlCommand
+        Dim da As New SqlDataAdapter
         Dim ds As New DataSet
 
         cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -317,8 +317,8 @@ Partial Public Class Service1
         cmd.CommandText = "NORVALOR_POS_GetListaCorreosNotificacionAll"
         cmd.CommandType = CommandType.StoredProcedure
 
-        cmd2.SelectCommand = cmd
-        cmd2.Fill(ds)
+        da.SelectCommand = cmd
+        da.Fill(ds)
         cmd.Connection.Close()
         cmd.Connection.Dispose()
         Return ds
@@ -393,8 +393,8 @@ Partial Public Class Service1
     Public Function GetNumerosNotificacionSMS(ByVal Caso As String) As DataSet
         Dim cn As New SqlConnection
         Dim cmd As New SqlCommand
-        Dim da As New SqlCommand
-        Dim cmd2 As New SqlDataAdapter
+        Dim cmd2 As New SqlCommand
+        Dim da As New SqlDataAdapter
         Dim ds As New DataSet
 
         cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -403,8 +403,8 @@ Partial Public Class Service1
         cmd.CommandType = CommandType.StoredProcedure
         cmd.Parameters.Add("@Caso", SqlDbType.NVarChar).Value = Caso
 
-        cmd2.SelectCommand = cmd
-        cmd2.Fill(ds)
+        da.SelectCommand = cmd
+        da.Fill(ds)
         cmd.Connection.Close()
         cmd.Connection.Dispose()
         Return ds
@@ -414,8 +414,8 @@ Partial Public Class Service1
     Public Function GetNumerosNotificacionSMSAll() As DataSet
         Dim cn As New SqlConnection
         Dim cmd As New SqlCommand
-        Dim da As New SqlCommand
-        Dim cmd2 As New SqlDataAdapter
+        Dim cmd2 As New SqlCommand
+        Dim da As New SqlDataAdapter
         Dim ds As New DataSet
 
         cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -423,8 +423,8 @@ Partial Public Class Service1
         cmd.CommandText = "NORVALOR_POS_GetListaNumerosNotificacionSMSAll"
         cmd.CommandType = CommandType.StoredProcedure
 
-        cmd2.SelectCommand = cmd
-        cmd2.Fill(ds)
+        da.SelectCommand = cmd
+        da.Fill(ds)
         cmd.Connection.Close()
         cmd.Connection.Dispose()
         Return ds
