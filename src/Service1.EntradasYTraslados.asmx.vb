@@ -42,11 +42,11 @@ Partial Public Class Service1
             'Open Connection 
             cm.Connection.Open()
 
-            Dim rowsAffected As String = ""
+            Dim estado As String = ""
             If cm.ExecuteNonQuery() > 0 Then
-                rowsAffected = "SUCCESSFULL"
+                estado = "SUCCESSFULL"
             Else
-                rowsAffected = "UNSUCCESSFULL"
+                estado = "UNSUCCESSFULL"
             End If
 
 
@@ -56,7 +56,7 @@ Partial Public Class Service1
             cm.Connection.Close()
             cm.Connection.Dispose()
 
-            resultado = rowsAffected
+            resultado = estado
 
         Catch ex As Exception
 
@@ -93,11 +93,11 @@ Partial Public Class Service1
             'Open Connection 
             cm.Connection.Open()
 
-            Dim rowsAffected As String = ""
+            Dim estado As String = ""
             If cm.ExecuteNonQuery() > 0 Then
-                rowsAffected = "SUCCESSFULL"
+                estado = "SUCCESSFULL"
             Else
-                rowsAffected = "UNSUCCESSFULL"
+                estado = "UNSUCCESSFULL"
             End If
 
 
@@ -107,7 +107,7 @@ Partial Public Class Service1
             cm.Connection.Close()
             cm.Connection.Dispose()
 
-            resultado = rowsAffected
+            resultado = estado
 
         Catch ex As Exception
 
