@@ -156,7 +156,7 @@ Partial Public Class Service1
                                             , ByVal NombreUbicacion As String) As String
         Dim oConnection As New SqlConnection
         Dim Command As New SqlClient.SqlCommand
-        Dim strId As String
+        Dim toReturn As String
 
         Try
 
@@ -177,17 +177,17 @@ Partial Public Class Service1
             Dim Filas As Integer = Command.ExecuteNonQuery
 
             If Filas > 0 Then
-                strId = "SUCCESSFULL"
+                toReturn = "SUCCESSFULL"
             Else
-                strId = "UNSUCCESSFULL"
+                toReturn = "UNSUCCESSFULL"
             End If
         Catch ex As Exception
-            strId = ex.Message
+            toReturn = ex.Message
         Finally
             oConnection.Close()
             oConnection.Dispose()
         End Try
-        Return strId
+        Return toReturn
     End Function
 
 
@@ -284,7 +284,7 @@ Partial Public Class Service1
     <WebMethod(Description:="Actualiza existencia")>
     Public Function UpdateEntradaEnviadoASAPConsolidado(ByVal Documento As String) As String
 
-        Dim strId As String
+        Dim toReturn As String
         Dim sqlConnection As New SqlConnection
         Dim Command As New SqlClient.SqlCommand
 
@@ -303,18 +303,18 @@ Partial Public Class Service1
             Dim Filas As Integer = Command.ExecuteNonQuery
 
             If Filas > 0 Then
-                strId = "SUCCESSFULL"
+                toReturn = "SUCCESSFULL"
             Else
-                strId = "UNSUCCESSFULL"
+                toReturn = "UNSUCCESSFULL"
             End If
         Catch ex As Exception
-            strId = ex.Message
+            toReturn = ex.Message
         Finally
             sqlConnection.Close()
             sqlConnection.Dispose()
         End Try
 
-        Return strId
+        Return toReturn
 
     End Function
 
