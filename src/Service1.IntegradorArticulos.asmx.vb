@@ -111,30 +111,30 @@ Partial Public Class Service1
                                 Else
                                     cmd2.Parameters.Add("@CANTVENT_AUT", SqlDbType.Int).Value = 1
                                 End If
-                                Dim PrecioBs As Decimal
-                                PrecioBs = 0
                                 Dim PrecioUsd As Decimal
                                 PrecioUsd = 0
-                                Dim PrecioBsConIVA As Decimal
+                                Dim PrecioBs As Decimal
+                                PrecioBs = 0
+                                Dim PrecioUsdConIVA As Decimal
                                 Dim CodListMonedaExt As String = Datos.Tables(0).Rows(i).Item("PriceList")
                                 'Verifico si el precio está en Bs ó en Dolares
-                                PrecioBs = Replace(Datos.Tables(0).Rows(i).Item("Price"), ".", ",")
-                                PrecioUsd = FormatNumber((Replace(Datos.Tables(0).Rows(i).Item("Price"), ".", ",") * TasaDolar), 2)
-                                PrecioBsConIVA = PrecioBs + (PrecioBs * (Replace((Datos.Tables(0).Rows(i).Item("PorcImpueto")), ".", ",") / 100))
-                                If IsRedondearMonto(PrecioBsConIVA) = True Then
-                                    PrecioBsConIVA = Picardecimales(PrecioBsConIVA, 2)
-                                    PrecioBsConIVA = PrecioBsConIVA + 0.01D
+                                PrecioUsd = Replace(Datos.Tables(0).Rows(i).Item("Price"), ".", ",")
+                                PrecioBs = FormatNumber((Replace(Datos.Tables(0).Rows(i).Item("Price"), ".", ",") * TasaDolar), 2)
+                                PrecioUsdConIVA = PrecioUsd + (PrecioUsd * (Replace((Datos.Tables(0).Rows(i).Item("PorcImpueto")), ".", ",") / 100))
+                                If IsRedondearMonto(PrecioUsdConIVA) = True Then
+                                    PrecioUsdConIVA = Picardecimales(PrecioUsdConIVA, 2)
+                                    PrecioUsdConIVA = PrecioUsdConIVA + 0.01D
                                 End If
-                                PrecioBsConIVA = Picardecimales(PrecioBsConIVA, 2)
+                                PrecioUsdConIVA = Picardecimales(PrecioUsdConIVA, 2)
                                 'Verifico si el precio está en Bs ó en Dolares
-                                PrecioBs = PrecioBsConIVA / (1 + (Replace((Datos.Tables(0).Rows(i).Item("PorcImpueto")), ".", ",") / 100))
-                                PrecioUsd = PrecioBs * TasaDolar
+                                PrecioUsd = PrecioUsdConIVA / (1 + (Replace((Datos.Tables(0).Rows(i).Item("PorcImpueto")), ".", ",") / 100))
+                                PrecioBs = PrecioUsd * TasaDolar
                                 If CodListMonedaExt = DatosDefault.Tables(0).Rows(0).Item("CodListaBs") Then
                                     cmd2.Parameters.Add("@Precio", SqlDbType.Decimal).Value = Replace(Datos.Tables(0).Rows(i).Item("Price"), ".", ",")
                                     cmd2.Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = FormatNumber((Replace(Datos.Tables(0).Rows(i).Item("Price"), ".", ",") / TasaDolar), 2)
                                 Else
-                                    cmd2.Parameters.Add("@Precio", SqlDbType.Decimal).Value = PrecioUsd
-                                    cmd2.Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = PrecioBs
+                                    cmd2.Parameters.Add("@Precio", SqlDbType.Decimal).Value = PrecioBs
+                                    cmd2.Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = PrecioUsd
                                     If Datos.Tables(0).Rows(i).Item("U_PRECIOFIJO") = "Y" Then
                                     End If
                                 End If
