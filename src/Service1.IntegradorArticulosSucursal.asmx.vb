@@ -195,7 +195,7 @@ Partial Public Class Service1
     <WebMethod(Description:="Sincroniza los articulos de SAP B1 con el POS")>
     Public Function SincronizarArticulosPPALIntegrador(ByVal Datos As DataSet) As String
         Try
-            Dim articulos, CodListaPrecio As String
+            Dim almacenes, CodListaPrecio As String
             Dim Errores As String = ""
             Dim TasaDolar As Decimal
             Dim PuertoLibreImpuesto As Boolean
@@ -229,19 +229,19 @@ Partial Public Class Service1
             adaptador2.SelectCommand = comando2
             adaptador2.Fill(ds)
 
-            articulos = ""
-            For xx As Decimal = 0 To ds.Tables(0).Rows.Count - 1
+            almacenes = ""
+            For indice As Decimal = 0 To ds.Tables(0).Rows.Count - 1
 
-                articulos += "'" & ds.Tables(0).Rows(xx).Item("CodigoAlmacen") & "',"
+                almacenes += "'" & ds.Tables(0).Rows(indice).Item("CodigoAlmacen") & "',"
             Next
 
-            If articulos.Length > 0 Then
-                articulos = "(" & Mid(articulos, 1, articulos.Length - 1) & ")"
+            If almacenes.Length > 0 Then
+                almacenes = "(" & Mid(almacenes, 1, almacenes.Length - 1) & ")"
             End If
             Dim CodAlm As String = ds.Tables(0).Rows(0).Item("CodigoAlmacen")
 
 
-            If articulos.Length >= 0 Then
+            If almacenes.Length >= 0 Then
                 If Datos.Tables.Count > 0 Then
                     If Datos.Tables(0).Rows.Count > 0 Then
                         comando2.Connection.Open()
