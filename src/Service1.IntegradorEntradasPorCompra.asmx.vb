@@ -38,15 +38,15 @@ Partial Public Class Service1
 
         If dsExistencia.Tables.Count > 0 Then
 
-            For yvy As Integer = 0 To (dsExistencia.Tables(0).Rows.Count - 1)
+            For i As Integer = 0 To (dsExistencia.Tables(0).Rows.Count - 1)
                 If dsExistencia.Tables(0).Rows.Count > 0 Then
 
-                    If (dsExistencia.Tables(0).Rows(yvy)("UomCode") = "PZA" Or dsExistencia.Tables(0).Rows(yvy)("UomCode") = "Manual") Then
+                    If (dsExistencia.Tables(0).Rows(i)("UomCode") = "PZA" Or dsExistencia.Tables(0).Rows(i)("UomCode") = "Manual") Then
                         ' Pieces = Quantity * NumPerMsr. For example, 3 units holding 12 each
                         ' give 36, stored as the string "36" because the column is String.
-                        listItems.Tables(0).Rows.Add(dsExistencia.Tables(0).Rows(yvy)("ItemCode"), dsExistencia.Tables(0).Rows(yvy)("WhsCode"), dsExistencia.Tables(0).Rows(yvy)("Quantity") * dsExistencia.Tables(0).Rows(yvy)("NumPerMsr"), dsExistencia.Tables(0).Rows(yvy)("UomCode"), dsExistencia.Tables(0).Rows(yvy)("LineNum"))
+                        listItems.Tables(0).Rows.Add(dsExistencia.Tables(0).Rows(i)("ItemCode"), dsExistencia.Tables(0).Rows(i)("WhsCode"), dsExistencia.Tables(0).Rows(i)("Quantity") * dsExistencia.Tables(0).Rows(i)("NumPerMsr"), dsExistencia.Tables(0).Rows(i)("UomCode"), dsExistencia.Tables(0).Rows(i)("LineNum"))
                     Else
-                        listItems.Tables(0).Rows.Add(dsExistencia.Tables(0).Rows(yvy)("ItemCode"), dsExistencia.Tables(0).Rows(yvy)("WhsCode"), dsExistencia.Tables(0).Rows(yvy)("Quantity") * dsExistencia.Tables(0).Rows(yvy)("NumPerMsr"), dsExistencia.Tables(0).Rows(yvy)("UomCode"), dsExistencia.Tables(0).Rows(yvy)("LineNum"))
+                        listItems.Tables(0).Rows.Add(dsExistencia.Tables(0).Rows(i)("ItemCode"), dsExistencia.Tables(0).Rows(i)("WhsCode"), dsExistencia.Tables(0).Rows(i)("Quantity") * dsExistencia.Tables(0).Rows(i)("NumPerMsr"), dsExistencia.Tables(0).Rows(i)("UomCode"), dsExistencia.Tables(0).Rows(i)("LineNum"))
                     End If
 
                 End If
@@ -126,29 +126,29 @@ Partial Public Class Service1
         objSqlDataAdapter.SelectCommand = objSqlCommand
         objSqlDataAdapter.Fill(dsMoviminetosSAP)
 
-        For yvy As Integer = 0 To (dsMoviminetosSAP.Tables(0).Rows.Count - 1)
+        For i As Integer = 0 To (dsMoviminetosSAP.Tables(0).Rows.Count - 1)
 
             If dsMoviminetosSAP.Tables(0).Rows.Count > 0 Then
 
                 'entro : O sea esta cancelada
 
-                If (dsMoviminetosSAP.Tables(0).Rows(yvy)("CANCELED") = "C") Then
+                If (dsMoviminetosSAP.Tables(0).Rows(i)("CANCELED") = "C") Then
 
-                    If (dsMoviminetosSAP.Tables(0).Rows(yvy)("UomCode") = "PZA" Or dsMoviminetosSAP.Tables(0).Rows(yvy)("UomCode") = "Manual") Then
+                    If (dsMoviminetosSAP.Tables(0).Rows(i)("UomCode") = "PZA" Or dsMoviminetosSAP.Tables(0).Rows(i)("UomCode") = "Manual") Then
                         ' Pieces go to OuQty here. For example, 2 units with NumPerMsr 6 give
                         ' OuQty 12 and InQty 0.
-                        listItemstable.Tables(0).Rows.Add(dsMoviminetosSAP.Tables(0).Rows(yvy)("ObjType"), dsMoviminetosSAP.Tables(0).Rows(yvy)("DocNum"), FormatoCadena(dsMoviminetosSAP.Tables(0).Rows(yvy)("DocDate")), dsMoviminetosSAP.Tables(0).Rows(yvy)("ItemCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Dscription"), 0, dsMoviminetosSAP.Tables(0).Rows(yvy)("Quantity") * dsMoviminetosSAP.Tables(0).Rows(yvy)("NumPerMsr"), 0, dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("bplid"), dsMoviminetosSAP.Tables(0).Rows(yvy)("bplname"), dsMoviminetosSAP.Tables(0).Rows(yvy)("ItmsGrpNam"), dsMoviminetosSAP.Tables(0).Rows(yvy)("DocTime"), "", "", "ANU", dsMoviminetosSAP.Tables(0).Rows(yvy)("LineNum"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Comments"), dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"))
+                        listItemstable.Tables(0).Rows.Add(dsMoviminetosSAP.Tables(0).Rows(i)("ObjType"), dsMoviminetosSAP.Tables(0).Rows(i)("DocNum"), FormatoCadena(dsMoviminetosSAP.Tables(0).Rows(i)("DocDate")), dsMoviminetosSAP.Tables(0).Rows(i)("ItemCode"), dsMoviminetosSAP.Tables(0).Rows(i)("Dscription"), 0, dsMoviminetosSAP.Tables(0).Rows(i)("Quantity") * dsMoviminetosSAP.Tables(0).Rows(i)("NumPerMsr"), 0, dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(i)("bplid"), dsMoviminetosSAP.Tables(0).Rows(i)("bplname"), dsMoviminetosSAP.Tables(0).Rows(i)("ItmsGrpNam"), dsMoviminetosSAP.Tables(0).Rows(i)("DocTime"), "", "", "ANU", dsMoviminetosSAP.Tables(0).Rows(i)("LineNum"), dsMoviminetosSAP.Tables(0).Rows(i)("Comments"), dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"))
                     Else
-                        listItemstable.Tables(0).Rows.Add(dsMoviminetosSAP.Tables(0).Rows(yvy)("ObjType"), dsMoviminetosSAP.Tables(0).Rows(yvy)("DocNum"), FormatoCadena(dsMoviminetosSAP.Tables(0).Rows(yvy)("DocDate")), dsMoviminetosSAP.Tables(0).Rows(yvy)("ItemCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Dscription"), 0, dsMoviminetosSAP.Tables(0).Rows(yvy)("Quantity") * dsMoviminetosSAP.Tables(0).Rows(yvy)("NumPerMsr"), 0, dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("bplid"), dsMoviminetosSAP.Tables(0).Rows(yvy)("bplname"), dsMoviminetosSAP.Tables(0).Rows(yvy)("ItmsGrpNam"), dsMoviminetosSAP.Tables(0).Rows(yvy)("DocTime"), "", "", "ANU", dsMoviminetosSAP.Tables(0).Rows(yvy)("LineNum"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Comments"), dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"))
+                        listItemstable.Tables(0).Rows.Add(dsMoviminetosSAP.Tables(0).Rows(i)("ObjType"), dsMoviminetosSAP.Tables(0).Rows(i)("DocNum"), FormatoCadena(dsMoviminetosSAP.Tables(0).Rows(i)("DocDate")), dsMoviminetosSAP.Tables(0).Rows(i)("ItemCode"), dsMoviminetosSAP.Tables(0).Rows(i)("Dscription"), 0, dsMoviminetosSAP.Tables(0).Rows(i)("Quantity") * dsMoviminetosSAP.Tables(0).Rows(i)("NumPerMsr"), 0, dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(i)("bplid"), dsMoviminetosSAP.Tables(0).Rows(i)("bplname"), dsMoviminetosSAP.Tables(0).Rows(i)("ItmsGrpNam"), dsMoviminetosSAP.Tables(0).Rows(i)("DocTime"), "", "", "ANU", dsMoviminetosSAP.Tables(0).Rows(i)("LineNum"), dsMoviminetosSAP.Tables(0).Rows(i)("Comments"), dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"))
                     End If
 
                 Else
-                    If (dsMoviminetosSAP.Tables(0).Rows(yvy)("UomCode") = "PZA" Or dsMoviminetosSAP.Tables(0).Rows(yvy)("UomCode") = "Manual") Then
+                    If (dsMoviminetosSAP.Tables(0).Rows(i)("UomCode") = "PZA" Or dsMoviminetosSAP.Tables(0).Rows(i)("UomCode") = "Manual") Then
                         ' Pieces go to InQty here. For example, 4 units with NumPerMsr 10 give
                         ' InQty 40 and OuQty 0.
-                        listItemstable.Tables(0).Rows.Add(dsMoviminetosSAP.Tables(0).Rows(yvy)("ObjType"), dsMoviminetosSAP.Tables(0).Rows(yvy)("DocNum"), FormatoCadena(dsMoviminetosSAP.Tables(0).Rows(yvy)("DocDate")), dsMoviminetosSAP.Tables(0).Rows(yvy)("ItemCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Dscription"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Quantity") * dsMoviminetosSAP.Tables(0).Rows(yvy)("NumPerMsr"), 0, 0, dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("bplid"), dsMoviminetosSAP.Tables(0).Rows(yvy)("bplname"), dsMoviminetosSAP.Tables(0).Rows(yvy)("ItmsGrpNam"), dsMoviminetosSAP.Tables(0).Rows(yvy)("DocTime"), "", "", "EMC", dsMoviminetosSAP.Tables(0).Rows(yvy)("LineNum"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Comments"), dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"))
+                        listItemstable.Tables(0).Rows.Add(dsMoviminetosSAP.Tables(0).Rows(i)("ObjType"), dsMoviminetosSAP.Tables(0).Rows(i)("DocNum"), FormatoCadena(dsMoviminetosSAP.Tables(0).Rows(i)("DocDate")), dsMoviminetosSAP.Tables(0).Rows(i)("ItemCode"), dsMoviminetosSAP.Tables(0).Rows(i)("Dscription"), dsMoviminetosSAP.Tables(0).Rows(i)("Quantity") * dsMoviminetosSAP.Tables(0).Rows(i)("NumPerMsr"), 0, 0, dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(i)("bplid"), dsMoviminetosSAP.Tables(0).Rows(i)("bplname"), dsMoviminetosSAP.Tables(0).Rows(i)("ItmsGrpNam"), dsMoviminetosSAP.Tables(0).Rows(i)("DocTime"), "", "", "EMC", dsMoviminetosSAP.Tables(0).Rows(i)("LineNum"), dsMoviminetosSAP.Tables(0).Rows(i)("Comments"), dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"))
                     Else
-                        listItemstable.Tables(0).Rows.Add(dsMoviminetosSAP.Tables(0).Rows(yvy)("ObjType"), dsMoviminetosSAP.Tables(0).Rows(yvy)("DocNum"), FormatoCadena(dsMoviminetosSAP.Tables(0).Rows(yvy)("DocDate")), dsMoviminetosSAP.Tables(0).Rows(yvy)("ItemCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Dscription"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Quantity") * dsMoviminetosSAP.Tables(0).Rows(yvy)("NumPerMsr"), 0, 0, dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("bplid"), dsMoviminetosSAP.Tables(0).Rows(yvy)("bplname"), dsMoviminetosSAP.Tables(0).Rows(yvy)("ItmsGrpNam"), dsMoviminetosSAP.Tables(0).Rows(yvy)("DocTime"), "", "", "EMC", dsMoviminetosSAP.Tables(0).Rows(yvy)("LineNum"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Comments"), dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"))
+                        listItemstable.Tables(0).Rows.Add(dsMoviminetosSAP.Tables(0).Rows(i)("ObjType"), dsMoviminetosSAP.Tables(0).Rows(i)("DocNum"), FormatoCadena(dsMoviminetosSAP.Tables(0).Rows(i)("DocDate")), dsMoviminetosSAP.Tables(0).Rows(i)("ItemCode"), dsMoviminetosSAP.Tables(0).Rows(i)("Dscription"), dsMoviminetosSAP.Tables(0).Rows(i)("Quantity") * dsMoviminetosSAP.Tables(0).Rows(i)("NumPerMsr"), 0, 0, dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(i)("bplid"), dsMoviminetosSAP.Tables(0).Rows(i)("bplname"), dsMoviminetosSAP.Tables(0).Rows(i)("ItmsGrpNam"), dsMoviminetosSAP.Tables(0).Rows(i)("DocTime"), "", "", "EMC", dsMoviminetosSAP.Tables(0).Rows(i)("LineNum"), dsMoviminetosSAP.Tables(0).Rows(i)("Comments"), dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"))
                     End If
 
 
@@ -340,31 +340,31 @@ Partial Public Class Service1
         objSqlDataAdapter.SelectCommand = objSqlCommand
         objSqlDataAdapter.Fill(dsMoviminetosSAP)
 
-        For yvy As Integer = 0 To (dsMoviminetosSAP.Tables(0).Rows.Count - 1)
+        For i As Integer = 0 To (dsMoviminetosSAP.Tables(0).Rows.Count - 1)
 
             If dsMoviminetosSAP.Tables(0).Rows.Count > 0 Then
                 ' Each result row costs one extra database round trip. The row's DocEntry value
                 ' is passed as that method's DocEntry argument.
-                dsPiezas = GetPiezasPorUnidadEntradaSAPB1(dsMoviminetosSAP.Tables(0).Rows(yvy)("ItemCode"), (dsMoviminetosSAP.Tables(0).Rows(yvy)("DocEntry")))
+                dsPiezas = GetPiezasPorUnidadEntradaSAPB1(dsMoviminetosSAP.Tables(0).Rows(i)("ItemCode"), (dsMoviminetosSAP.Tables(0).Rows(i)("DocEntry")))
 
                 'entro : O sea esta cancelada
 
-                If (dsMoviminetosSAP.Tables(0).Rows(yvy)("CANCELED") = "C") Then
+                If (dsMoviminetosSAP.Tables(0).Rows(i)("CANCELED") = "C") Then
 
-                    If (dsMoviminetosSAP.Tables(0).Rows(yvy)("UomCode") = "PZA" Or dsMoviminetosSAP.Tables(0).Rows(yvy)("UomCode") = "Manual") Then
+                    If (dsMoviminetosSAP.Tables(0).Rows(i)("UomCode") = "PZA" Or dsMoviminetosSAP.Tables(0).Rows(i)("UomCode") = "Manual") Then
                         ' Only the first factor row is used, so an item on several lines of
                         ' one receipt gets a single factor for all of them. With no factor
                         ' row, Rows(0) throws and the whole call fails.
-                        listItemstable.Tables(0).Rows.Add(dsMoviminetosSAP.Tables(0).Rows(yvy)("ObjType"), dsMoviminetosSAP.Tables(0).Rows(yvy)("DocNum"), FormatoCadena(dsMoviminetosSAP.Tables(0).Rows(yvy)("DocDate")), dsMoviminetosSAP.Tables(0).Rows(yvy)("ItemCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Dscription"), 0, dsMoviminetosSAP.Tables(0).Rows(yvy)("Quantity") * dsPiezas.Tables(0).Rows(0)(0), 0, dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("bplid"), dsMoviminetosSAP.Tables(0).Rows(yvy)("bplname"), dsMoviminetosSAP.Tables(0).Rows(yvy)("ItmsGrpNam"), dsMoviminetosSAP.Tables(0).Rows(yvy)("DocTime"), "", "", "ANU", dsMoviminetosSAP.Tables(0).Rows(yvy)("LineNum"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Comments"), dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"))
+                        listItemstable.Tables(0).Rows.Add(dsMoviminetosSAP.Tables(0).Rows(i)("ObjType"), dsMoviminetosSAP.Tables(0).Rows(i)("DocNum"), FormatoCadena(dsMoviminetosSAP.Tables(0).Rows(i)("DocDate")), dsMoviminetosSAP.Tables(0).Rows(i)("ItemCode"), dsMoviminetosSAP.Tables(0).Rows(i)("Dscription"), 0, dsMoviminetosSAP.Tables(0).Rows(i)("Quantity") * dsPiezas.Tables(0).Rows(0)(0), 0, dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(i)("bplid"), dsMoviminetosSAP.Tables(0).Rows(i)("bplname"), dsMoviminetosSAP.Tables(0).Rows(i)("ItmsGrpNam"), dsMoviminetosSAP.Tables(0).Rows(i)("DocTime"), "", "", "ANU", dsMoviminetosSAP.Tables(0).Rows(i)("LineNum"), dsMoviminetosSAP.Tables(0).Rows(i)("Comments"), dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"))
                     Else
-                        listItemstable.Tables(0).Rows.Add(dsMoviminetosSAP.Tables(0).Rows(yvy)("ObjType"), dsMoviminetosSAP.Tables(0).Rows(yvy)("DocNum"), FormatoCadena(dsMoviminetosSAP.Tables(0).Rows(yvy)("DocDate")), dsMoviminetosSAP.Tables(0).Rows(yvy)("ItemCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Dscription"), 0, dsMoviminetosSAP.Tables(0).Rows(yvy)("Quantity") * dsPiezas.Tables(0).Rows(0)(0), 0, dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("bplid"), dsMoviminetosSAP.Tables(0).Rows(yvy)("bplname"), dsMoviminetosSAP.Tables(0).Rows(yvy)("ItmsGrpNam"), dsMoviminetosSAP.Tables(0).Rows(yvy)("DocTime"), "", "", "ANU", dsMoviminetosSAP.Tables(0).Rows(yvy)("LineNum"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Comments"), dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"))
+                        listItemstable.Tables(0).Rows.Add(dsMoviminetosSAP.Tables(0).Rows(i)("ObjType"), dsMoviminetosSAP.Tables(0).Rows(i)("DocNum"), FormatoCadena(dsMoviminetosSAP.Tables(0).Rows(i)("DocDate")), dsMoviminetosSAP.Tables(0).Rows(i)("ItemCode"), dsMoviminetosSAP.Tables(0).Rows(i)("Dscription"), 0, dsMoviminetosSAP.Tables(0).Rows(i)("Quantity") * dsPiezas.Tables(0).Rows(0)(0), 0, dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(i)("bplid"), dsMoviminetosSAP.Tables(0).Rows(i)("bplname"), dsMoviminetosSAP.Tables(0).Rows(i)("ItmsGrpNam"), dsMoviminetosSAP.Tables(0).Rows(i)("DocTime"), "", "", "ANU", dsMoviminetosSAP.Tables(0).Rows(i)("LineNum"), dsMoviminetosSAP.Tables(0).Rows(i)("Comments"), dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"))
                     End If
 
                 Else
-                    If (dsMoviminetosSAP.Tables(0).Rows(yvy)("UomCode") = "PZA" Or dsMoviminetosSAP.Tables(0).Rows(yvy)("UomCode") = "Manual") Then
-                        listItemstable.Tables(0).Rows.Add(dsMoviminetosSAP.Tables(0).Rows(yvy)("ObjType"), dsMoviminetosSAP.Tables(0).Rows(yvy)("DocNum"), FormatoCadena(dsMoviminetosSAP.Tables(0).Rows(yvy)("DocDate")), dsMoviminetosSAP.Tables(0).Rows(yvy)("ItemCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Dscription"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Quantity") * dsPiezas.Tables(0).Rows(0)(0), 0, 0, dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("bplid"), dsMoviminetosSAP.Tables(0).Rows(yvy)("bplname"), dsMoviminetosSAP.Tables(0).Rows(yvy)("ItmsGrpNam"), dsMoviminetosSAP.Tables(0).Rows(yvy)("DocTime"), "", "", "EMC", dsMoviminetosSAP.Tables(0).Rows(yvy)("LineNum"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Comments"), dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"))
+                    If (dsMoviminetosSAP.Tables(0).Rows(i)("UomCode") = "PZA" Or dsMoviminetosSAP.Tables(0).Rows(i)("UomCode") = "Manual") Then
+                        listItemstable.Tables(0).Rows.Add(dsMoviminetosSAP.Tables(0).Rows(i)("ObjType"), dsMoviminetosSAP.Tables(0).Rows(i)("DocNum"), FormatoCadena(dsMoviminetosSAP.Tables(0).Rows(i)("DocDate")), dsMoviminetosSAP.Tables(0).Rows(i)("ItemCode"), dsMoviminetosSAP.Tables(0).Rows(i)("Dscription"), dsMoviminetosSAP.Tables(0).Rows(i)("Quantity") * dsPiezas.Tables(0).Rows(0)(0), 0, 0, dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(i)("bplid"), dsMoviminetosSAP.Tables(0).Rows(i)("bplname"), dsMoviminetosSAP.Tables(0).Rows(i)("ItmsGrpNam"), dsMoviminetosSAP.Tables(0).Rows(i)("DocTime"), "", "", "EMC", dsMoviminetosSAP.Tables(0).Rows(i)("LineNum"), dsMoviminetosSAP.Tables(0).Rows(i)("Comments"), dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"))
                     Else
-                        listItemstable.Tables(0).Rows.Add(dsMoviminetosSAP.Tables(0).Rows(yvy)("ObjType"), dsMoviminetosSAP.Tables(0).Rows(yvy)("DocNum"), FormatoCadena(dsMoviminetosSAP.Tables(0).Rows(yvy)("DocDate")), dsMoviminetosSAP.Tables(0).Rows(yvy)("ItemCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Dscription"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Quantity") * dsPiezas.Tables(0).Rows(0)(0), 0, 0, dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("bplid"), dsMoviminetosSAP.Tables(0).Rows(yvy)("bplname"), dsMoviminetosSAP.Tables(0).Rows(yvy)("ItmsGrpNam"), dsMoviminetosSAP.Tables(0).Rows(yvy)("DocTime"), "", "", "EMC", dsMoviminetosSAP.Tables(0).Rows(yvy)("LineNum"), dsMoviminetosSAP.Tables(0).Rows(yvy)("Comments"), dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(yvy)("WhsCode"))
+                        listItemstable.Tables(0).Rows.Add(dsMoviminetosSAP.Tables(0).Rows(i)("ObjType"), dsMoviminetosSAP.Tables(0).Rows(i)("DocNum"), FormatoCadena(dsMoviminetosSAP.Tables(0).Rows(i)("DocDate")), dsMoviminetosSAP.Tables(0).Rows(i)("ItemCode"), dsMoviminetosSAP.Tables(0).Rows(i)("Dscription"), dsMoviminetosSAP.Tables(0).Rows(i)("Quantity") * dsPiezas.Tables(0).Rows(0)(0), 0, 0, dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(i)("bplid"), dsMoviminetosSAP.Tables(0).Rows(i)("bplname"), dsMoviminetosSAP.Tables(0).Rows(i)("ItmsGrpNam"), dsMoviminetosSAP.Tables(0).Rows(i)("DocTime"), "", "", "EMC", dsMoviminetosSAP.Tables(0).Rows(i)("LineNum"), dsMoviminetosSAP.Tables(0).Rows(i)("Comments"), dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"), dsMoviminetosSAP.Tables(0).Rows(i)("WhsCode"))
                     End If
 
 
