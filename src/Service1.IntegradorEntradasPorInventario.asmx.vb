@@ -451,12 +451,12 @@ Where ((opch.DocEntry = @DocEntry And opch.DocSubType ='--') and (pch1.BaseType=
 
         ' Only the first row returned is read, and the query has no ORDER BY. A base document with
         ' no lines, or a null BaseType, makes this line throw.
-        Dim hh As Integer = CType(ds.Tables(0).Rows(0).Item(0), Integer)
+        Dim tipoBase As Integer = CType(ds.Tables(0).Rows(0).Item(0), Integer)
 
         comando.Connection.Close()
         comando.Connection.Dispose()
 
-        Return hh
+        Return tipoBase
     End Function
 
     Private Function ParametrosListaPorPrefijo(ByVal comando As SqlCommand, ByVal prefijo As String, ByVal lista As String) As String
