@@ -162,18 +162,18 @@ Partial Public Class Service1
         ComandoSQL.CommandType = CommandType.Text
         Adapter.SelectCommand = ComandoSQL
         Adapter.Fill(ds)
-        For xyz As Integer = 0 To ds.Tables(0).Rows.Count - 1
+        For i As Integer = 0 To ds.Tables(0).Rows.Count - 1
             If ds.Tables(0).Rows.Count > 0 Then
                 ' Only the first cell of the lookup is used. If it returns no row, Rows(0) raises
                 ' an exception and the whole call fails.
-                dsPiezas = GetPiezasPorUnidadSalidaInvSAPB1(ds.Tables(0).Rows(xyz)("ItemCode"), ds.Tables(0).Rows(xyz)("DocEntry"))
-                If ds.Tables(0).Rows(xyz)("UomCode") = "PZA" Or ds.Tables(0).Rows(xyz)("UomCode") = "Manual" Then
+                dsPiezas = GetPiezasPorUnidadSalidaInvSAPB1(ds.Tables(0).Rows(i)("ItemCode"), ds.Tables(0).Rows(i)("DocEntry"))
+                If ds.Tables(0).Rows(i)("UomCode") = "PZA" Or ds.Tables(0).Rows(i)("UomCode") = "Manual" Then
                     ' The quantity goes to OuQty as pieces: quantity times the first lookup value.
                     ' For example, 3 units at 12 per unit give 36. InQty and Balance stay 0, and
                     ' the line's warehouse fills WhsCode, WhsCodeOrigen and WhsCodeDestino.
-                    dsHDR.Tables(0).Rows.Add(ds.Tables(0).Rows(xyz)("ObjType"), ds.Tables(0).Rows(xyz)("DocNum"), FormatoCadena(ds.Tables(0).Rows(xyz)("DocDate")), ds.Tables(0).Rows(xyz)("ItemCode"), ds.Tables(0).Rows(xyz)("Dscription"), 0, ds.Tables(0).Rows(xyz)("Quantity") * dsPiezas.Tables(0).Rows(0)(0), 0, ds.Tables(0).Rows(xyz)("WhsCode"), ds.Tables(0).Rows(xyz)("bplid"), ds.Tables(0).Rows(xyz)("bplname"), ds.Tables(0).Rows(xyz)("ItmsGrpNam"), ds.Tables(0).Rows(xyz)("DocTime"), "", "", "SPI", ds.Tables(0).Rows(xyz)("LineNum"), ds.Tables(0).Rows(xyz)("Comments"), ds.Tables(0).Rows(xyz)("WhsCode"), ds.Tables(0).Rows(xyz)("WhsCode"))
+                    dsHDR.Tables(0).Rows.Add(ds.Tables(0).Rows(i)("ObjType"), ds.Tables(0).Rows(i)("DocNum"), FormatoCadena(ds.Tables(0).Rows(i)("DocDate")), ds.Tables(0).Rows(i)("ItemCode"), ds.Tables(0).Rows(i)("Dscription"), 0, ds.Tables(0).Rows(i)("Quantity") * dsPiezas.Tables(0).Rows(0)(0), 0, ds.Tables(0).Rows(i)("WhsCode"), ds.Tables(0).Rows(i)("bplid"), ds.Tables(0).Rows(i)("bplname"), ds.Tables(0).Rows(i)("ItmsGrpNam"), ds.Tables(0).Rows(i)("DocTime"), "", "", "SPI", ds.Tables(0).Rows(i)("LineNum"), ds.Tables(0).Rows(i)("Comments"), ds.Tables(0).Rows(i)("WhsCode"), ds.Tables(0).Rows(i)("WhsCode"))
                 Else
-                    dsHDR.Tables(0).Rows.Add(ds.Tables(0).Rows(xyz)("ObjType"), ds.Tables(0).Rows(xyz)("DocNum"), FormatoCadena(ds.Tables(0).Rows(xyz)("DocDate")), ds.Tables(0).Rows(xyz)("ItemCode"), ds.Tables(0).Rows(xyz)("Dscription"), 0, ds.Tables(0).Rows(xyz)("Quantity") * dsPiezas.Tables(0).Rows(0)(0), 0, ds.Tables(0).Rows(xyz)("WhsCode"), ds.Tables(0).Rows(xyz)("bplid"), ds.Tables(0).Rows(xyz)("bplname"), ds.Tables(0).Rows(xyz)("ItmsGrpNam"), ds.Tables(0).Rows(xyz)("DocTime"), "", "", "SPI", ds.Tables(0).Rows(xyz)("LineNum"), ds.Tables(0).Rows(xyz)("Comments"), ds.Tables(0).Rows(xyz)("WhsCode"), ds.Tables(0).Rows(xyz)("WhsCode"))
+                    dsHDR.Tables(0).Rows.Add(ds.Tables(0).Rows(i)("ObjType"), ds.Tables(0).Rows(i)("DocNum"), FormatoCadena(ds.Tables(0).Rows(i)("DocDate")), ds.Tables(0).Rows(i)("ItemCode"), ds.Tables(0).Rows(i)("Dscription"), 0, ds.Tables(0).Rows(i)("Quantity") * dsPiezas.Tables(0).Rows(0)(0), 0, ds.Tables(0).Rows(i)("WhsCode"), ds.Tables(0).Rows(i)("bplid"), ds.Tables(0).Rows(i)("bplname"), ds.Tables(0).Rows(i)("ItmsGrpNam"), ds.Tables(0).Rows(i)("DocTime"), "", "", "SPI", ds.Tables(0).Rows(i)("LineNum"), ds.Tables(0).Rows(i)("Comments"), ds.Tables(0).Rows(i)("WhsCode"), ds.Tables(0).Rows(i)("WhsCode"))
                 End If
             End If
         Next
@@ -328,29 +328,29 @@ Partial Public Class Service1
         ComandoSQL.CommandType = CommandType.Text
         Adapter.SelectCommand = ComandoSQL
         Adapter.Fill(ds)
-        For xyz As Integer = 0 To ds.Tables(0).Rows.Count - 1
+        For i As Integer = 0 To ds.Tables(0).Rows.Count - 1
             If ds.Tables(0).Rows.Count > 0 Then
-                dsPiezas = GetPiezasPorUnidadTrasladoSAPB1(ds.Tables(0).Rows(xyz)("ItemCode"), DocNum)
+                dsPiezas = GetPiezasPorUnidadTrasladoSAPB1(ds.Tables(0).Rows(i)("ItemCode"), DocNum)
                 ' A negative transfer line is reported as an inbound quantity with its sign
                 ' flipped and type ANUT. A zero or positive line goes out as OuQty with type TM.
                 ' For -2 units at 6 pieces each, InQty is (-2 × 6) × -1 = 12.
-                If ds.Tables(0).Rows(xyz)("Quantity") < 0 Then
-                    If ds.Tables(0).Rows(xyz)("UomCode") = "PZA" Or ds.Tables(0).Rows(xyz)("UomCode") = "Manual" Then
+                If ds.Tables(0).Rows(i)("Quantity") < 0 Then
+                    If ds.Tables(0).Rows(i)("UomCode") = "PZA" Or ds.Tables(0).Rows(i)("UomCode") = "Manual" Then
                         ' WhsCode and WhsCodeOrigen carry the origin warehouse, and WhsCodeDestino
                         ' carries the line's destination.
-                        dsHDR.Tables(0).Rows.Add(ds.Tables(0).Rows(xyz)("ObjType"), ds.Tables(0).Rows(xyz)("DocNum"), FormatoCadena(ds.Tables(0).Rows(xyz)("DocDate")), ds.Tables(0).Rows(xyz)("ItemCode"), ds.Tables(0).Rows(xyz)("Dscription"), ((ds.Tables(0).Rows(xyz)("Quantity") * dsPiezas.Tables(0).Rows(0)(0)) * -1), 0, 0, ds.Tables(0).Rows(xyz)("FromWhsCod"), _
-                                          ds.Tables(0).Rows(xyz)("bplid"), ds.Tables(0).Rows(xyz)("bplname"), ds.Tables(0).Rows(xyz)("ItmsGrpNam"), ds.Tables(0).Rows(xyz)("DocTime"), "", "", "ANUT", ds.Tables(0).Rows(xyz)("LineNum"), ds.Tables(0).Rows(xyz)("Comments"), ds.Tables(0).Rows(xyz)("FromWhsCod"), ds.Tables(0).Rows(xyz)("WhsCode"))
+                        dsHDR.Tables(0).Rows.Add(ds.Tables(0).Rows(i)("ObjType"), ds.Tables(0).Rows(i)("DocNum"), FormatoCadena(ds.Tables(0).Rows(i)("DocDate")), ds.Tables(0).Rows(i)("ItemCode"), ds.Tables(0).Rows(i)("Dscription"), ((ds.Tables(0).Rows(i)("Quantity") * dsPiezas.Tables(0).Rows(0)(0)) * -1), 0, 0, ds.Tables(0).Rows(i)("FromWhsCod"), _
+                                          ds.Tables(0).Rows(i)("bplid"), ds.Tables(0).Rows(i)("bplname"), ds.Tables(0).Rows(i)("ItmsGrpNam"), ds.Tables(0).Rows(i)("DocTime"), "", "", "ANUT", ds.Tables(0).Rows(i)("LineNum"), ds.Tables(0).Rows(i)("Comments"), ds.Tables(0).Rows(i)("FromWhsCod"), ds.Tables(0).Rows(i)("WhsCode"))
                     Else
-                        dsHDR.Tables(0).Rows.Add(ds.Tables(0).Rows(xyz)("ObjType"), ds.Tables(0).Rows(xyz)("DocNum"), FormatoCadena(ds.Tables(0).Rows(xyz)("DocDate")), ds.Tables(0).Rows(xyz)("ItemCode"), ds.Tables(0).Rows(xyz)("Dscription"), ((ds.Tables(0).Rows(xyz)("Quantity") * dsPiezas.Tables(0).Rows(0)(0)) * -1), 0, 0, ds.Tables(0).Rows(xyz)("FromWhsCod"), _
-                                           ds.Tables(0).Rows(xyz)("bplid"), ds.Tables(0).Rows(xyz)("bplname"), ds.Tables(0).Rows(xyz)("ItmsGrpNam"), ds.Tables(0).Rows(xyz)("DocTime"), "", "", "ANUT", ds.Tables(0).Rows(xyz)("LineNum"), ds.Tables(0).Rows(xyz)("Comments"), ds.Tables(0).Rows(xyz)("FromWhsCod"), ds.Tables(0).Rows(xyz)("WhsCode"))
+                        dsHDR.Tables(0).Rows.Add(ds.Tables(0).Rows(i)("ObjType"), ds.Tables(0).Rows(i)("DocNum"), FormatoCadena(ds.Tables(0).Rows(i)("DocDate")), ds.Tables(0).Rows(i)("ItemCode"), ds.Tables(0).Rows(i)("Dscription"), ((ds.Tables(0).Rows(i)("Quantity") * dsPiezas.Tables(0).Rows(0)(0)) * -1), 0, 0, ds.Tables(0).Rows(i)("FromWhsCod"), _
+                                           ds.Tables(0).Rows(i)("bplid"), ds.Tables(0).Rows(i)("bplname"), ds.Tables(0).Rows(i)("ItmsGrpNam"), ds.Tables(0).Rows(i)("DocTime"), "", "", "ANUT", ds.Tables(0).Rows(i)("LineNum"), ds.Tables(0).Rows(i)("Comments"), ds.Tables(0).Rows(i)("FromWhsCod"), ds.Tables(0).Rows(i)("WhsCode"))
                     End If
                 Else
-                    If ds.Tables(0).Rows(xyz)("UomCode") = "PZA" Or ds.Tables(0).Rows(xyz)("UomCode") = "Manual" Then
-                        dsHDR.Tables(0).Rows.Add(ds.Tables(0).Rows(xyz)("ObjType"), ds.Tables(0).Rows(xyz)("DocNum"), FormatoCadena(ds.Tables(0).Rows(xyz)("DocDate")), ds.Tables(0).Rows(xyz)("ItemCode"), ds.Tables(0).Rows(xyz)("Dscription"), 0, ds.Tables(0).Rows(xyz)("Quantity") * dsPiezas.Tables(0).Rows(0)(0), 0, ds.Tables(0).Rows(xyz)("FromWhsCod"), ds.Tables(0).Rows(xyz)("bplid"), _
-              ds.Tables(0).Rows(xyz)("bplname"), ds.Tables(0).Rows(xyz)("ItmsGrpNam"), ds.Tables(0).Rows(xyz)("DocTime"), "", "", "TM", ds.Tables(0).Rows(xyz)("LineNum"), ds.Tables(0).Rows(xyz)("Comments"), ds.Tables(0).Rows(xyz)("FromWhsCod"), ds.Tables(0).Rows(xyz)("WhsCode"))
+                    If ds.Tables(0).Rows(i)("UomCode") = "PZA" Or ds.Tables(0).Rows(i)("UomCode") = "Manual" Then
+                        dsHDR.Tables(0).Rows.Add(ds.Tables(0).Rows(i)("ObjType"), ds.Tables(0).Rows(i)("DocNum"), FormatoCadena(ds.Tables(0).Rows(i)("DocDate")), ds.Tables(0).Rows(i)("ItemCode"), ds.Tables(0).Rows(i)("Dscription"), 0, ds.Tables(0).Rows(i)("Quantity") * dsPiezas.Tables(0).Rows(0)(0), 0, ds.Tables(0).Rows(i)("FromWhsCod"), ds.Tables(0).Rows(i)("bplid"), _
+              ds.Tables(0).Rows(i)("bplname"), ds.Tables(0).Rows(i)("ItmsGrpNam"), ds.Tables(0).Rows(i)("DocTime"), "", "", "TM", ds.Tables(0).Rows(i)("LineNum"), ds.Tables(0).Rows(i)("Comments"), ds.Tables(0).Rows(i)("FromWhsCod"), ds.Tables(0).Rows(i)("WhsCode"))
                     Else
-                        dsHDR.Tables(0).Rows.Add(ds.Tables(0).Rows(xyz)("ObjType"), ds.Tables(0).Rows(xyz)("DocNum"), FormatoCadena(ds.Tables(0).Rows(xyz)("DocDate")), ds.Tables(0).Rows(xyz)("ItemCode"), ds.Tables(0).Rows(xyz)("Dscription"), 0, ds.Tables(0).Rows(xyz)("Quantity") * dsPiezas.Tables(0).Rows(0)(0), 0, ds.Tables(0).Rows(xyz)("FromWhsCod"), ds.Tables(0).Rows(xyz)("bplid"), _
-            ds.Tables(0).Rows(xyz)("bplname"), ds.Tables(0).Rows(xyz)("ItmsGrpNam"), ds.Tables(0).Rows(xyz)("DocTime"), "", "", "TM", ds.Tables(0).Rows(xyz)("LineNum"), ds.Tables(0).Rows(xyz)("Comments"), ds.Tables(0).Rows(xyz)("FromWhsCod"), ds.Tables(0).Rows(xyz)("WhsCode"))
+                        dsHDR.Tables(0).Rows.Add(ds.Tables(0).Rows(i)("ObjType"), ds.Tables(0).Rows(i)("DocNum"), FormatoCadena(ds.Tables(0).Rows(i)("DocDate")), ds.Tables(0).Rows(i)("ItemCode"), ds.Tables(0).Rows(i)("Dscription"), 0, ds.Tables(0).Rows(i)("Quantity") * dsPiezas.Tables(0).Rows(0)(0), 0, ds.Tables(0).Rows(i)("FromWhsCod"), ds.Tables(0).Rows(i)("bplid"), _
+            ds.Tables(0).Rows(i)("bplname"), ds.Tables(0).Rows(i)("ItmsGrpNam"), ds.Tables(0).Rows(i)("DocTime"), "", "", "TM", ds.Tables(0).Rows(i)("LineNum"), ds.Tables(0).Rows(i)("Comments"), ds.Tables(0).Rows(i)("FromWhsCod"), ds.Tables(0).Rows(i)("WhsCode"))
                     End If
                 End If
             End If
