@@ -56,9 +56,9 @@ Partial Public Class Service1
         Dim DSJSON As New DataSet
         Dim DTJSON As New DataTable
         Dim jsonstring As String
-        Dim SqlCommand As String
+        Dim sqlstr As String
 
-        SqlCommand = "INSERT INTO ARINMN (NO_CIA,
+        sqlstr = "INSERT INTO ARINMN (NO_CIA,
                                                     CENTRO,
                                                     TIPO_DOC,
                                                     ANO,
@@ -144,7 +144,7 @@ Partial Public Class Service1
         Try
             Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
-            Dim cmd As New OracleCommand(SqlCommand, conn)
+            Dim cmd As New OracleCommand(sqlstr, conn)
             For i As Integer = 0 To Valores.Length - 1
                 cmd.Parameters.AddWithValue("p" & i, If(CObj(Valores(i)), DBNull.Value))
             Next
@@ -197,9 +197,9 @@ Partial Public Class Service1
         Dim DSJSON As New DataSet
         Dim DTJSON As New DataTable
         Dim jsonstring As String
-        Dim SqlCommand As String
+        Dim sqlstr As String
 
-        SqlCommand = "INSERT INTO ARINMEH (NO_CIA,
+        sqlstr = "INSERT INTO ARINMEH (NO_CIA,
                                                     CENTRO,
                                                     TIPO_DOC,
                                                     PERIODO,
@@ -266,7 +266,7 @@ Partial Public Class Service1
         Try
             Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
-            Dim cmd As New OracleCommand(SqlCommand, conn)
+            Dim cmd As New OracleCommand(sqlstr, conn)
             For i As Integer = 0 To Valores.Length - 1
                 cmd.Parameters.AddWithValue("p" & i, If(CObj(Valores(i)), DBNull.Value))
             Next
@@ -290,24 +290,24 @@ Partial Public Class Service1
         Dim DSJSON As New DataSet
         Dim DTJSON As New DataTable
         Dim jsonstring As String
-        Dim SqlCommand As String
+        Dim sqlstr As String
 
         Try
             Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
 
-            SqlCommand = "DELETE FROM PVFORMA_PAGO WHERE NO_TRANSA_CAJA = :NO_TRANSA_CAJA"
+            sqlstr = "DELETE FROM PVFORMA_PAGO WHERE NO_TRANSA_CAJA = :NO_TRANSA_CAJA"
 
-            Dim cmd As New OracleCommand(SqlCommand, conn)
+            Dim cmd As New OracleCommand(sqlstr, conn)
             cmd.Parameters.AddWithValue("NO_TRANSA_CAJA", If(CObj(NO_TRANSA_CAJA), DBNull.Value))
             Dim da As New OracleDataAdapter(cmd)
             Dim dr As OracleDataReader
             dr = cmd.ExecuteReader
 
 
-            SqlCommand = "DELETE FROM PVMOVIMIENTO_CAJA WHERE NO_TRANSA_CAJA = :NO_TRANSA_CAJA"
+            sqlstr = "DELETE FROM PVMOVIMIENTO_CAJA WHERE NO_TRANSA_CAJA = :NO_TRANSA_CAJA"
 
-            Dim cmd2 As New OracleCommand(SqlCommand, conn)
+            Dim cmd2 As New OracleCommand(sqlstr, conn)
             cmd2.Parameters.AddWithValue("NO_TRANSA_CAJA", If(CObj(NO_TRANSA_CAJA), DBNull.Value))
             Dim da2 As New OracleDataAdapter(cmd2)
             Dim dr2 As OracleDataReader
@@ -330,24 +330,24 @@ Partial Public Class Service1
         Dim DSJSON As New DataSet
         Dim DTJSON As New DataTable
         Dim jsonstring As String
-        Dim SqlCommand As String
+        Dim sqlstr As String
 
         Try
             Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
 
-            SqlCommand = "DELETE FROM PVHLINEAS_MOVIMIENTO WHERE NO_TRANSA_MOV = :NO_TRANSA_MOV"
+            sqlstr = "DELETE FROM PVHLINEAS_MOVIMIENTO WHERE NO_TRANSA_MOV = :NO_TRANSA_MOV"
 
-            Dim cmd As New OracleCommand(SqlCommand, conn)
+            Dim cmd As New OracleCommand(sqlstr, conn)
             cmd.Parameters.AddWithValue("NO_TRANSA_MOV", If(CObj(NO_TRANSA_MOV), DBNull.Value))
             Dim da As New OracleDataAdapter(cmd)
             Dim dr As OracleDataReader
             dr = cmd.ExecuteReader
 
 
-            SqlCommand = "DELETE FROM PVHENCABEZADO_MOVIMIENTOS WHERE NO_TRANSA_MOV = :NO_TRANSA_MOV"
+            sqlstr = "DELETE FROM PVHENCABEZADO_MOVIMIENTOS WHERE NO_TRANSA_MOV = :NO_TRANSA_MOV"
 
-            Dim cmd2 As New OracleCommand(SqlCommand, conn)
+            Dim cmd2 As New OracleCommand(sqlstr, conn)
             cmd2.Parameters.AddWithValue("NO_TRANSA_MOV", If(CObj(NO_TRANSA_MOV), DBNull.Value))
             Dim da2 As New OracleDataAdapter(cmd2)
             Dim dr2 As OracleDataReader
@@ -370,15 +370,15 @@ Partial Public Class Service1
         Dim DSJSON As New DataSet
         Dim DTJSON As New DataTable
         Dim jsonstring As String
-        Dim SqlCommand As String
+        Dim sqlstr As String
 
         Try
             Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
 
-            SqlCommand = "UPDATE PVHENCABEZADO_MOVIMIENTOS set ERRORINTEGRACIONAF=:ESTATUS WHERE NO_TRANSA_MOV = :NO_TRANSA_MOV"
+            sqlstr = "UPDATE PVHENCABEZADO_MOVIMIENTOS set ERRORINTEGRACIONAF=:ESTATUS WHERE NO_TRANSA_MOV = :NO_TRANSA_MOV"
 
-            Dim cmd As New OracleCommand(SqlCommand, conn)
+            Dim cmd As New OracleCommand(sqlstr, conn)
             cmd.Parameters.AddWithValue("ESTATUS", CStr(ESTATUS))
             cmd.Parameters.AddWithValue("NO_TRANSA_MOV", If(CObj(NO_TRANSA_MOV), DBNull.Value))
             Dim da As New OracleDataAdapter(cmd)
@@ -402,15 +402,15 @@ Partial Public Class Service1
         Dim DSJSON As New DataSet
         Dim DTJSON As New DataTable
         Dim jsonstring As String
-        Dim SqlCommand As String
+        Dim sqlstr As String
         Dim DATASET_COMPANIA As New DataSet
 
-        SqlCommand = "select NO_TRANSA_MOV FROM PVHENCABEZADO_MOVIMIENTOS WHERE NO_TRANSA_MOV = :NO_TRANSA_MOV"
+        sqlstr = "select NO_TRANSA_MOV FROM PVHENCABEZADO_MOVIMIENTOS WHERE NO_TRANSA_MOV = :NO_TRANSA_MOV"
 
         Try
             Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
-            Dim cmd As New OracleCommand(SqlCommand, conn)
+            Dim cmd As New OracleCommand(sqlstr, conn)
             cmd.Parameters.AddWithValue("NO_TRANSA_MOV", If(CObj(NO_TRANSA_MOV), DBNull.Value))
             Dim da As New OracleDataAdapter(cmd)
             Dim dr As OracleDataReader
@@ -447,9 +447,9 @@ Partial Public Class Service1
         Dim DSJSON As New DataSet
         Dim DTJSON As New DataTable
         Dim jsonstring As String
-        Dim SqlCommand As String
+        Dim sqlstr As String
 
-        SqlCommand = "INSERT INTO PVRESUMEN_FORMA_PAGO (NO_CIA,
+        sqlstr = "INSERT INTO PVRESUMEN_FORMA_PAGO (NO_CIA,
                                                                 CENTROD,
                                                                 CENTROF,
                                                                 FECHA,
@@ -476,7 +476,7 @@ Partial Public Class Service1
         Try
             Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
-            Dim cmd As New OracleCommand(SqlCommand, conn)
+            Dim cmd As New OracleCommand(sqlstr, conn)
             For i As Integer = 0 To Valores.Length - 1
                 cmd.Parameters.AddWithValue("p" & i, If(CObj(Valores(i)), DBNull.Value))
             Next
@@ -529,9 +529,9 @@ Partial Public Class Service1
         Dim DSJSON As New DataSet
         Dim DTJSON As New DataTable
         Dim jsonstring As String
-        Dim SqlCommand As String
+        Dim sqlstr As String
 
-        SqlCommand = "INSERT INTO PVMOVIMIENTO_CAJA (NO_CIA,
+        sqlstr = "INSERT INTO PVMOVIMIENTO_CAJA (NO_CIA,
                                                         NO_TRANSA_CAJA,
                                                         INGRESO_EGRESO,
                                                         TIPO_MOV_ORIGEN,
@@ -598,7 +598,7 @@ Partial Public Class Service1
         Try
             Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
-            Dim cmd As New OracleCommand(SqlCommand, conn)
+            Dim cmd As New OracleCommand(sqlstr, conn)
             For i As Integer = 0 To Valores.Length - 1
                 cmd.Parameters.AddWithValue("p" & i, If(CObj(Valores(i)), DBNull.Value))
             Next
@@ -637,9 +637,9 @@ Partial Public Class Service1
         Dim DSJSON As New DataSet
         Dim DTJSON As New DataTable
         Dim jsonstring As String
-        Dim SqlCommand As String
+        Dim sqlstr As String
 
-        SqlCommand = "INSERT INTO PVFORMA_PAGO (NO_CIA,
+        sqlstr = "INSERT INTO PVFORMA_PAGO (NO_CIA,
                                                         NO_TRANSA_CAJA,
                                                         FORMA_PAGO,
                                                         MONEDA,
@@ -677,7 +677,7 @@ Partial Public Class Service1
         Try
             Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
-            Dim cmd As New OracleCommand(SqlCommand, conn)
+            Dim cmd As New OracleCommand(sqlstr, conn)
             For i As Integer = 0 To Valores.Length - 1
                 cmd.Parameters.AddWithValue("p" & i, If(CObj(Valores(i)), DBNull.Value))
             Next
@@ -733,9 +733,9 @@ Partial Public Class Service1
         Dim DSJSON As New DataSet
         Dim DTJSON As New DataTable
         Dim jsonstring As String
-        Dim SqlCommand As String
+        Dim sqlstr As String
 
-        SqlCommand = "INSERT INTO PVHLINEAS_MOVIMIENTO (NO_CIA,
+        sqlstr = "INSERT INTO PVHLINEAS_MOVIMIENTO (NO_CIA,
                                                         NO_TRANSA_MOV,
                                                         LINEA,
                                                         NO_ARTI,
@@ -807,7 +807,7 @@ Partial Public Class Service1
         Try
             Using conn As New OracleConnection(KLKPOS_ConnectionString_ORACLE)
             conn.Open()
-            Dim cmd As New OracleCommand(SqlCommand, conn)
+            Dim cmd As New OracleCommand(sqlstr, conn)
             For i As Integer = 0 To Valores.Length - 1
                 cmd.Parameters.AddWithValue("p" & i, If(CObj(Valores(i)), DBNull.Value))
             Next
