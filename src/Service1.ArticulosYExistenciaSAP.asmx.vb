@@ -117,12 +117,12 @@ Partial Public Class Service1
 
                             If IsRedondearMonto(MontoConIVA) Then
                                 MontoConIVA = Picardecimales(MontoConIVA, 2)
-                                MontoConIVA = MontoConIVA + CDec(0.01)
+                                MontoConIVA = MontoConIVA + 0.01D
                             End If
                             MontoConIVA = Picardecimales(MontoConIVA, 2)
 
                             MontoSINIVA = CDec(MontoConIVA / (1 + (Replace(Datos.Tables(0).Rows(item).Item("PorcImpueto"), ".", ",") / 100)))
-                            Precio = CDec(MontoSINIVA * TasaDolar)
+                            Precio = MontoSINIVA * TasaDolar
                             sqlcmd1.Parameters.Add("@Precio", SqlDbType.Decimal).Value = Precio
                             sqlcmd1.Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = MontoSINIVA
                             sqlcmd1.Parameters.Add("@FechaCreacion", SqlDbType.Date).Value = Date.Today()
