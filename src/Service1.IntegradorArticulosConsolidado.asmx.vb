@@ -104,7 +104,7 @@ Partial Public Class Service1
 
                             'si para la sucursal la moneda en la cual esta el sap es dolar vamos a ponerlo en precio 
                             PrecioDolar = (Replace(Datos.Tables(0).Rows(i).Item("Price"), ".", ","))
-                            PrecioBS = FormatNumber(CDbl(Replace(Datos.Tables(0).Rows(i).Item("Price"), ".", ",")) * CDec(TasaCambiaria), 2)
+                            PrecioBS = FormatNumber(CDbl(Replace(Datos.Tables(0).Rows(i).Item("Price"), ".", ",")) * TasaCambiaria, 2)
 
 
 
@@ -112,7 +112,7 @@ Partial Public Class Service1
 
                             If IsRedondearMonto(Monto) Then
                                 Monto = Picardecimales(Monto, 2)
-                                Monto = Monto + CDec(0.01)
+                                Monto = Monto + 0.01D
                             End If
 
                             'Aplicamos los dos decimales
@@ -125,7 +125,7 @@ Partial Public Class Service1
 
                             If CodListaPrecio = DatosParametrizacion.Tables(0).Rows(0).Item("CodListaBs") Then
                                 .Parameters.Add("@Precio", SqlDbType.Decimal).Value = Replace(Datos.Tables(0).Rows(i).Item("Price"), ".", ",")
-                                .Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = FormatNumber(CDbl(Replace(Datos.Tables(0).Rows(i).Item("Price"), ".", ",")) / CDec(TasaCambiaria), 2)
+                                .Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = FormatNumber(CDbl(Replace(Datos.Tables(0).Rows(i).Item("Price"), ".", ",")) / TasaCambiaria, 2)
 
                             Else
                                 .Parameters.Add("@Precio", SqlDbType.Decimal).Value = PrecioBS
