@@ -22,8 +22,8 @@ Partial Public Class Service1
         Dim dbconnectionPOS As New SqlConnection(POS_ConnectionString)
         Dim dbcommandPOS As New SqlCommand
         Dim pedidodbcommand As New SqlCommand
-        Dim pedidodataadapter As New SqlDataAdapter()
-        Dim PedidodataSet As New DataSet()
+        Dim daCombo As New SqlDataAdapter()
+        Dim dsCombo As New DataSet()
         Dim ParametrizacionDataset As New DataSet
 
         'Conectar a la base de Datos
@@ -289,8 +289,8 @@ Partial Public Class Service1
         Dim POS_ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
         Dim dbconnectionPOS As New SqlConnection(POS_ConnectionString)
         Dim dbcommandPOS As New SqlCommand
-        Dim pedidodataadapter As New SqlDataAdapter()
-        Dim PedidodataSet As New DataSet()
+        Dim daCombo As New SqlDataAdapter()
+        Dim dsCombo As New DataSet()
 
         'Conectar a la base de Datos
         dbcommandPOS.Connection = dbconnectionPOS
@@ -299,12 +299,12 @@ Partial Public Class Service1
         dbcommandPOS.Parameters.Add("@Codigo", SqlDbType.NVarChar).Value = Codigo
 
 
-        pedidodataadapter.SelectCommand = dbcommandPOS
-        pedidodataadapter.Fill(PedidodataSet)
+        daCombo.SelectCommand = dbcommandPOS
+        daCombo.Fill(dsCombo)
         dbcommandPOS.Connection.Close()
         dbcommandPOS.Connection.Dispose()
 
-        Return PedidodataSet
+        Return dsCombo
     End Function
 
     <WebMethod(Description:="recibe el codigo para devolver la linea")>
@@ -313,8 +313,8 @@ Partial Public Class Service1
         Dim POS_ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
         Dim dbconnectionPOS As New SqlConnection(POS_ConnectionString)
         Dim dbcommandPOS As New SqlCommand
-        Dim pedidodataadapter As New SqlDataAdapter()
-        Dim PedidodataSet As New DataSet()
+        Dim daCombo As New SqlDataAdapter()
+        Dim dsCombo As New DataSet()
 
         'Conectar a la base de Datos
         dbcommandPOS.Connection = dbconnectionPOS
@@ -348,8 +348,8 @@ Partial Public Class Service1
         Dim POS_ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
         Dim dbconnectionPOS As New SqlConnection(POS_ConnectionString)
         Dim dbcommandPOS As New SqlCommand
-        Dim pedidodataadapter As New SqlDataAdapter()
-        Dim PedidodataSet As New DataSet()
+        Dim daCombo As New SqlDataAdapter()
+        Dim dsCombo As New DataSet()
 
         'Conectar a la base de Datos
         dbcommandPOS.Connection = dbconnectionPOS
@@ -358,12 +358,12 @@ Partial Public Class Service1
         dbcommandPOS.Parameters.Add("@Codigo", SqlDbType.NVarChar).Value = Codigo
 
 
-        pedidodataadapter.SelectCommand = dbcommandPOS
-        pedidodataadapter.Fill(PedidodataSet)
+        daCombo.SelectCommand = dbcommandPOS
+        daCombo.Fill(dsCombo)
         dbcommandPOS.Connection.Close()
         dbcommandPOS.Connection.Dispose()
 
-        Return PedidodataSet
+        Return dsCombo
     End Function
     <WebMethod(Description:="Devuelve DataSet con Proximo Numero del maestro de formas de pago")>
     Public Function GetNextComboNumber() As String
