@@ -400,7 +400,7 @@ Partial Public Class Service1
     Public Function GetFacturaImpresion() As DataSet
         Dim cnConexion As New SqlConnection
         Dim cmConsulta As New SqlCommand
-        Dim adacliente As New SqlDataAdapter
+        Dim ada As New SqlDataAdapter
         Dim ds As New DataSet
 
         cnConexion.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -409,8 +409,8 @@ Partial Public Class Service1
         ' No parameter is sent, so the procedure alone decides which invoices come back.
         cmConsulta.CommandText = "NORVALOR_FACTURA_IMPRESION_Despacho"
         cmConsulta.CommandType = CommandType.StoredProcedure
-        adacliente.SelectCommand = cmConsulta
-        adacliente.Fill(ds)
+        ada.SelectCommand = cmConsulta
+        ada.Fill(ds)
 
         cmConsulta.Connection.Close()
         cmConsulta.Connection.Dispose()
@@ -507,7 +507,7 @@ Partial Public Class Service1
     Public Function GetNCImpresion() As DataSet
         Dim cnConexion As New SqlConnection
         Dim cmConsulta As New SqlCommand
-        Dim adacliente As New SqlDataAdapter
+        Dim ada As New SqlDataAdapter
         Dim ds As New DataSet
 
         cnConexion.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -516,8 +516,8 @@ Partial Public Class Service1
         ' No parameter is sent, so the procedure alone decides which credit notes come back.
         cmConsulta.CommandText = "NORVALOR_NC_IMPRESION_Despacho"
         cmConsulta.CommandType = CommandType.StoredProcedure
-        adacliente.SelectCommand = cmConsulta
-        adacliente.Fill(ds)
+        ada.SelectCommand = cmConsulta
+        ada.Fill(ds)
 
         cmConsulta.Connection.Close()
         cmConsulta.Connection.Dispose()
