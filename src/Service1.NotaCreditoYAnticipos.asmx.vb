@@ -313,7 +313,7 @@ Partial Public Class Service1
         Dim cn As SqlConnection = New SqlConnection
         Dim cm As SqlCommand = New SqlCommand
         Dim da As SqlDataAdapter = New SqlDataAdapter
-        Dim dsNotaEntrega As DataSet = New DataSet
+        Dim dsAnticipo As DataSet = New DataSet
         Dim Correlativo As String
 
         cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -322,12 +322,12 @@ Partial Public Class Service1
         cm.CommandType = CommandType.StoredProcedure
         cm.Parameters.Add("@CodCaja", SqlDbType.NVarChar).Value = CodCaja
         da.SelectCommand = cm
-        da.Fill(dsNotaEntrega)
+        da.Fill(dsAnticipo)
 
-        If IsDBNull(dsNotaEntrega.Tables(0).Rows(0).Item(0)) Then
+        If IsDBNull(dsAnticipo.Tables(0).Rows(0).Item(0)) Then
             Correlativo = "AC-00000001"
         Else
-            Correlativo = dsNotaEntrega.Tables(0).Rows(0).Item(0)
+            Correlativo = dsAnticipo.Tables(0).Rows(0).Item(0)
         End If
 
         Return Correlativo
