@@ -46,7 +46,7 @@ Partial Public Class Service1
             Dim oracleCommand As New OracleClient.OracleCommand(sSQLCommit, conectOrcle)
             Dim TablaOracle As New OracleClient.OracleDataAdapter(oracleCommand)
 
-            Dim trasladosOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
+            Dim readerOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
 
             Return "SUCEFULL"
             End Using
@@ -82,7 +82,7 @@ Partial Public Class Service1
         ' one, raises to the caller instead of returning the exception text.
         Dim CodigoSucursal As Object = GetParametrizacionSelectAll.Tables(3).Rows(0)("CodigoSucursal")
         Dim CodigoSucursal2 As String = "01"
-        Dim sSQLUpdateTraslado As String = ""
+        Dim respuesta As String = ""
         ' Only {0} and {2} appear in the block. Argument 1 (NRODOCUMENTO) is passed but never
         ' substituted, because the document number goes in as the :nrodocumento bind variable. If
         ' the placeholders change, keep the argument order; {0} and {2} both take CodigoSucursal2,
@@ -131,24 +131,24 @@ Partial Public Class Service1
 
             If Not cmd.Parameters("line").Value Is DBNull.Value Then
 
-                sSQLUpdateTraslado = cmd.Parameters("line").Value.ToString
+                respuesta = cmd.Parameters("line").Value.ToString
                 ' The package function reports success with the text "0". Any other text is its
                 ' own message, returned wrapped with the branch and document values so the caller
                 ' can see which call failed.
-                If sSQLUpdateTraslado = "0" Then
-                    sSQLUpdateTraslado = ("SUCEFULL")
+                If respuesta = "0" Then
+                    respuesta = ("SUCEFULL")
                 Else
-                    sSQLUpdateTraslado = String.Format("Ha ocurrido un error actualizando el traslado ({0})('{1}','{2}','{3}')", sSQLUpdateTraslado, CodigoSucursal2, NRODOCUMENTO, CodigoSucursal2)
+                    respuesta = String.Format("Ha ocurrido un error actualizando el traslado ({0})('{1}','{2}','{3}')", respuesta, CodigoSucursal2, NRODOCUMENTO, CodigoSucursal2)
                 End If
 
             Else
                 ' Reached when nothing readable was put into the buffer, for example when the
                 ' function returned null.
-                sSQLUpdateTraslado = ("No se ha obtenido respuesta del paquete")
+                respuesta = ("No se ha obtenido respuesta del paquete")
             End If
 
 
-            ' The text COMMITORACLE returns is not checked; only sSQLUpdateTraslado reaches the
+            ' The text COMMITORACLE returns is not checked; only respuesta reaches the
             ' caller.
             COMMITORACLE()
 
@@ -158,7 +158,7 @@ Partial Public Class Service1
 
             COMMITORACLE()
 
-            Return sSQLUpdateTraslado
+            Return respuesta
             End Using
 
 
@@ -356,9 +356,9 @@ Partial Public Class Service1
             oracleCommand.Parameters.AddWithValue("codarticulo", If(String.IsNullOrEmpty(CodArticulo), CObj(DBNull.Value), CodArticulo))
             Dim TablaOracle As New OracleClient.OracleDataAdapter(oracleCommand)
 
-            Dim trasladosOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
+            Dim readerOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
 
-            Tabla_Resultado.Load(trasladosOracle)
+            Tabla_Resultado.Load(readerOracle)
 
             Tabla_Resultado.TableName = "TABLA"
 
@@ -425,9 +425,9 @@ Partial Public Class Service1
             Dim oracleCommand As New OracleClient.OracleCommand(ssql, conectOrcle)
             Dim TablaOracle As New OracleClient.OracleDataAdapter(oracleCommand)
 
-            Dim trasladosOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
+            Dim readerOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
 
-            Tabla_Resultado.Load(trasladosOracle)
+            Tabla_Resultado.Load(readerOracle)
 
             Tabla_Resultado.TableName = "TABLA"
 
@@ -474,9 +474,9 @@ Partial Public Class Service1
             Dim oracleCommand As New OracleClient.OracleCommand(ssql, conectOrcle)
             Dim TablaOracle As New OracleClient.OracleDataAdapter(oracleCommand)
 
-            Dim trasladosOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
+            Dim readerOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
 
-            Tabla_Resultado.Load(trasladosOracle)
+            Tabla_Resultado.Load(readerOracle)
 
             Tabla_Resultado.TableName = "TABLA"
 
@@ -525,9 +525,9 @@ Partial Public Class Service1
             Dim oracleCommand As New OracleClient.OracleCommand(ssql, conectOrcle)
             Dim TablaOracle As New OracleClient.OracleDataAdapter(oracleCommand)
 
-            Dim trasladosOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
+            Dim readerOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
 
-            Resultado.Load(trasladosOracle)
+            Resultado.Load(readerOracle)
 
             Resultado.TableName = "TABLA"
 
@@ -572,9 +572,9 @@ Partial Public Class Service1
             oracleCommand.Parameters.AddWithValue("almacen", If(String.IsNullOrEmpty(almacen), CObj(DBNull.Value), almacen))
             Dim TablaOracle As New OracleClient.OracleDataAdapter(oracleCommand)
 
-            Dim trasladosOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
+            Dim readerOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
 
-            Tabla_Resultado.Load(trasladosOracle)
+            Tabla_Resultado.Load(readerOracle)
 
             Tabla_Resultado.TableName = "TABLA"
 
@@ -618,9 +618,9 @@ Partial Public Class Service1
             Dim oracleCommand As New OracleClient.OracleCommand(ssql, conectOrcle)
             Dim TablaOracle As New OracleClient.OracleDataAdapter(oracleCommand)
 
-            Dim trasladosOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
+            Dim readerOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
 
-            Tabla_Resultado.Load(trasladosOracle)
+            Tabla_Resultado.Load(readerOracle)
 
             Tabla_Resultado.TableName = "TABLA"
 
@@ -665,9 +665,9 @@ Partial Public Class Service1
             Dim oracleCommand As New OracleClient.OracleCommand(ssql, conectOrcle)
             Dim TablaOracle As New OracleClient.OracleDataAdapter(oracleCommand)
 
-            Dim trasladosOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
+            Dim readerOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
 
-            Tabla_Resultado.Load(trasladosOracle)
+            Tabla_Resultado.Load(readerOracle)
 
             Tabla_Resultado.TableName = "TABLA"
 
@@ -712,9 +712,9 @@ Partial Public Class Service1
             Dim oracleCommand As New OracleClient.OracleCommand(ssql, conectOrcle)
             Dim TablaOracle As New OracleClient.OracleDataAdapter(oracleCommand)
 
-            Dim trasladosOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
+            Dim readerOracle As OracleClient.OracleDataReader = oracleCommand.ExecuteReader()
 
-            Tabla_Resultado.Load(trasladosOracle)
+            Tabla_Resultado.Load(readerOracle)
 
             Tabla_Resultado.TableName = "TABLA"
 
