@@ -38,134 +38,134 @@ Partial Public Class Service1
         Dim Query As String
 
 
-        Dim DBSap As New SqlConnection
-        Dim SapCmd As New SqlCommand
-        Dim SapAdapter As New SqlDataAdapter
+        Dim DBBackOffice As New SqlConnection
+        Dim BackOfficeCmd As New SqlCommand
+        Dim BackOfficeAdapter As New SqlDataAdapter
 
-        DBSap.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
-        SapCmd.Connection = DBSap
+        DBBackOffice.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
+        BackOfficeCmd.Connection = DBBackOffice
 
         DBNorvalorBackOffice.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
-        SqlCmd.Connection = DBSap
+        SqlCmd.Connection = DBBackOffice
 
-        SapCmd.CommandText = "NORVALOR_POS_GetAlmacenParametrizacionAll"
-        SapCmd.CommandType = CommandType.StoredProcedure
+        BackOfficeCmd.CommandText = "NORVALOR_POS_GetAlmacenParametrizacionAll"
+        BackOfficeCmd.CommandType = CommandType.StoredProcedure
 
-        SapAdapter.SelectCommand = SapCmd
-        SapAdapter.Fill(Ds)
+        BackOfficeAdapter.SelectCommand = BackOfficeCmd
+        BackOfficeAdapter.Fill(Ds)
 
 
         Query = ""
 
         If Datos.Tables.Count > 0 Then
 
-            SapCmd.Connection.Open()
+            BackOfficeCmd.Connection.Open()
             Try
                 Dim indice As Integer
                 For indice = 0 To Datos.Tables(0).Rows.Count - 1 Step 1
 
-                    SapCmd.Parameters.Clear()
-                    SapCmd.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("NO_ARTI")
-                    SapCmd.Parameters.Add("@NomArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("DESCRIPCION")
-                    SapCmd.Parameters.Add("@GrpArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("GRUPO")
-                    SapCmd.Parameters.Add("@ListaPrecio", SqlDbType.NVarChar).Value = "01"
+                    BackOfficeCmd.Parameters.Clear()
+                    BackOfficeCmd.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("NO_ARTI")
+                    BackOfficeCmd.Parameters.Add("@NomArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("DESCRIPCION")
+                    BackOfficeCmd.Parameters.Add("@GrpArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("GRUPO")
+                    BackOfficeCmd.Parameters.Add("@ListaPrecio", SqlDbType.NVarChar).Value = "01"
                     If Datos.Tables(0).Rows(indice)("UPC") = "0" Or Datos.Tables(0).Rows(indice)("UPC") = "" Then
-                        SapCmd.Parameters.Add("@CodBarra", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("NO_ARTI")
+                        BackOfficeCmd.Parameters.Add("@CodBarra", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("NO_ARTI")
                     Else
-                        SapCmd.Parameters.Add("@CodBarra", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("UPC")
+                        BackOfficeCmd.Parameters.Add("@CodBarra", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("UPC")
                     End If
 
-                    SapCmd.Parameters.Add("@CodigoAlmacenDefault", SqlDbType.NVarChar).Value = GetParametrizacionSelectAll.Tables(1).Rows(0)("CodigoAlmacen")
+                    BackOfficeCmd.Parameters.Add("@CodigoAlmacenDefault", SqlDbType.NVarChar).Value = GetParametrizacionSelectAll.Tables(1).Rows(0)("CodigoAlmacen")
 
                     If Datos.Tables(0).Rows(indice)("UPC") = "0" Or Datos.Tables(0).Rows(indice)("UPC") = "" Then
-                        SapCmd.Parameters.Add("@Existencia", SqlDbType.Decimal).Value = 1
+                        BackOfficeCmd.Parameters.Add("@Existencia", SqlDbType.Decimal).Value = 1
                     Else
-                        SapCmd.Parameters.Add("@Existencia", SqlDbType.Decimal).Value = 0
+                        BackOfficeCmd.Parameters.Add("@Existencia", SqlDbType.Decimal).Value = 0
                     End If
-                    SapCmd.Parameters.Add("@Estatus", SqlDbType.Bit).Value = False
+                    BackOfficeCmd.Parameters.Add("@Estatus", SqlDbType.Bit).Value = False
                     Dim Precio As Decimal
                     DatosIVA = GetImpuestoPos()
 
                     If Datos.Tables(0).Rows(indice)("APLICA_IMPUESTO") = "G" Then
                         Precio = FormatNumber(Replace(Datos.Tables(0).Rows(indice)("PRECIO"), ".", ",") / FormatNumber(((CDec(DatosIVA.Tables(0).Rows(0)(0)) / 100) + 1), 2), 2)
 
-                        SapCmd.Parameters.Add("@Impuesto", SqlDbType.NVarChar).Value = "IVA"
-                        SapCmd.Parameters.Add("@Exento", SqlDbType.Bit).Value = False
+                        BackOfficeCmd.Parameters.Add("@Impuesto", SqlDbType.NVarChar).Value = "IVA"
+                        BackOfficeCmd.Parameters.Add("@Exento", SqlDbType.Bit).Value = False
                     Else
                         Precio = Replace(Datos.Tables(0).Rows(indice)("PRECIO"), ".", ",")
-                        SapCmd.Parameters.Add("@Impuesto", SqlDbType.NVarChar).Value = "IVA_EXE"
-                        SapCmd.Parameters.Add("@Exento", SqlDbType.Bit).Value = True
+                        BackOfficeCmd.Parameters.Add("@Impuesto", SqlDbType.NVarChar).Value = "IVA_EXE"
+                        BackOfficeCmd.Parameters.Add("@Exento", SqlDbType.Bit).Value = True
                     End If
 
-                    SapCmd.Parameters.Add("@UMVenta", SqlDbType.NVarChar).Value = "PZA"
-                    SapCmd.Parameters.Add("@FactorUM", SqlDbType.Decimal).Value = "1"
-                    SapCmd.Parameters.Add("@Pesable", SqlDbType.NVarChar).Value = "NO"
-                    SapCmd.Parameters.Add("@TIPO_DIST", SqlDbType.Int).Value = 1
-                    SapCmd.Parameters.Add("@CANTVENT_AUT", SqlDbType.Int).Value = 0
-                    SapCmd.Parameters.Add("@Precio", SqlDbType.Decimal).Value = Precio * TasaDolar
-                    SapCmd.Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = Precio
-                    SapCmd.Parameters.Add("@FechaCreacion", SqlDbType.Date).Value = Date.Today
-                    SapCmd.Parameters.Add("@FechaModificacion", SqlDbType.Date).Value = Date.Today
-                    SapCmd.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = "ADMIN"
-                    SapCmd.Parameters.Add("@NomGrpArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("Clase")
+                    BackOfficeCmd.Parameters.Add("@UMVenta", SqlDbType.NVarChar).Value = "PZA"
+                    BackOfficeCmd.Parameters.Add("@FactorUM", SqlDbType.Decimal).Value = "1"
+                    BackOfficeCmd.Parameters.Add("@Pesable", SqlDbType.NVarChar).Value = "NO"
+                    BackOfficeCmd.Parameters.Add("@TIPO_DIST", SqlDbType.Int).Value = 1
+                    BackOfficeCmd.Parameters.Add("@CANTVENT_AUT", SqlDbType.Int).Value = 0
+                    BackOfficeCmd.Parameters.Add("@Precio", SqlDbType.Decimal).Value = Precio * TasaDolar
+                    BackOfficeCmd.Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = Precio
+                    BackOfficeCmd.Parameters.Add("@FechaCreacion", SqlDbType.Date).Value = Date.Today
+                    BackOfficeCmd.Parameters.Add("@FechaModificacion", SqlDbType.Date).Value = Date.Today
+                    BackOfficeCmd.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = "ADMIN"
+                    BackOfficeCmd.Parameters.Add("@NomGrpArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("Clase")
 
-                    SapCmd.Parameters.Add("@PorcDescAuto", SqlDbType.NVarChar).Value = 0
-                    SapCmd.Parameters.Add("@ArtInv", SqlDbType.Bit).Value = True
-                    SapCmd.Parameters.Add("@ArtVent", SqlDbType.Bit).Value = True
-                    SapCmd.Parameters.Add("@ArtCompra", SqlDbType.Bit).Value = True
-                    SapCmd.Parameters.Add("@Bloqueado", SqlDbType.Bit).Value = False
-                    SapCmd.Parameters.Add("@Cod_Clase", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("Clase")
-                    SapCmd.Parameters.Add("@Cod_Categoria", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("Categoria")
-                    SapCmd.Parameters.Add("@Categoria", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("Categoria")
-                    SapCmd.Parameters.Add("@NomCategoria", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("Categoria")
-                    SapCmd.Parameters.Add("@Tipo", SqlDbType.NVarChar).Value = "N/A"
-                    SapCmd.Parameters.Add("@NomTipo", SqlDbType.NVarChar).Value = "N/A"
-                    SapCmd.Parameters.Add("@Composicion", SqlDbType.NVarChar).Value = "N/A"
-                    SapCmd.Parameters.Add("@NomComposicion", SqlDbType.NVarChar).Value = "N/A"
-                    SapCmd.Parameters.Add("@FormGeom", SqlDbType.NVarChar).Value = "N/A"
-                    SapCmd.Parameters.Add("@NomFormGeom", SqlDbType.NVarChar).Value = "N/A"
-                    SapCmd.Parameters.Add("@Textura", SqlDbType.NVarChar).Value = "N/A"
-                    SapCmd.Parameters.Add("@NomTextura", SqlDbType.NVarChar).Value = "N/A"
-                    SapCmd.Parameters.Add("@DescAdicional", SqlDbType.NVarChar).Value = "N/A"
-                    SapCmd.Parameters.Add("@Color", SqlDbType.NVarChar).Value = "N/A"
-                    SapCmd.Parameters.Add("@NomColor", SqlDbType.NVarChar).Value = "N/A"
-                    SapCmd.Parameters.Add("@Medida", SqlDbType.NVarChar).Value = "N/A"
-                    SapCmd.Parameters.Add("@UndMedida", SqlDbType.NVarChar).Value = "UNIDAD"
-                    SapCmd.Parameters.Add("@CBM", SqlDbType.NVarChar).Value = "N/A"
-                    SapCmd.Parameters.Add("@Disponible", SqlDbType.Bit).Value = True
-                    SapCmd.Parameters.Add("@Serial", SqlDbType.NVarChar).Value = "NO"
-                    SapCmd.Parameters.Add("@HasIMEI", SqlDbType.Bit).Value = False
-                    SapCmd.Parameters.Add("@IdSubgrupo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("Categoria")
-                    SapCmd.Parameters.Add("@Subgrupo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("Categoria")
-                    SapCmd.Parameters.Add("@Departamento", SqlDbType.NVarChar).Value = "N/A"
-                    SapCmd.Parameters.Add("@Marca", SqlDbType.NVarChar).Value = "N/A"
-                    SapCmd.Parameters.Add("@NomMarca", SqlDbType.NVarChar).Value = "N/A"
-                    SapCmd.Parameters.Add("@Perecedero", SqlDbType.Bit).Value = False
-                    SapCmd.Parameters.Add("@Lote", SqlDbType.NVarChar).Value = ""
-                    SapCmd.Parameters.Add("@FechaExpiracion", SqlDbType.Date).Value = Date.Today
-                    SapCmd.Parameters.Add("@CostoUSD", SqlDbType.Decimal).Value = 0
-                    SapCmd.Parameters.Add("@CostoBs", SqlDbType.Decimal).Value = 0
-                    SapCmd.Parameters.Add("@AlicuotaTransporte", SqlDbType.Decimal).Value = 0
-                    SapCmd.Parameters.Add("@AlicuotaImpuesto", SqlDbType.Decimal).Value = 0
-                    SapCmd.Parameters.Add("@AlicuotaOtros", SqlDbType.Decimal).Value = 0
-                    SapCmd.Parameters.Add("@CostoUnitarioTotalBs", SqlDbType.Decimal).Value = 0
-                    SapCmd.Parameters.Add("@CostoUnitarioTotalOM", SqlDbType.Decimal).Value = 0
-                    SapCmd.Parameters.Add("@IDGrpUndMedida", SqlDbType.NVarChar).Value = "DEFAULT"
-                    SapCmd.Parameters.Add("@UMCompra", SqlDbType.NVarChar).Value = "PZA"
-                    SapCmd.Parameters.Add("@FactorUMCompra", SqlDbType.Decimal).Value = 1
-                    SapCmd.Parameters.Add("@CodMoneda", SqlDbType.NVarChar).Value = "USD"
-                    SapCmd.CommandText = "NORVALOR_POS_InsertOrUpdateArticulosOracle"
-                    SapCmd.CommandType = CommandType.StoredProcedure
-                    SapCmd.ExecuteNonQuery()
+                    BackOfficeCmd.Parameters.Add("@PorcDescAuto", SqlDbType.NVarChar).Value = 0
+                    BackOfficeCmd.Parameters.Add("@ArtInv", SqlDbType.Bit).Value = True
+                    BackOfficeCmd.Parameters.Add("@ArtVent", SqlDbType.Bit).Value = True
+                    BackOfficeCmd.Parameters.Add("@ArtCompra", SqlDbType.Bit).Value = True
+                    BackOfficeCmd.Parameters.Add("@Bloqueado", SqlDbType.Bit).Value = False
+                    BackOfficeCmd.Parameters.Add("@Cod_Clase", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("Clase")
+                    BackOfficeCmd.Parameters.Add("@Cod_Categoria", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("Categoria")
+                    BackOfficeCmd.Parameters.Add("@Categoria", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("Categoria")
+                    BackOfficeCmd.Parameters.Add("@NomCategoria", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("Categoria")
+                    BackOfficeCmd.Parameters.Add("@Tipo", SqlDbType.NVarChar).Value = "N/A"
+                    BackOfficeCmd.Parameters.Add("@NomTipo", SqlDbType.NVarChar).Value = "N/A"
+                    BackOfficeCmd.Parameters.Add("@Composicion", SqlDbType.NVarChar).Value = "N/A"
+                    BackOfficeCmd.Parameters.Add("@NomComposicion", SqlDbType.NVarChar).Value = "N/A"
+                    BackOfficeCmd.Parameters.Add("@FormGeom", SqlDbType.NVarChar).Value = "N/A"
+                    BackOfficeCmd.Parameters.Add("@NomFormGeom", SqlDbType.NVarChar).Value = "N/A"
+                    BackOfficeCmd.Parameters.Add("@Textura", SqlDbType.NVarChar).Value = "N/A"
+                    BackOfficeCmd.Parameters.Add("@NomTextura", SqlDbType.NVarChar).Value = "N/A"
+                    BackOfficeCmd.Parameters.Add("@DescAdicional", SqlDbType.NVarChar).Value = "N/A"
+                    BackOfficeCmd.Parameters.Add("@Color", SqlDbType.NVarChar).Value = "N/A"
+                    BackOfficeCmd.Parameters.Add("@NomColor", SqlDbType.NVarChar).Value = "N/A"
+                    BackOfficeCmd.Parameters.Add("@Medida", SqlDbType.NVarChar).Value = "N/A"
+                    BackOfficeCmd.Parameters.Add("@UndMedida", SqlDbType.NVarChar).Value = "UNIDAD"
+                    BackOfficeCmd.Parameters.Add("@CBM", SqlDbType.NVarChar).Value = "N/A"
+                    BackOfficeCmd.Parameters.Add("@Disponible", SqlDbType.Bit).Value = True
+                    BackOfficeCmd.Parameters.Add("@Serial", SqlDbType.NVarChar).Value = "NO"
+                    BackOfficeCmd.Parameters.Add("@HasIMEI", SqlDbType.Bit).Value = False
+                    BackOfficeCmd.Parameters.Add("@IdSubgrupo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("Categoria")
+                    BackOfficeCmd.Parameters.Add("@Subgrupo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("Categoria")
+                    BackOfficeCmd.Parameters.Add("@Departamento", SqlDbType.NVarChar).Value = "N/A"
+                    BackOfficeCmd.Parameters.Add("@Marca", SqlDbType.NVarChar).Value = "N/A"
+                    BackOfficeCmd.Parameters.Add("@NomMarca", SqlDbType.NVarChar).Value = "N/A"
+                    BackOfficeCmd.Parameters.Add("@Perecedero", SqlDbType.Bit).Value = False
+                    BackOfficeCmd.Parameters.Add("@Lote", SqlDbType.NVarChar).Value = ""
+                    BackOfficeCmd.Parameters.Add("@FechaExpiracion", SqlDbType.Date).Value = Date.Today
+                    BackOfficeCmd.Parameters.Add("@CostoUSD", SqlDbType.Decimal).Value = 0
+                    BackOfficeCmd.Parameters.Add("@CostoBs", SqlDbType.Decimal).Value = 0
+                    BackOfficeCmd.Parameters.Add("@AlicuotaTransporte", SqlDbType.Decimal).Value = 0
+                    BackOfficeCmd.Parameters.Add("@AlicuotaImpuesto", SqlDbType.Decimal).Value = 0
+                    BackOfficeCmd.Parameters.Add("@AlicuotaOtros", SqlDbType.Decimal).Value = 0
+                    BackOfficeCmd.Parameters.Add("@CostoUnitarioTotalBs", SqlDbType.Decimal).Value = 0
+                    BackOfficeCmd.Parameters.Add("@CostoUnitarioTotalOM", SqlDbType.Decimal).Value = 0
+                    BackOfficeCmd.Parameters.Add("@IDGrpUndMedida", SqlDbType.NVarChar).Value = "DEFAULT"
+                    BackOfficeCmd.Parameters.Add("@UMCompra", SqlDbType.NVarChar).Value = "PZA"
+                    BackOfficeCmd.Parameters.Add("@FactorUMCompra", SqlDbType.Decimal).Value = 1
+                    BackOfficeCmd.Parameters.Add("@CodMoneda", SqlDbType.NVarChar).Value = "USD"
+                    BackOfficeCmd.CommandText = "NORVALOR_POS_InsertOrUpdateArticulosOracle"
+                    BackOfficeCmd.CommandType = CommandType.StoredProcedure
+                    BackOfficeCmd.ExecuteNonQuery()
                 Next
 
-                SapCmd.Connection.Close()
-                SapCmd.Connection.Dispose()
+                BackOfficeCmd.Connection.Close()
+                BackOfficeCmd.Connection.Dispose()
                 Ds.Tables.Clear()
 
             Catch ex As Exception
-                SapCmd.Connection.Close()
-                SapCmd.Connection.Dispose()
+                BackOfficeCmd.Connection.Close()
+                BackOfficeCmd.Connection.Dispose()
                 Return "UNSUCCESSFULL" + ex.ToString
             End Try
         End If
@@ -282,21 +282,21 @@ Partial Public Class Service1
         Dim DS2 As New Data.DataSet
         Dim Query As String
 
-        Dim DBSap As New SqlConnection
-        Dim SapCmd As New SqlCommand
-        Dim SapAdapter As New SqlDataAdapter
+        Dim DBBackOffice As New SqlConnection
+        Dim BackOfficeCmd As New SqlCommand
+        Dim BackOfficeAdapter As New SqlDataAdapter
 
 
-        DBSap.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
-        SapCmd.Connection = DBSap
+        DBBackOffice.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
+        BackOfficeCmd.Connection = DBBackOffice
 
         DBNorvalorBackOffice.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
-        SqlCmd.Connection = DBSap
-        SapCmd.CommandText = "NORVALOR_POS_GetAlmacenParametrizacionAll"
-        SapCmd.CommandType = CommandType.StoredProcedure
+        SqlCmd.Connection = DBBackOffice
+        BackOfficeCmd.CommandText = "NORVALOR_POS_GetAlmacenParametrizacionAll"
+        BackOfficeCmd.CommandType = CommandType.StoredProcedure
 
-        SapAdapter.SelectCommand = SapCmd
-        SapAdapter.Fill(Ds)
+        BackOfficeAdapter.SelectCommand = BackOfficeCmd
+        BackOfficeAdapter.Fill(Ds)
 
 
         Query = ""
@@ -304,14 +304,14 @@ Partial Public Class Service1
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
 
-                SapCmd.Connection.Open()
+                BackOfficeCmd.Connection.Open()
                 Try
                     Dim indice As Integer
 
                     For indice = 0 To Datos.Tables(0).Rows.Count - 1 Step 1
 
 
-                        SapCmd.Parameters.Clear()
+                        BackOfficeCmd.Parameters.Clear()
                         Dim Precio As Decimal
                         DatosIVA = GetImpuestoPos()
 
@@ -323,27 +323,27 @@ Partial Public Class Service1
 
                         End If
 
-                        SapCmd.Parameters.Add("@ListaPrecio", SqlDbType.NVarChar).Value = "01"
-                        SapCmd.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("NO_ARTI")
-                        SapCmd.Parameters.Add("@Precio", SqlDbType.Decimal).Value = Precio * TasaDolar
-                        SapCmd.Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = Precio
-                        SapCmd.Parameters.Add("@CostoBs", SqlDbType.Decimal).Value = 0
-                        SapCmd.Parameters.Add("@CodMoneda", SqlDbType.NVarChar).Value = "USD"
-                        SapCmd.Parameters.Add("@CodigoAlmacenDefault", SqlDbType.NVarChar).Value = GetParametrizacionSelectAll.Tables(1).Rows(0)("CodigoAlmacen")
-                        SapCmd.Parameters.Add("@Fecha", SqlDbType.DateTime).Value = DateTime.Now
-                        SapCmd.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = "ADMIN"
-                        SapCmd.CommandText = "NORVALOR_POS_InsertOrUpdateArticulosPrecios"
-                        SapCmd.CommandType = CommandType.StoredProcedure
-                        SapCmd.ExecuteNonQuery()
+                        BackOfficeCmd.Parameters.Add("@ListaPrecio", SqlDbType.NVarChar).Value = "01"
+                        BackOfficeCmd.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("NO_ARTI")
+                        BackOfficeCmd.Parameters.Add("@Precio", SqlDbType.Decimal).Value = Precio * TasaDolar
+                        BackOfficeCmd.Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = Precio
+                        BackOfficeCmd.Parameters.Add("@CostoBs", SqlDbType.Decimal).Value = 0
+                        BackOfficeCmd.Parameters.Add("@CodMoneda", SqlDbType.NVarChar).Value = "USD"
+                        BackOfficeCmd.Parameters.Add("@CodigoAlmacenDefault", SqlDbType.NVarChar).Value = GetParametrizacionSelectAll.Tables(1).Rows(0)("CodigoAlmacen")
+                        BackOfficeCmd.Parameters.Add("@Fecha", SqlDbType.DateTime).Value = DateTime.Now
+                        BackOfficeCmd.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = "ADMIN"
+                        BackOfficeCmd.CommandText = "NORVALOR_POS_InsertOrUpdateArticulosPrecios"
+                        BackOfficeCmd.CommandType = CommandType.StoredProcedure
+                        BackOfficeCmd.ExecuteNonQuery()
                     Next
 
-                    SapCmd.Connection.Close()
-                    SapCmd.Connection.Dispose()
+                    BackOfficeCmd.Connection.Close()
+                    BackOfficeCmd.Connection.Dispose()
                     Ds.Tables.Clear()
 
                 Catch ex As Exception
-                    SapCmd.Connection.Close()
-                    SapCmd.Connection.Dispose()
+                    BackOfficeCmd.Connection.Close()
+                    BackOfficeCmd.Connection.Dispose()
                     Return "UNSUCCESSFULL" + ex.ToString
                 End Try
             End If
