@@ -16,18 +16,18 @@ Partial Public Class Service1
                                                ByVal CodListaPrecio As String
                                                ) As String
 
-        Dim CommandCabPedido As New SqlClient.SqlCommand
+        Dim cmd As New SqlClient.SqlCommand
         Dim cnx As New SqlClient.SqlConnection
 
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
                 cnx.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
-                CommandCabPedido.Connection = cnx
-                CommandCabPedido.Connection.Open()
+                cmd.Connection = cnx
+                cmd.Connection.Open()
 
                 For i = 0 To Datos.Tables(0).Rows.Count - 1
                     Try
-                        CommandCabPedido.Parameters.Clear()
+                        cmd.Parameters.Clear()
 
                         Dim CodArticulo As String
                         Dim NomArticulo As String
@@ -188,98 +188,98 @@ Partial Public Class Service1
                         End If
 
                         ''Preparar los datos para el store procedure
-                        CommandCabPedido.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = CodArticulo
-                        CommandCabPedido.Parameters.Add("@NomArticulo", SqlDbType.NVarChar).Value = NomArticulo
-                        CommandCabPedido.Parameters.Add("@GrpArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(i).Item("co_lin").ToString.Trim
-                        CommandCabPedido.Parameters.Add("@CodBarra", SqlDbType.NVarChar).Value = CodBarra
-                        CommandCabPedido.Parameters.Add("@CodigoAlmacenDefault", SqlDbType.NVarChar).Value = CodigoAlmacenDefault
-                        CommandCabPedido.Parameters.Add("@ListaPrecio", SqlDbType.NVarChar).Value = ListaPrecio
-                        CommandCabPedido.Parameters.Add("@Existencia", SqlDbType.Decimal).Value = Existencia
-                        CommandCabPedido.Parameters.Add("@Estatus", SqlDbType.Bit).Value = Estatus
-                        CommandCabPedido.Parameters.Add("@Exento", SqlDbType.Bit).Value = Exento
-                        CommandCabPedido.Parameters.Add("@Impuesto", SqlDbType.NVarChar).Value = Impuesto
-                        CommandCabPedido.Parameters.Add("@UMVenta", SqlDbType.NVarChar).Value = UMVenta
-                        CommandCabPedido.Parameters.Add("@FactorUM", SqlDbType.Decimal).Value = FactorUM
-                        CommandCabPedido.Parameters.Add("@Pesable", SqlDbType.NVarChar).Value = Pesable
-                        CommandCabPedido.Parameters.Add("@TIPO_DIST", SqlDbType.Int).Value = TIPO_DIST
-                        CommandCabPedido.Parameters.Add("@CANTVENT_AUT", SqlDbType.Int).Value = CANTVENT_AUT
-                        CommandCabPedido.Parameters.Add("@FechaCreacion", SqlDbType.Date).Value = FechaCreacion
-                        CommandCabPedido.Parameters.Add("@FechaModificacion", SqlDbType.Date).Value = FechaModificacion
-                        CommandCabPedido.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = UsuarioSistema
-                        CommandCabPedido.Parameters.Add("@NomGrpArticulo", SqlDbType.NVarChar).Value = NomGrpArticulo
-                        CommandCabPedido.Parameters.Add("@PorcDescAuto", SqlDbType.NVarChar).Value = PorcDescAuto
-                        CommandCabPedido.Parameters.Add("@ArtInv", SqlDbType.Bit).Value = ArtInv
-                        CommandCabPedido.Parameters.Add("@ArtVent", SqlDbType.Bit).Value = ArtVent
-                        CommandCabPedido.Parameters.Add("@ArtCompra", SqlDbType.Bit).Value = ArtCompra
-                        CommandCabPedido.Parameters.Add("@Bloqueado", SqlDbType.Bit).Value = Bloqueado
-                        CommandCabPedido.Parameters.Add("@Cod_Categoria", SqlDbType.NVarChar).Value = Cod_Categoria
-                        CommandCabPedido.Parameters.Add("@Cod_Clase", SqlDbType.NVarChar).Value = Cod_Clase
-                        CommandCabPedido.Parameters.Add("@Categoria", SqlDbType.NVarChar).Value = Categoria
-                        CommandCabPedido.Parameters.Add("@NomCategoria", SqlDbType.NVarChar).Value = NomCategoria
-                        CommandCabPedido.Parameters.Add("@Tipo", SqlDbType.NVarChar).Value = Tipo
-                        CommandCabPedido.Parameters.Add("@NomTipo", SqlDbType.NVarChar).Value = NomTipo
-                        CommandCabPedido.Parameters.Add("@Composicion", SqlDbType.NVarChar).Value = Composicion
-                        CommandCabPedido.Parameters.Add("@NomComposicion", SqlDbType.NVarChar).Value = NomComposicion
-                        CommandCabPedido.Parameters.Add("@FormGeom", SqlDbType.NVarChar).Value = FormGeom
-                        CommandCabPedido.Parameters.Add("@NomFormGeom", SqlDbType.NVarChar).Value = NomFormGeom
-                        CommandCabPedido.Parameters.Add("@Textura", SqlDbType.NVarChar).Value = Textura
-                        CommandCabPedido.Parameters.Add("@NomTextura", SqlDbType.NVarChar).Value = NomTextura
-                        CommandCabPedido.Parameters.Add("@DescAdicional", SqlDbType.NVarChar).Value = DescAdicional
-                        CommandCabPedido.Parameters.Add("@Color", SqlDbType.NVarChar).Value = Color
-                        CommandCabPedido.Parameters.Add("@NomColor", SqlDbType.NVarChar).Value = NomColor
-                        CommandCabPedido.Parameters.Add("@Medida", SqlDbType.NVarChar).Value = Medida
-                        CommandCabPedido.Parameters.Add("@UndMedida", SqlDbType.NVarChar).Value = UndMedida
-                        CommandCabPedido.Parameters.Add("@CBM", SqlDbType.NVarChar).Value = CBM
-                        CommandCabPedido.Parameters.Add("@Serial", SqlDbType.NVarChar).Value = Serial
-                        CommandCabPedido.Parameters.Add("@IdSubgrupo", SqlDbType.NVarChar).Value = IdSubgrupo
-                        CommandCabPedido.Parameters.Add("@Subgrupo", SqlDbType.NVarChar).Value = Subgrupo
-                        CommandCabPedido.Parameters.Add("@Departamento", SqlDbType.NVarChar).Value = Departamento
-                        CommandCabPedido.Parameters.Add("@Marca", SqlDbType.NVarChar).Value = Marca
-                        CommandCabPedido.Parameters.Add("@NomMarca", SqlDbType.NVarChar).Value = NomMarca
-                        CommandCabPedido.Parameters.Add("@Perecedero", SqlDbType.Bit).Value = Perecedero
-                        CommandCabPedido.Parameters.Add("@Lote", SqlDbType.NVarChar).Value = Lote
-                        CommandCabPedido.Parameters.Add("@FechaExpiracion", SqlDbType.Date).Value = FechaExpiracion
-                        CommandCabPedido.Parameters.Add("@CostoUSD", SqlDbType.Decimal).Value = CostoUSD
-                        CommandCabPedido.Parameters.Add("@CostoBs", SqlDbType.Decimal).Value = CostoBs
-                        CommandCabPedido.Parameters.Add("@AlicuotaTransporte", SqlDbType.Decimal).Value = AlicuotaTransporte
-                        CommandCabPedido.Parameters.Add("@AlicuotaImpuesto", SqlDbType.Decimal).Value = AlicuotaImpuesto
-                        CommandCabPedido.Parameters.Add("@AlicuotaOtros", SqlDbType.Decimal).Value = AlicuotaOtros
-                        CommandCabPedido.Parameters.Add("@CostoUnitarioTotalBs", SqlDbType.Decimal).Value = CostoUnitarioTotalBs
-                        CommandCabPedido.Parameters.Add("@CostoUnitarioTotalOM", SqlDbType.Decimal).Value = CostoUnitarioTotalOM
-                        CommandCabPedido.Parameters.Add("@IDGrpUndMedida", SqlDbType.NVarChar).Value = IDGrpUndMedida
-                        CommandCabPedido.Parameters.Add("@UMCompra", SqlDbType.NVarChar).Value = UMCompra
-                        CommandCabPedido.Parameters.Add("@FactorUMCompra", SqlDbType.Decimal).Value = FactorUMCompra
-                        CommandCabPedido.Parameters.Add("@CodMoneda", SqlDbType.NVarChar).Value = CodMoneda
-                        CommandCabPedido.Parameters.Add("@Precio", SqlDbType.Decimal).Value = Precio
-                        CommandCabPedido.Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = PrecioUsd
+                        cmd.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = CodArticulo
+                        cmd.Parameters.Add("@NomArticulo", SqlDbType.NVarChar).Value = NomArticulo
+                        cmd.Parameters.Add("@GrpArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(i).Item("co_lin").ToString.Trim
+                        cmd.Parameters.Add("@CodBarra", SqlDbType.NVarChar).Value = CodBarra
+                        cmd.Parameters.Add("@CodigoAlmacenDefault", SqlDbType.NVarChar).Value = CodigoAlmacenDefault
+                        cmd.Parameters.Add("@ListaPrecio", SqlDbType.NVarChar).Value = ListaPrecio
+                        cmd.Parameters.Add("@Existencia", SqlDbType.Decimal).Value = Existencia
+                        cmd.Parameters.Add("@Estatus", SqlDbType.Bit).Value = Estatus
+                        cmd.Parameters.Add("@Exento", SqlDbType.Bit).Value = Exento
+                        cmd.Parameters.Add("@Impuesto", SqlDbType.NVarChar).Value = Impuesto
+                        cmd.Parameters.Add("@UMVenta", SqlDbType.NVarChar).Value = UMVenta
+                        cmd.Parameters.Add("@FactorUM", SqlDbType.Decimal).Value = FactorUM
+                        cmd.Parameters.Add("@Pesable", SqlDbType.NVarChar).Value = Pesable
+                        cmd.Parameters.Add("@TIPO_DIST", SqlDbType.Int).Value = TIPO_DIST
+                        cmd.Parameters.Add("@CANTVENT_AUT", SqlDbType.Int).Value = CANTVENT_AUT
+                        cmd.Parameters.Add("@FechaCreacion", SqlDbType.Date).Value = FechaCreacion
+                        cmd.Parameters.Add("@FechaModificacion", SqlDbType.Date).Value = FechaModificacion
+                        cmd.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = UsuarioSistema
+                        cmd.Parameters.Add("@NomGrpArticulo", SqlDbType.NVarChar).Value = NomGrpArticulo
+                        cmd.Parameters.Add("@PorcDescAuto", SqlDbType.NVarChar).Value = PorcDescAuto
+                        cmd.Parameters.Add("@ArtInv", SqlDbType.Bit).Value = ArtInv
+                        cmd.Parameters.Add("@ArtVent", SqlDbType.Bit).Value = ArtVent
+                        cmd.Parameters.Add("@ArtCompra", SqlDbType.Bit).Value = ArtCompra
+                        cmd.Parameters.Add("@Bloqueado", SqlDbType.Bit).Value = Bloqueado
+                        cmd.Parameters.Add("@Cod_Categoria", SqlDbType.NVarChar).Value = Cod_Categoria
+                        cmd.Parameters.Add("@Cod_Clase", SqlDbType.NVarChar).Value = Cod_Clase
+                        cmd.Parameters.Add("@Categoria", SqlDbType.NVarChar).Value = Categoria
+                        cmd.Parameters.Add("@NomCategoria", SqlDbType.NVarChar).Value = NomCategoria
+                        cmd.Parameters.Add("@Tipo", SqlDbType.NVarChar).Value = Tipo
+                        cmd.Parameters.Add("@NomTipo", SqlDbType.NVarChar).Value = NomTipo
+                        cmd.Parameters.Add("@Composicion", SqlDbType.NVarChar).Value = Composicion
+                        cmd.Parameters.Add("@NomComposicion", SqlDbType.NVarChar).Value = NomComposicion
+                        cmd.Parameters.Add("@FormGeom", SqlDbType.NVarChar).Value = FormGeom
+                        cmd.Parameters.Add("@NomFormGeom", SqlDbType.NVarChar).Value = NomFormGeom
+                        cmd.Parameters.Add("@Textura", SqlDbType.NVarChar).Value = Textura
+                        cmd.Parameters.Add("@NomTextura", SqlDbType.NVarChar).Value = NomTextura
+                        cmd.Parameters.Add("@DescAdicional", SqlDbType.NVarChar).Value = DescAdicional
+                        cmd.Parameters.Add("@Color", SqlDbType.NVarChar).Value = Color
+                        cmd.Parameters.Add("@NomColor", SqlDbType.NVarChar).Value = NomColor
+                        cmd.Parameters.Add("@Medida", SqlDbType.NVarChar).Value = Medida
+                        cmd.Parameters.Add("@UndMedida", SqlDbType.NVarChar).Value = UndMedida
+                        cmd.Parameters.Add("@CBM", SqlDbType.NVarChar).Value = CBM
+                        cmd.Parameters.Add("@Serial", SqlDbType.NVarChar).Value = Serial
+                        cmd.Parameters.Add("@IdSubgrupo", SqlDbType.NVarChar).Value = IdSubgrupo
+                        cmd.Parameters.Add("@Subgrupo", SqlDbType.NVarChar).Value = Subgrupo
+                        cmd.Parameters.Add("@Departamento", SqlDbType.NVarChar).Value = Departamento
+                        cmd.Parameters.Add("@Marca", SqlDbType.NVarChar).Value = Marca
+                        cmd.Parameters.Add("@NomMarca", SqlDbType.NVarChar).Value = NomMarca
+                        cmd.Parameters.Add("@Perecedero", SqlDbType.Bit).Value = Perecedero
+                        cmd.Parameters.Add("@Lote", SqlDbType.NVarChar).Value = Lote
+                        cmd.Parameters.Add("@FechaExpiracion", SqlDbType.Date).Value = FechaExpiracion
+                        cmd.Parameters.Add("@CostoUSD", SqlDbType.Decimal).Value = CostoUSD
+                        cmd.Parameters.Add("@CostoBs", SqlDbType.Decimal).Value = CostoBs
+                        cmd.Parameters.Add("@AlicuotaTransporte", SqlDbType.Decimal).Value = AlicuotaTransporte
+                        cmd.Parameters.Add("@AlicuotaImpuesto", SqlDbType.Decimal).Value = AlicuotaImpuesto
+                        cmd.Parameters.Add("@AlicuotaOtros", SqlDbType.Decimal).Value = AlicuotaOtros
+                        cmd.Parameters.Add("@CostoUnitarioTotalBs", SqlDbType.Decimal).Value = CostoUnitarioTotalBs
+                        cmd.Parameters.Add("@CostoUnitarioTotalOM", SqlDbType.Decimal).Value = CostoUnitarioTotalOM
+                        cmd.Parameters.Add("@IDGrpUndMedida", SqlDbType.NVarChar).Value = IDGrpUndMedida
+                        cmd.Parameters.Add("@UMCompra", SqlDbType.NVarChar).Value = UMCompra
+                        cmd.Parameters.Add("@FactorUMCompra", SqlDbType.Decimal).Value = FactorUMCompra
+                        cmd.Parameters.Add("@CodMoneda", SqlDbType.NVarChar).Value = CodMoneda
+                        cmd.Parameters.Add("@Precio", SqlDbType.Decimal).Value = Precio
+                        cmd.Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = PrecioUsd
 
-                        CommandCabPedido.CommandText = "NORVALOR_POS_InsertOrUpdateArticulosProfit"
-                        CommandCabPedido.CommandType = CommandType.StoredProcedure
-                        CommandCabPedido.ExecuteNonQuery()
+                        cmd.CommandText = "NORVALOR_POS_InsertOrUpdateArticulosProfit"
+                        cmd.CommandType = CommandType.StoredProcedure
+                        cmd.ExecuteNonQuery()
 
                         If Not IsDBNull(CodBarra_Mod) Then
 
                             If CodBarra_Mod <> "" Then
-                                CommandCabPedido.Parameters.Clear()
-                                CommandCabPedido.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = CodArticulo
-                                CommandCabPedido.Parameters.Add("@CodBarra", SqlDbType.NVarChar).Value = CodBarra_Mod
-                                CommandCabPedido.CommandText = "NORVALOR_POS_InsertOrUpdateBarra"
-                                CommandCabPedido.CommandType = CommandType.StoredProcedure
-                                CommandCabPedido.ExecuteNonQuery()
+                                cmd.Parameters.Clear()
+                                cmd.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = CodArticulo
+                                cmd.Parameters.Add("@CodBarra", SqlDbType.NVarChar).Value = CodBarra_Mod
+                                cmd.CommandText = "NORVALOR_POS_InsertOrUpdateBarra"
+                                cmd.CommandType = CommandType.StoredProcedure
+                                cmd.ExecuteNonQuery()
                             End If
                         End If
                     Catch ex As Exception
-                        CommandCabPedido.Connection.Close()
-                        CommandCabPedido.Connection.Dispose()
+                        cmd.Connection.Close()
+                        cmd.Connection.Dispose()
                         Return "" & Datos.Tables(0).Rows(i).Item("co_art").ToString.Trim & ": " & ex.Message
                     End Try
                 Next
             End If
         End If
 
-        If CommandCabPedido.Connection IsNot Nothing Then
-            CommandCabPedido.Connection.Close()
-            CommandCabPedido.Connection.Dispose()
+        If cmd.Connection IsNot Nothing Then
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
         End If
         Return "SUCCESSFULL"
     End Function
@@ -318,58 +318,58 @@ Partial Public Class Service1
                                                ByVal TasaUSD As Decimal
                                                ) As String
 
-        Dim CommandCabPedido As New SqlClient.SqlCommand
+        Dim cmd As New SqlClient.SqlCommand
         Dim cnx As New SqlClient.SqlConnection
 
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
                 cnx.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
-                CommandCabPedido.Connection = cnx
-                CommandCabPedido.Connection.Open()
+                cmd.Connection = cnx
+                cmd.Connection.Open()
 
                 For i As Decimal = 0 To Datos.Tables(0).Rows.Count - 1
                     Try
-                        CommandCabPedido.Parameters.Clear()
+                        cmd.Parameters.Clear()
 
                         Dim CodArticulo As String
                         Dim Precio As Decimal
                         Dim PrecioUSD As Decimal
-                        Dim Factor As Decimal
+                        Dim PrecioSinImpuesto As Decimal
 
-                        Factor = Datos.Tables(0).Rows(i).Item("monto")
+                        PrecioSinImpuesto = Datos.Tables(0).Rows(i).Item("monto")
 
                         If Datos.Tables(0).Rows(i).Item("incluye_imp") Then
-                            Factor = Factor / (1 + (Datos.Tables(0).Rows(i).Item("porcentaje") / 100))
+                            PrecioSinImpuesto = PrecioSinImpuesto / (1 + (Datos.Tables(0).Rows(i).Item("porcentaje") / 100))
                         End If
 
 
-                        PrecioUSD = Factor
+                        PrecioUSD = PrecioSinImpuesto
 
                         Precio = PrecioUSD * TasaUSD
 
                         CodArticulo = Datos.Tables(0).Rows(i).Item("co_art").ToString.Trim
 
                         ''Preparar los datos para el store procedure
-                        CommandCabPedido.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = CodArticulo
-                        CommandCabPedido.Parameters.Add("@Precio", SqlDbType.Decimal).Value = Precio
-                        CommandCabPedido.Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = PrecioUSD
+                        cmd.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = CodArticulo
+                        cmd.Parameters.Add("@Precio", SqlDbType.Decimal).Value = Precio
+                        cmd.Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = PrecioUSD
 
 
-                        CommandCabPedido.CommandText = "NORVALOR_POS_InsertOrUpdateArticulosPrecios"
-                        CommandCabPedido.CommandType = CommandType.StoredProcedure
-                        CommandCabPedido.ExecuteNonQuery()
+                        cmd.CommandText = "NORVALOR_POS_InsertOrUpdateArticulosPrecios"
+                        cmd.CommandType = CommandType.StoredProcedure
+                        cmd.ExecuteNonQuery()
                     Catch ex As Exception
-                        CommandCabPedido.Connection.Close()
-                        CommandCabPedido.Connection.Dispose()
+                        cmd.Connection.Close()
+                        cmd.Connection.Dispose()
                         Return ex.Message
                     End Try
                 Next
             End If
         End If
 
-        If CommandCabPedido.Connection IsNot Nothing Then
-            CommandCabPedido.Connection.Close()
-            CommandCabPedido.Connection.Dispose()
+        If cmd.Connection IsNot Nothing Then
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
         End If
         Return "SUCCESSFULL"
     End Function
@@ -381,63 +381,63 @@ Partial Public Class Service1
                                                ByVal TasaUSD As Decimal
                                                ) As String
 
-        Dim CommandCabPedido As New SqlClient.SqlCommand
+        Dim cmd As New SqlClient.SqlCommand
         Dim cnx As New SqlClient.SqlConnection
 
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
                 cnx.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
-                CommandCabPedido.Connection = cnx
-                CommandCabPedido.Connection.Open()
+                cmd.Connection = cnx
+                cmd.Connection.Open()
 
                 For i As Decimal = 0 To Datos.Tables(0).Rows.Count - 1
                     Try
-                        CommandCabPedido.Parameters.Clear()
+                        cmd.Parameters.Clear()
 
                         Dim CodArticulo As String
                         Dim Precio As Decimal
                         Dim PrecioUSD As Decimal
-                        Dim Factor As Decimal
+                        Dim PrecioSinImpuesto As Decimal
 
-                        Factor = Datos.Tables(0).Rows(i).Item("monto")
+                        PrecioSinImpuesto = Datos.Tables(0).Rows(i).Item("monto")
 
                         If Datos.Tables(0).Rows(i).Item("incluye_imp") Then
-                            Factor = Factor / (1 + (Datos.Tables(0).Rows(i).Item("porcentaje") / 100))
+                            PrecioSinImpuesto = PrecioSinImpuesto / (1 + (Datos.Tables(0).Rows(i).Item("porcentaje") / 100))
                         End If
 
 
-                        PrecioUSD = Factor
+                        PrecioUSD = PrecioSinImpuesto
 
                         Precio = PrecioUSD * TasaUSD
 
                         CodArticulo = Datos.Tables(0).Rows(i).Item("co_art").ToString.Trim
 
                         ''Preparar los datos para el store procedure
-                        CommandCabPedido.Parameters.Add("@ListaPrecio", SqlDbType.NVarChar).Value = CodListaPrecio
-                        CommandCabPedido.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = CodArticulo
-                        CommandCabPedido.Parameters.Add("@Precio", SqlDbType.Decimal).Value = Precio
-                        CommandCabPedido.Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = PrecioUSD
-                        CommandCabPedido.Parameters.Add("@CostoBs", SqlDbType.Decimal).Value = 0
-                        CommandCabPedido.Parameters.Add("@CodigoAlmacenDefault", SqlDbType.NVarChar).Value = ""
-                        CommandCabPedido.Parameters.Add("@CodMoneda", SqlDbType.NVarChar).Value = "USD"
-                        CommandCabPedido.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = usuario
-                        CommandCabPedido.Parameters.Add("@Fecha", SqlDbType.DateTime).Value = DateTime.Now
+                        cmd.Parameters.Add("@ListaPrecio", SqlDbType.NVarChar).Value = CodListaPrecio
+                        cmd.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = CodArticulo
+                        cmd.Parameters.Add("@Precio", SqlDbType.Decimal).Value = Precio
+                        cmd.Parameters.Add("@PrecioUsd", SqlDbType.Decimal).Value = PrecioUSD
+                        cmd.Parameters.Add("@CostoBs", SqlDbType.Decimal).Value = 0
+                        cmd.Parameters.Add("@CodigoAlmacenDefault", SqlDbType.NVarChar).Value = ""
+                        cmd.Parameters.Add("@CodMoneda", SqlDbType.NVarChar).Value = "USD"
+                        cmd.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = usuario
+                        cmd.Parameters.Add("@Fecha", SqlDbType.DateTime).Value = DateTime.Now
 
-                        CommandCabPedido.CommandText = "NORVALOR_POS_InsertOrUpdateArticulosPrecios"
-                        CommandCabPedido.CommandType = CommandType.StoredProcedure
-                        CommandCabPedido.ExecuteNonQuery()
+                        cmd.CommandText = "NORVALOR_POS_InsertOrUpdateArticulosPrecios"
+                        cmd.CommandType = CommandType.StoredProcedure
+                        cmd.ExecuteNonQuery()
                     Catch ex As Exception
-                        CommandCabPedido.Connection.Close()
-                        CommandCabPedido.Connection.Dispose()
+                        cmd.Connection.Close()
+                        cmd.Connection.Dispose()
                         Return "" & Datos.Tables(0).Rows(i).Item("co_art").ToString.Trim & ": " & ex.Message
                     End Try
                 Next
             End If
         End If
 
-        If CommandCabPedido.Connection IsNot Nothing Then
-            CommandCabPedido.Connection.Close()
-            CommandCabPedido.Connection.Dispose()
+        If cmd.Connection IsNot Nothing Then
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
         End If
         Return "SUCCESSFULL"
     End Function
@@ -473,18 +473,18 @@ Partial Public Class Service1
     <WebMethod(Description:="Sincroniza la existencia de PROFIT con el POS")>
     Public Function ProfitSincronizarExistencias(ByVal Datos As DataSet) As String
 
-        Dim CommandCabPedido As New SqlClient.SqlCommand
+        Dim cmd As New SqlClient.SqlCommand
         Dim cnx As New SqlClient.SqlConnection
 
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
                 cnx.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
-                CommandCabPedido.Connection = cnx
-                CommandCabPedido.Connection.Open()
+                cmd.Connection = cnx
+                cmd.Connection.Open()
 
                 For i As Decimal = 0 To Datos.Tables(0).Rows.Count - 1
                     Try
-                        CommandCabPedido.Parameters.Clear()
+                        cmd.Parameters.Clear()
 
                         Dim CodArticulo As String
                         Dim CodigoAlmacen As String
@@ -494,28 +494,28 @@ Partial Public Class Service1
 
 
                         ''Preparar los datos para el store procedure
-                        CommandCabPedido.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = CodArticulo
-                        CommandCabPedido.Parameters.Add("@CodigoAlmacen", SqlDbType.NVarChar).Value = CodigoAlmacen
-                        CommandCabPedido.Parameters.Add("@Existencia", SqlDbType.Decimal).Value = Datos.Tables(0).Rows(i).Item("stock")
-                        CommandCabPedido.Parameters.Add("@FechaCreacion", SqlDbType.Date).Value = Date.Today
-                        CommandCabPedido.Parameters.Add("@FechaModificacion", SqlDbType.Date).Value = Date.Today
-                        CommandCabPedido.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = usuario
+                        cmd.Parameters.Add("@CodArticulo", SqlDbType.NVarChar).Value = CodArticulo
+                        cmd.Parameters.Add("@CodigoAlmacen", SqlDbType.NVarChar).Value = CodigoAlmacen
+                        cmd.Parameters.Add("@Existencia", SqlDbType.Decimal).Value = Datos.Tables(0).Rows(i).Item("stock")
+                        cmd.Parameters.Add("@FechaCreacion", SqlDbType.Date).Value = Date.Today
+                        cmd.Parameters.Add("@FechaModificacion", SqlDbType.Date).Value = Date.Today
+                        cmd.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = usuario
 
-                        CommandCabPedido.CommandText = "NORVALOR_POS_InsertOrUpdateExistencia"
-                        CommandCabPedido.CommandType = CommandType.StoredProcedure
-                        CommandCabPedido.ExecuteNonQuery()
+                        cmd.CommandText = "NORVALOR_POS_InsertOrUpdateExistencia"
+                        cmd.CommandType = CommandType.StoredProcedure
+                        cmd.ExecuteNonQuery()
                     Catch ex As Exception
-                        CommandCabPedido.Connection.Close()
-                        CommandCabPedido.Connection.Dispose()
+                        cmd.Connection.Close()
+                        cmd.Connection.Dispose()
                         Return ex.Message
                     End Try
                 Next
             End If
         End If
 
-        If CommandCabPedido.Connection IsNot Nothing Then
-            CommandCabPedido.Connection.Close()
-            CommandCabPedido.Connection.Dispose()
+        If cmd.Connection IsNot Nothing Then
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
         End If
         Return "SUCCESSFULL"
     End Function
@@ -552,23 +552,23 @@ Partial Public Class Service1
     <WebMethod(Description:="Sincroniza los vendedores de PROFIT con el POS")>
     Public Function ProfitSincronizarVendedor(ByVal Datos As DataSet) As String
 
-        Dim CommandCabPedido As New SqlClient.SqlCommand
+        Dim cmd As New SqlClient.SqlCommand
         Dim cnx As New SqlClient.SqlConnection
 
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
                 cnx.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
-                CommandCabPedido.Connection = cnx
-                CommandCabPedido.Connection.Open()
-                CommandCabPedido.Transaction = CommandCabPedido.Connection.BeginTransaction()
+                cmd.Connection = cnx
+                cmd.Connection.Open()
+                cmd.Transaction = cmd.Connection.BeginTransaction()
                 Try
 
-                CommandCabPedido.CommandText = "DELETE NORVALOR_SAP_VENDEDOR"
-                CommandCabPedido.ExecuteNonQuery()
+                cmd.CommandText = "DELETE NORVALOR_SAP_VENDEDOR"
+                cmd.ExecuteNonQuery()
 
                 For i As Decimal = 0 To Datos.Tables(0).Rows.Count - 1
                     Try
-                        CommandCabPedido.Parameters.Clear()
+                        cmd.Parameters.Clear()
 
                         Dim CodigoVendedor As String
                         Dim NombreVendedor As String
@@ -585,30 +585,30 @@ Partial Public Class Service1
                         Usuario = Globales.usuario
 
                         ''Preparar los datos para el store procedure
-                        CommandCabPedido.Parameters.Add("@CodigoVendedor", SqlDbType.NVarChar).Value = CodigoVendedor
-                        CommandCabPedido.Parameters.Add("@NombreVendedor", SqlDbType.NVarChar).Value = NombreVendedor
-                        CommandCabPedido.Parameters.Add("@Activo", SqlDbType.NVarChar).Value = Activo
-                        CommandCabPedido.Parameters.Add("@FechaCreacion", SqlDbType.Date).Value = FechaCreacion
-                        CommandCabPedido.Parameters.Add("@FechaModificacion", SqlDbType.Date).Value = FechaModificacion
-                        CommandCabPedido.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = Usuario
+                        cmd.Parameters.Add("@CodigoVendedor", SqlDbType.NVarChar).Value = CodigoVendedor
+                        cmd.Parameters.Add("@NombreVendedor", SqlDbType.NVarChar).Value = NombreVendedor
+                        cmd.Parameters.Add("@Activo", SqlDbType.NVarChar).Value = Activo
+                        cmd.Parameters.Add("@FechaCreacion", SqlDbType.Date).Value = FechaCreacion
+                        cmd.Parameters.Add("@FechaModificacion", SqlDbType.Date).Value = FechaModificacion
+                        cmd.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = Usuario
 
-                        CommandCabPedido.CommandText = "NORVALOR_POS_InsertOrUpdateVendedor"
-                        CommandCabPedido.CommandType = CommandType.StoredProcedure
-                        CommandCabPedido.ExecuteNonQuery()
+                        cmd.CommandText = "NORVALOR_POS_InsertOrUpdateVendedor"
+                        cmd.CommandType = CommandType.StoredProcedure
+                        cmd.ExecuteNonQuery()
                     Catch ex As Exception
                         Return ex.Message
                     End Try
                 Next
-                CommandCabPedido.Transaction.Commit()
+                cmd.Transaction.Commit()
                 Finally
-                    CommandCabPedido.Connection.Close()
+                    cmd.Connection.Close()
                 End Try
             End If
         End If
 
-        If CommandCabPedido.Connection IsNot Nothing Then
-            CommandCabPedido.Connection.Close()
-            CommandCabPedido.Connection.Dispose()
+        If cmd.Connection IsNot Nothing Then
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
         End If
         Return "SUCCESSFULL"
     End Function
@@ -645,23 +645,23 @@ Partial Public Class Service1
     <WebMethod(Description:="Sincroniza los almacenes de PROFIT con el POS")>
     Public Function ProfitSincronizarAlmacen(ByVal Datos As DataSet) As String
 
-        Dim CommandCabPedido As New SqlClient.SqlCommand
+        Dim cmd As New SqlClient.SqlCommand
         Dim cnx As New SqlClient.SqlConnection
 
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
                 cnx.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
-                CommandCabPedido.Connection = cnx
-                CommandCabPedido.Connection.Open()
-                CommandCabPedido.Transaction = CommandCabPedido.Connection.BeginTransaction()
+                cmd.Connection = cnx
+                cmd.Connection.Open()
+                cmd.Transaction = cmd.Connection.BeginTransaction()
                 Try
 
-                CommandCabPedido.CommandText = "DELETE NORVALOR_SAP_ALMACEN"
-                CommandCabPedido.ExecuteNonQuery()
+                cmd.CommandText = "DELETE NORVALOR_SAP_ALMACEN"
+                cmd.ExecuteNonQuery()
 
                 For i As Decimal = 0 To Datos.Tables(0).Rows.Count - 1
 
-                    CommandCabPedido.Parameters.Clear()
+                    cmd.Parameters.Clear()
 
                     Dim CodigoAlmacen As String
                     Dim NombreAlmacen As String
@@ -676,27 +676,27 @@ Partial Public Class Service1
                     UsuarioSistema = usuario
 
                     ''Preparar los datos para el store procedure
-                    CommandCabPedido.Parameters.Add("@CodigoAlmacen", SqlDbType.NVarChar).Value = CodigoAlmacen
-                    CommandCabPedido.Parameters.Add("@NombreAlmacen", SqlDbType.NVarChar).Value = NombreAlmacen
-                    CommandCabPedido.Parameters.Add("@FechaCreacion", SqlDbType.Date).Value = FechaCreacion
-                    CommandCabPedido.Parameters.Add("@FechaModificacion", SqlDbType.Date).Value = FechaModificacion
-                    CommandCabPedido.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = UsuarioSistema
+                    cmd.Parameters.Add("@CodigoAlmacen", SqlDbType.NVarChar).Value = CodigoAlmacen
+                    cmd.Parameters.Add("@NombreAlmacen", SqlDbType.NVarChar).Value = NombreAlmacen
+                    cmd.Parameters.Add("@FechaCreacion", SqlDbType.Date).Value = FechaCreacion
+                    cmd.Parameters.Add("@FechaModificacion", SqlDbType.Date).Value = FechaModificacion
+                    cmd.Parameters.Add("@Usuario", SqlDbType.NVarChar).Value = UsuarioSistema
 
-                    CommandCabPedido.CommandText = "NORVALOR_POS_InsertOrUpdateAlmacen"
-                    CommandCabPedido.CommandType = CommandType.StoredProcedure
-                    CommandCabPedido.ExecuteNonQuery()
+                    cmd.CommandText = "NORVALOR_POS_InsertOrUpdateAlmacen"
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.ExecuteNonQuery()
 
                 Next
-                CommandCabPedido.Transaction.Commit()
+                cmd.Transaction.Commit()
                 Finally
-                    CommandCabPedido.Connection.Close()
+                    cmd.Connection.Close()
                 End Try
             End If
         End If
 
-        If CommandCabPedido.Connection IsNot Nothing Then
-            CommandCabPedido.Connection.Close()
-            CommandCabPedido.Connection.Dispose()
+        If cmd.Connection IsNot Nothing Then
+            cmd.Connection.Close()
+            cmd.Connection.Dispose()
         End If
         Return "SUCCESSFULL"
     End Function
