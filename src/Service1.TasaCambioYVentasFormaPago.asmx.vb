@@ -15,7 +15,7 @@ Partial Public Class Service1
         Dim cmd As New SqlCommand
         Dim ds As New DataSet
         Dim IsPrincipal As Boolean = False
-        Dim JsonMaestroArticulo As String
+        Dim DatosTasa As String
         Try
             ds = GetParametrizacionSelectAll()
             IsPrincipal = ds.Tables(3).Rows(0)("Principal")
@@ -40,8 +40,8 @@ Partial Public Class Service1
                     cmd.ExecuteNonQuery()
 
                     If IsPrincipal Then 'cuando sea la principal guardamos en maestro
-                        JsonMaestroArticulo = String.Format("{0}{1}", datos.Tables(0).Rows(i)("Tasa"), datos.Tables(0).Rows(i)("Hora"))
-                        InsertOrUpdateTransaccionPOS("6006", "U", 1, CStr(datos.Tables(0).Rows(i)("TipoTasaCambio")), JsonMaestroArticulo)
+                        DatosTasa = String.Format("{0}{1}", datos.Tables(0).Rows(i)("Tasa"), datos.Tables(0).Rows(i)("Hora"))
+                        InsertOrUpdateTransaccionPOS("6006", "U", 1, CStr(datos.Tables(0).Rows(i)("TipoTasaCambio")), DatosTasa)
                     End If
                 End If
             Next
