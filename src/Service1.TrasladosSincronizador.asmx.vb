@@ -292,18 +292,18 @@ Partial Public Class Service1
     Public Function GetSucursalByCod(ByVal CodSucursal As String) As DataSet
         Dim cnn As New SqlClient.SqlConnection
         Dim cmdart As New SqlClient.SqlCommand
-        Dim cmdcli As New SqlClient.SqlCommand
+        Dim cmd As New SqlClient.SqlCommand
         Dim da As New SqlClient.SqlDataAdapter
         Dim ds As New DataSet
         cnn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
-        cmdcli.Connection = cnn
-        cmdcli.CommandText = "NORVALOR_SUCURSAL_By_CodSucursal"
-        cmdcli.CommandType = CommandType.StoredProcedure
-        cmdcli.Parameters.Add("@CodSucursal", SqlDbType.NVarChar).Value = CodSucursal
-        da.SelectCommand = cmdcli
+        cmd.Connection = cnn
+        cmd.CommandText = "NORVALOR_SUCURSAL_By_CodSucursal"
+        cmd.CommandType = CommandType.StoredProcedure
+        cmd.Parameters.Add("@CodSucursal", SqlDbType.NVarChar).Value = CodSucursal
+        da.SelectCommand = cmd
         da.Fill(ds)
-        cmdcli.Connection.Close()
-        cmdcli.Connection.Dispose()
+        cmd.Connection.Close()
+        cmd.Connection.Dispose()
         Return ds
     End Function
     <WebMethod(Description:="Devuelve Dataset con la Estructura de Articulos")>
