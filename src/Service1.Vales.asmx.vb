@@ -12,7 +12,7 @@ Partial Public Class Service1 : Inherits System.Web.Services.WebService
 
     <WebMethod(Description:=" Crea registros en la tabla NORVALOR_VALESHDR y NORVALOR_VALESLINE")>
     Public Function Create_Vales(datos As DataSet) As String
-        Dim existe As String
+        Dim resultado As String
         Dim DTHDR As DataTable
         Dim SQLComando As New SqlCommand
         Dim sqlConexion As New SqlConnection
@@ -116,15 +116,15 @@ Partial Public Class Service1 : Inherits System.Web.Services.WebService
             SQLComando.Transaction.Commit()
             SQLComando.Connection.Close()
             SQLComando.Connection.Dispose()
-            existe = "SUCCESSFULL"
+            resultado = "SUCCESSFULL"
 
         Catch ex As Exception
-            existe = ex.Message
+            resultado = ex.Message
         Finally
             sqlConexion.Dispose()
         End Try
 
-        Return existe
+        Return resultado
 
     End Function
 
@@ -206,7 +206,7 @@ Partial Public Class Service1 : Inherits System.Web.Services.WebService
 
     <WebMethod(Description:="crea registros en la tabla NORVALOR_VALES_FACTURAS")>
     Public Function CreateUpdate_Vales_factura(NroVale As String, datos As DataSet) As String
-        Dim existe As String
+        Dim resultado As String
         Dim DTHDR As DataTable
         Dim SQLComando As New SqlCommand
         Dim sqlConexion As New SqlConnection
@@ -285,15 +285,15 @@ Partial Public Class Service1 : Inherits System.Web.Services.WebService
             SQLComando.Transaction.Commit()
             SQLComando.Connection.Close()
             SQLComando.Connection.Dispose()
-            existe = "SUCCESSFULL"
+            resultado = "SUCCESSFULL"
 
         Catch ex As Exception
-            existe = ex.Message
+            resultado = ex.Message
         Finally
             sqlConexion.Dispose()
         End Try
 
-        Return existe
+        Return resultado
     End Function
 
     <WebMethod(Description:="actualiza el status de un vale en la tabla NORVALOR_VALEHDR")>
