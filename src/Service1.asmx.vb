@@ -44,7 +44,7 @@ Partial Public Class Service1
     ''' </summary>
     Function GuardarTxt(ByVal ErrorSap As String) As Boolean
         Dim MyFileStream As Stream
-        Dim ReadLogFile As StreamWriter
+        Dim LogWriter As StreamWriter
         ' The Windows folder, or the same folder under the temporary one where there is no drive C:.
         Dim Carpeta As String = If(Path.DirectorySeparatorChar = "\"c, "C:\NORVALOR SISTEMAS\INTEGRADOR\", Path.Combine(Path.GetTempPath(), "NORVALOR SISTEMAS", "INTEGRADOR"))
         Dim Rutapos As String = Path.Combine(Carpeta, "LogInt.txt")
@@ -57,12 +57,12 @@ Partial Public Class Service1
             MyFileStream = File.OpenWrite(Rutapos)
             ' The first entry is written as ASCII, so any non-ASCII characters in the message are
             ' replaced.
-            ReadLogFile = New StreamWriter(MyFileStream, System.Text.Encoding.ASCII)
+            LogWriter = New StreamWriter(MyFileStream, System.Text.Encoding.ASCII)
             Dim reg As String
             reg = "log- " & ErrorSap & "  | Fecha y Hora:" & DateTime.Now.ToString & ""
 
-            ReadLogFile.WriteLine(reg)
-            ReadLogFile.Close()
+            LogWriter.WriteLine(reg)
+            LogWriter.Close()
 
         Else
             Dim totalLin As Integer
@@ -118,7 +118,7 @@ Partial Public Class Service1
         End If
 
         Lenght = Len(Numerico)
-        ParteNumber = CDbl(Val(Numerico))
+        ParteNumber = Val(Numerico)
         If UCase(Tipo) = "SUMA" Then
             ParteNumber = ParteNumber + 1
         Else
@@ -295,75 +295,75 @@ Partial Public Class Service1
 
     <WebMethod(Description:="Devuelve DataSet con el almacen predeterminado")> _
     Public Function GetCaja_AlmacenPredeterminado(ByVal CodCaja As String) As DataSet
-        Dim sqlconn_ARTICULO As SqlConnection = New SqlConnection()
-        Dim sqlcmd_ARTICULO As SqlCommand = New SqlCommand()
-        Dim sqlada_ARTICULO As SqlDataAdapter = New SqlDataAdapter()
-        Dim ds_ARTICULO As DataSet = New DataSet()
-        sqlconn_ARTICULO.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
-        sqlcmd_ARTICULO.Connection = sqlconn_ARTICULO
-        sqlcmd_ARTICULO.CommandText = "NORVALOR_CAJA_ALMACEN_PREDETERMINADOSelect"
-        sqlcmd_ARTICULO.CommandType = CommandType.StoredProcedure
-        sqlcmd_ARTICULO.Parameters.Add("@CodCaja", SqlDbType.NVarChar).Value = CodCaja
-        sqlada_ARTICULO.SelectCommand = sqlcmd_ARTICULO
-        sqlada_ARTICULO.Fill(ds_ARTICULO)
-        sqlcmd_ARTICULO.Connection.Close()
-        sqlcmd_ARTICULO.Connection.Dispose()
-        Return ds_ARTICULO
+        Dim sqlconn_CAJA As SqlConnection = New SqlConnection()
+        Dim sqlcmd_CAJA As SqlCommand = New SqlCommand()
+        Dim sqlada_CAJA As SqlDataAdapter = New SqlDataAdapter()
+        Dim ds_CAJA As DataSet = New DataSet()
+        sqlconn_CAJA.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
+        sqlcmd_CAJA.Connection = sqlconn_CAJA
+        sqlcmd_CAJA.CommandText = "NORVALOR_CAJA_ALMACEN_PREDETERMINADOSelect"
+        sqlcmd_CAJA.CommandType = CommandType.StoredProcedure
+        sqlcmd_CAJA.Parameters.Add("@CodCaja", SqlDbType.NVarChar).Value = CodCaja
+        sqlada_CAJA.SelectCommand = sqlcmd_CAJA
+        sqlada_CAJA.Fill(ds_CAJA)
+        sqlcmd_CAJA.Connection.Close()
+        sqlcmd_CAJA.Connection.Dispose()
+        Return ds_CAJA
     End Function
 
 #Region "POST - Entrada de Mercancia SAP Auditoria"
 
     <WebMethod(Description:="Sincroniza las entradas de mercancias de SAP al POS")> _
     Public Function AuditoriaEntradaMercanciaSAPB1All(ByVal TipoConexion As String, ByVal UrlERP As String, ByVal Datos As DataSet) As String
-        Dim SQLConnCredencialesSAP As SqlConnection = New SqlConnection()
-        Dim SQLCmdCredencialesSAP As SqlCommand = New SqlCommand
-        Dim SQLAdpCredencialesSAP As SqlDataAdapter = New SqlDataAdapter()
+        Dim SQLConn As SqlConnection = New SqlConnection()
+        Dim SQLCmd As SqlCommand = New SqlCommand
+        Dim SQLAdp As SqlDataAdapter = New SqlDataAdapter()
         Try
         If Datos.Tables.Count > 0 Then
             If Datos.Tables(0).Rows.Count > 0 Then
-                SQLConnCredencialesSAP.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
-                SQLCmdCredencialesSAP.Connection = SQLConnCredencialesSAP
-                SQLCmdCredencialesSAP.Connection.Open()
+                SQLConn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
+                SQLCmd.Connection = SQLConn
+                SQLCmd.Connection.Open()
                 ' One open connection serves every row, with no transaction. If a row fails, the
                 ' earlier rows stay written and the exception reaches the caller as a SOAP fault.
                 For I As Decimal = 0 To Datos.Tables(0).Rows.Count - 1
                     ' Every column named below must exist in the table, or indexing throws for
                     ' that row.
-                    SQLCmdCredencialesSAP.Parameters.Add("@ObjType", SqlDbType.Int).Value = Datos.Tables(0).Rows(I).Item("ObjType")
-                    SQLCmdCredencialesSAP.Parameters.Add("@DocNum", SqlDbType.Int).Value = Datos.Tables(0).Rows(I).Item("DocNum")
-                    SQLCmdCredencialesSAP.Parameters.Add("@DocDate", SqlDbType.DateTime).Value = FormatoCadena(Datos.Tables(0).Rows(I).Item("DocDate"))
-                    SQLCmdCredencialesSAP.Parameters.Add("@ItemCode", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("ItemCode")
-                    SQLCmdCredencialesSAP.Parameters.Add("@Dscription", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("Dscription")
-                    SQLCmdCredencialesSAP.Parameters.Add("@Inqty", SqlDbType.Decimal).Value = Datos.Tables(0).Rows(I).Item("InQty")
-                    SQLCmdCredencialesSAP.Parameters.Add("@Ouqty", SqlDbType.Decimal).Value = Datos.Tables(0).Rows(I).Item("OuQty")
-                    SQLCmdCredencialesSAP.Parameters.Add("@Balance", SqlDbType.Decimal).Value = Datos.Tables(0).Rows(I).Item("Balance")
-                    SQLCmdCredencialesSAP.Parameters.Add("@WhsCode", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("WhsCode")
-                    SQLCmdCredencialesSAP.Parameters.Add("@Bplid", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("Bplid")
-                    SQLCmdCredencialesSAP.Parameters.Add("@Bplname", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("Bplname")
-                    SQLCmdCredencialesSAP.Parameters.Add("@ItmsGrpNam", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("ItmsGrpNam")
-                    SQLCmdCredencialesSAP.Parameters.Add("@Hora", SqlDbType.Int).Value = Datos.Tables(0).Rows(I).Item("DocTime")
-                    SQLCmdCredencialesSAP.Parameters.Add("@CodCaja", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("CodCaja")
-                    SQLCmdCredencialesSAP.Parameters.Add("@CodApertura", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("CodApertura")
-                    SQLCmdCredencialesSAP.Parameters.Add("@TipoDoc", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("TipoDoc")
-                    SQLCmdCredencialesSAP.Parameters.Add("@LineNum", SqlDbType.Int).Value = Datos.Tables(0).Rows(I).Item("LineNum")
-                    SQLCmdCredencialesSAP.Parameters.Add("@Comments", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("Comments")
-                    SQLCmdCredencialesSAP.Parameters.Add("@WhsCodeOrigen", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("WhsCodeOrigen")
-                    SQLCmdCredencialesSAP.Parameters.Add("@WhsCodeDestino", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("WhsCodeDestino")
-                    SQLCmdCredencialesSAP.CommandText = "NORVALOR_POS_AuditoriaEntradaMercanciaSAP"
-                    SQLCmdCredencialesSAP.CommandType = CommandType.StoredProcedure
-                    SQLCmdCredencialesSAP.ExecuteNonQuery()
+                    SQLCmd.Parameters.Add("@ObjType", SqlDbType.Int).Value = Datos.Tables(0).Rows(I).Item("ObjType")
+                    SQLCmd.Parameters.Add("@DocNum", SqlDbType.Int).Value = Datos.Tables(0).Rows(I).Item("DocNum")
+                    SQLCmd.Parameters.Add("@DocDate", SqlDbType.DateTime).Value = FormatoCadena(Datos.Tables(0).Rows(I).Item("DocDate"))
+                    SQLCmd.Parameters.Add("@ItemCode", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("ItemCode")
+                    SQLCmd.Parameters.Add("@Dscription", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("Dscription")
+                    SQLCmd.Parameters.Add("@Inqty", SqlDbType.Decimal).Value = Datos.Tables(0).Rows(I).Item("InQty")
+                    SQLCmd.Parameters.Add("@Ouqty", SqlDbType.Decimal).Value = Datos.Tables(0).Rows(I).Item("OuQty")
+                    SQLCmd.Parameters.Add("@Balance", SqlDbType.Decimal).Value = Datos.Tables(0).Rows(I).Item("Balance")
+                    SQLCmd.Parameters.Add("@WhsCode", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("WhsCode")
+                    SQLCmd.Parameters.Add("@Bplid", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("Bplid")
+                    SQLCmd.Parameters.Add("@Bplname", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("Bplname")
+                    SQLCmd.Parameters.Add("@ItmsGrpNam", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("ItmsGrpNam")
+                    SQLCmd.Parameters.Add("@Hora", SqlDbType.Int).Value = Datos.Tables(0).Rows(I).Item("DocTime")
+                    SQLCmd.Parameters.Add("@CodCaja", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("CodCaja")
+                    SQLCmd.Parameters.Add("@CodApertura", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("CodApertura")
+                    SQLCmd.Parameters.Add("@TipoDoc", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("TipoDoc")
+                    SQLCmd.Parameters.Add("@LineNum", SqlDbType.Int).Value = Datos.Tables(0).Rows(I).Item("LineNum")
+                    SQLCmd.Parameters.Add("@Comments", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("Comments")
+                    SQLCmd.Parameters.Add("@WhsCodeOrigen", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("WhsCodeOrigen")
+                    SQLCmd.Parameters.Add("@WhsCodeDestino", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(I).Item("WhsCodeDestino")
+                    SQLCmd.CommandText = "NORVALOR_POS_AuditoriaEntradaMercanciaSAP"
+                    SQLCmd.CommandType = CommandType.StoredProcedure
+                    SQLCmd.ExecuteNonQuery()
                     ' The same command is reused for every row. Clearing stops each parameter name
                     ' from being added twice on the next row.
-                    SQLCmdCredencialesSAP.Parameters.Clear()
+                    SQLCmd.Parameters.Clear()
                 Next
             End If
         End If
         Finally
         ' Connection is assigned only when the table has rows. An empty or table-less DataSet
         ' returns "SUCCESSFULL" without touching the database.
-        If SQLCmdCredencialesSAP.Connection IsNot Nothing Then
-            SQLCmdCredencialesSAP.Connection.Close()
-            SQLCmdCredencialesSAP.Connection.Dispose()
+        If SQLCmd.Connection IsNot Nothing Then
+            SQLCmd.Connection.Close()
+            SQLCmd.Connection.Dispose()
         End If
         End Try
         Return "SUCCESSFULL"
@@ -439,57 +439,57 @@ Partial Public Class Service1
     Public Function InsertAuditoriaStockAjuste(ByVal CodArticulo As String, ByVal CodAlmOrigen As String, ByVal CodAlDestino As String, ByVal CantidadEntrada As Decimal, ByVal CantidadSalida As Decimal, ByVal NDocumento As String, ByVal NomArticulo As String, ByVal BplId As String, ByVal BplName As String) As String
 
         Try
-            Using SQLConnCredencialesSAP As SqlConnection = New SqlConnection()
-            Dim SQLCmdCredencialesSAP As SqlCommand = New SqlCommand
+            Using SQLConn As SqlConnection = New SqlConnection()
+            Dim SQLCmd As SqlCommand = New SqlCommand
 
-            SQLConnCredencialesSAP.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
-            SQLCmdCredencialesSAP.Connection = SQLConnCredencialesSAP
-            SQLCmdCredencialesSAP.Connection.Open()
+            SQLConn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
+            SQLCmd.Connection = SQLConn
+            SQLCmd.Connection.Open()
 
-            SQLCmdCredencialesSAP.Parameters.Add("@ObjType", SqlDbType.NVarChar)
-            SQLCmdCredencialesSAP.Parameters.Add("@DocNum", SqlDbType.NVarChar)
-            SQLCmdCredencialesSAP.Parameters.Add("@DocDate", SqlDbType.DateTime)
-            SQLCmdCredencialesSAP.Parameters.Add("@ItemCode", SqlDbType.NVarChar)
-            SQLCmdCredencialesSAP.Parameters.Add("@Dscription", SqlDbType.NVarChar)
-            SQLCmdCredencialesSAP.Parameters.Add("@Inqty", SqlDbType.Decimal)
-            SQLCmdCredencialesSAP.Parameters.Add("@Ouqty", SqlDbType.Decimal)
-            SQLCmdCredencialesSAP.Parameters.Add("@Balance", SqlDbType.Decimal)
-            SQLCmdCredencialesSAP.Parameters.Add("@WhsCode", SqlDbType.NVarChar)
-            SQLCmdCredencialesSAP.Parameters.Add("@BplId", SqlDbType.NVarChar)
-            SQLCmdCredencialesSAP.Parameters.Add("@BplName", SqlDbType.NVarChar)
-            SQLCmdCredencialesSAP.Parameters.Add("@ItmsGrpNam", SqlDbType.NVarChar)
-            SQLCmdCredencialesSAP.Parameters.Add("@Hora", SqlDbType.Int)
-            SQLCmdCredencialesSAP.Parameters.Add("@CodCaja", SqlDbType.NVarChar)
-            SQLCmdCredencialesSAP.Parameters.Add("@CodApertura", SqlDbType.NVarChar)
-            SQLCmdCredencialesSAP.Parameters.Add("@TipoDoc", SqlDbType.NVarChar)
+            SQLCmd.Parameters.Add("@ObjType", SqlDbType.NVarChar)
+            SQLCmd.Parameters.Add("@DocNum", SqlDbType.NVarChar)
+            SQLCmd.Parameters.Add("@DocDate", SqlDbType.DateTime)
+            SQLCmd.Parameters.Add("@ItemCode", SqlDbType.NVarChar)
+            SQLCmd.Parameters.Add("@Dscription", SqlDbType.NVarChar)
+            SQLCmd.Parameters.Add("@Inqty", SqlDbType.Decimal)
+            SQLCmd.Parameters.Add("@Ouqty", SqlDbType.Decimal)
+            SQLCmd.Parameters.Add("@Balance", SqlDbType.Decimal)
+            SQLCmd.Parameters.Add("@WhsCode", SqlDbType.NVarChar)
+            SQLCmd.Parameters.Add("@BplId", SqlDbType.NVarChar)
+            SQLCmd.Parameters.Add("@BplName", SqlDbType.NVarChar)
+            SQLCmd.Parameters.Add("@ItmsGrpNam", SqlDbType.NVarChar)
+            SQLCmd.Parameters.Add("@Hora", SqlDbType.Int)
+            SQLCmd.Parameters.Add("@CodCaja", SqlDbType.NVarChar)
+            SQLCmd.Parameters.Add("@CodApertura", SqlDbType.NVarChar)
+            SQLCmd.Parameters.Add("@TipoDoc", SqlDbType.NVarChar)
 
             ' Fixed values for an adjustment are ObjType "1", TipoDoc "AJ", Balance 0 and today's
             ' date. Only the origin warehouse is recorded.
-            SQLCmdCredencialesSAP.Parameters("@ObjType").Value = "1"
-            SQLCmdCredencialesSAP.Parameters("@DocNum").Value = NDocumento
-            SQLCmdCredencialesSAP.Parameters("@DocDate").Value = Date.Today
-            SQLCmdCredencialesSAP.Parameters("@ItemCode").Value = CodArticulo
-            SQLCmdCredencialesSAP.Parameters("@Dscription").Value = NomArticulo
-            SQLCmdCredencialesSAP.Parameters("@Inqty").Value = CantidadEntrada
-            SQLCmdCredencialesSAP.Parameters("@Ouqty").Value = CantidadSalida
-            SQLCmdCredencialesSAP.Parameters("@Balance").Value = 0
-            SQLCmdCredencialesSAP.Parameters("@WhsCode").Value = CodAlmOrigen
-            SQLCmdCredencialesSAP.Parameters("@BplId").Value = BplId
-            SQLCmdCredencialesSAP.Parameters("@BplName").Value = BplName
-            SQLCmdCredencialesSAP.Parameters("@ItmsGrpNam").Value = ""
+            SQLCmd.Parameters("@ObjType").Value = "1"
+            SQLCmd.Parameters("@DocNum").Value = NDocumento
+            SQLCmd.Parameters("@DocDate").Value = Date.Today
+            SQLCmd.Parameters("@ItemCode").Value = CodArticulo
+            SQLCmd.Parameters("@Dscription").Value = NomArticulo
+            SQLCmd.Parameters("@Inqty").Value = CantidadEntrada
+            SQLCmd.Parameters("@Ouqty").Value = CantidadSalida
+            SQLCmd.Parameters("@Balance").Value = 0
+            SQLCmd.Parameters("@WhsCode").Value = CodAlmOrigen
+            SQLCmd.Parameters("@BplId").Value = BplId
+            SQLCmd.Parameters("@BplName").Value = BplName
+            SQLCmd.Parameters("@ItmsGrpNam").Value = ""
             ' Builds an HHmm-style number without padding the hour: 09:05 gives "905" and 14:30
             ' gives "1430". The string is converted for the Int parameter.
-            SQLCmdCredencialesSAP.Parameters("@Hora").Value = CStr(DateTime.Now.Hour) & IIf(DateTime.Now.Minute < 10, "0" & CStr(DateTime.Now.Minute), CStr(DateTime.Now.Minute))
-            SQLCmdCredencialesSAP.Parameters("@CodCaja").Value = ""
-            SQLCmdCredencialesSAP.Parameters("@CodApertura").Value = ""
-            SQLCmdCredencialesSAP.Parameters("@TipoDoc").Value = "AJ"
+            SQLCmd.Parameters("@Hora").Value = CStr(DateTime.Now.Hour) & IIf(DateTime.Now.Minute < 10, "0" & CStr(DateTime.Now.Minute), CStr(DateTime.Now.Minute))
+            SQLCmd.Parameters("@CodCaja").Value = ""
+            SQLCmd.Parameters("@CodApertura").Value = ""
+            SQLCmd.Parameters("@TipoDoc").Value = "AJ"
 
-            SQLCmdCredencialesSAP.CommandText = "NORVALOR_INSERT_AUDITORIA_STOCK_2"
-            SQLCmdCredencialesSAP.CommandType = CommandType.StoredProcedure
+            SQLCmd.CommandText = "NORVALOR_INSERT_AUDITORIA_STOCK_2"
+            SQLCmd.CommandType = CommandType.StoredProcedure
 
-            SQLCmdCredencialesSAP.ExecuteNonQuery()
-            SQLCmdCredencialesSAP.Connection.Close()
-            SQLCmdCredencialesSAP.Connection.Dispose()
+            SQLCmd.ExecuteNonQuery()
+            SQLCmd.Connection.Close()
+            SQLCmd.Connection.Dispose()
 
             Return "SUCCESSFULL"
             End Using
@@ -508,15 +508,15 @@ Partial Public Class Service1
     <WebMethod(Description:="Crea una linea de ajuste de inventario en NORVALOR")>
     Public Function CreateAjusteInventarioLine(ByVal NroDocumento As String, ByVal CodSucursal As String, ByVal Fecha As Date, ByVal CodArticulo As String, ByVal Serial As String, ByVal Cantidad As Decimal, ByVal Almacen As String, ByVal Tipo As String, ByVal Comentario As String) As String
 
-        Dim SQLConnCredencialesSAP As SqlConnection = New SqlConnection()
+        Dim SQLConn As SqlConnection = New SqlConnection()
         Dim sqlcmd_Inserta_Ajuste As SqlCommand = New SqlCommand
         Dim sqlcmd_Inserta_Ajuste2 As SqlCommand = New SqlCommand
         Dim sqlada_Encabezado As SqlDataAdapter = New SqlDataAdapter()
         Dim ds_Encabezado As DataSet = New DataSet()
         Dim Resp As Integer = 0
 
-        SQLConnCredencialesSAP.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
-        sqlcmd_Inserta_Ajuste.Connection = SQLConnCredencialesSAP
+        SQLConn.ConnectionString = Globales.NORVALOR_BACKOFICE_ConnectionString
+        sqlcmd_Inserta_Ajuste.Connection = SQLConn
         sqlcmd_Inserta_Ajuste.CommandText = "NORVALOR_INSERTAR_AJUSTE_INVENTARIO"
         sqlcmd_Inserta_Ajuste.CommandType = CommandType.StoredProcedure
         ' The connection opens before the Try, so a connection failure reaches the caller as a
