@@ -141,7 +141,7 @@ Public Function GetListadoNotasPorEnviarSAPLine(ByVal Caja As String, ByVal Aper
         Dim cn As New SqlConnection()
         Dim cmm As New SqlCommand()
         Dim da As New SqlDataAdapter()
-        Dim dstListaPorEnviarPagoProveedorSAP As New DataSet
+        Dim dstListaPorEnviarNotasCPSAP As New DataSet
 
 
         cn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
@@ -154,12 +154,12 @@ Public Function GetListadoNotasPorEnviarSAPLine(ByVal Caja As String, ByVal Aper
         cmm.Parameters.Add("@IdSucursal ", SqlDbType.NVarChar).Value = IdSucursal
 
         da.SelectCommand = cmm
-        da.Fill(dstListaPorEnviarPagoProveedorSAP)
+        da.Fill(dstListaPorEnviarNotasCPSAP)
 
         cmm.Connection.Close()
         cmm.Connection.Dispose()
 
-        Return dstListaPorEnviarPagoProveedorSAP
+        Return dstListaPorEnviarNotasCPSAP
     End Function
 
 
