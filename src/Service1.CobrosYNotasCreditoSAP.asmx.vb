@@ -213,6 +213,7 @@ Partial Public Class Service1
             End If
 
         Catch ex As Exception
+            Serial = -1
             dsResultado.Tables.Item(0).Rows.Add(Cobro.Tables(0).Rows(0)("CodCaja"), Cobro.Tables(0).Rows(0)("NCorteZ"), Str(Serial), ex.ToString(), "SERIAL")
         End Try
 

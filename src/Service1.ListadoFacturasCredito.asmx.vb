@@ -165,6 +165,7 @@ Partial Public Class Service1
             End If
 
         Catch ex As Exception
+            CodError = -1
             DataRetorno.Tables(0).Rows.Add(Cobro.Tables(0).Rows(0).Item("CodCaja"), Cobro.Tables(0).Rows(0).Item("NCorteZ"), Str(CodError), ex.ToString(), "SERIAL")
 
         End Try
@@ -315,6 +316,7 @@ Partial Public Class Service1
 
 
         Catch ex As Exception
+            CodError = -1
             DataRetorno.Tables(0).Rows.Add(Cobro.Tables(0).Rows(0).Item("CodCaja"), Cobro.Tables(0).Rows(0).Item("NCorteZ"), Str(CodError), ex.ToString(), "SERIAL")
 
         End Try
@@ -446,6 +448,7 @@ Partial Public Class Service1
 
 
         Comando.Parameters.Add("@FechaInicio", SqlDbType.DateTime).Value = FechaInicio
+        Comando.Parameters.Add("@FechaFin", SqlDbType.DateTime).Value = FechaFin
 
         Adapter.SelectCommand = Comando
         Adapter.Fill(Data)

@@ -125,6 +125,9 @@ Public Class SapPostingTests
 
         Dim Pago As DataSet = Tabla(New DataSet, Cobro, New Object() {"SPX", Date.Today, Z, "Efectivo", "1.1.01", 10D, 10D, 0D, 0D, "SP3", "A3"})
         Assert.Contains("not an open invoice", Fila("CrearCobrosSAP", "Cobro", Pago, "CodSucursal", 1)("Descripcion").ToString())
+        ' A payment that fails before SAP (a line without its amount) is not reported as done.
+        Pago.Tables(0).Rows(0)("Monto") = DBNull.Value
+        Assert.Equal("-1", Fila("CrearCobrosSAP", "Cobro", Pago, "CodSucursal", 1)("Resultado"))
     End Sub
 
     <Fact>

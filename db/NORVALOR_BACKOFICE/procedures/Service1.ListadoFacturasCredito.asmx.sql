@@ -18,8 +18,8 @@ SELECT * FROM NORVALOR_FACTURAHDR
 WHERE FacturaACredito = 1 AND FechaFactura >= @FechaInicio AND FechaFactura <= @FechaFin AND ISNULL(EnEspera, 0) = 0
 ORDER BY CodCaja, FechaFactura, NumFactura
 GO
-CREATE PROCEDURE sp_NORVALOR_FACTURAHDR_SelectINFORMECreditoTodas_New @FechaInicio DATETIME AS
-SELECT * FROM NORVALOR_FACTURAHDR WHERE FacturaACredito = 1 AND FechaFactura >= @FechaInicio AND ISNULL(EnEspera, 0) = 0
+CREATE PROCEDURE sp_NORVALOR_FACTURAHDR_SelectINFORMECreditoTodas_New @FechaInicio DATETIME, @FechaFin DATETIME AS
+SELECT * FROM NORVALOR_FACTURAHDR WHERE FacturaACredito = 1 AND FechaFactura >= @FechaInicio AND FechaFactura <= @FechaFin AND ISNULL(EnEspera, 0) = 0
 ORDER BY CodCaja, FechaFactura, NumFactura
 GO
 CREATE PROCEDURE sp_NORVALOR_FACTURAHDR_SelectEliminacionFacturaEnEspera @FechaInicio DATETIME, @FechaFin DATETIME AS
