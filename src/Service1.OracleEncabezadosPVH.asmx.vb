@@ -593,6 +593,9 @@ Partial Public Class Service1
         sqlcomand.Connection = sqlConnec
         sqlcomand.CommandText = "sp_NORVALOR_FACTURAS_PORENVIAR_ORACLE"
         sqlcomand.CommandType = CommandType.StoredProcedure
+        sqlcomand.Parameters.Add("@Caja", SqlDbType.NVarChar).Value = Caja
+        sqlcomand.Parameters.Add("@FechaInicio", SqlDbType.Date).Value = FechaInicio
+        sqlcomand.Parameters.Add("@FechaFin", SqlDbType.Date).Value = FechaFin
         dataAd.SelectCommand = sqlcomand
         dataAd.Fill(dataSt)
         sqlcomand.Connection.Close()

@@ -106,6 +106,12 @@ Public Class ReportesTests
         Assert.Empty(Pendientes("GetListadoFacturasCreditoPorCobrarCajaFechaEspec", Hoy.AddDays(1)))
         Dim Credito As DataRow = Servicio.Tablas("GetListadoFacturasCreditoCabecera", "CodCaja", Caja, "FechaInicio", Hoy, "FechaFin", Hoy, "Moneda", "USD", "Cliente", "", "Vendedor", "").Tables(0).Rows.Cast(Of DataRow).Single()
         Assert.Equal(5.8D, Math.Round(CDec(Credito("Total")), 2))
+        Dim Todas = Function(Desde As Date) Servicio.Tablas("GetListadoFacturasCreditoTodasNew", "FechaInicio", Desde, "FechaFin", Desde).Tables(0).Select("CodCaja = '" & Caja & "'").Length
+        Assert.Equal({1, 0}, {Todas(Hoy), Todas(Hoy.AddDays(-1))})
+        ' NAF is sent the register's own invoices of the range.
+        Dim PorEnviar = Function(Dia As Date) Servicio.Tablas("GetListadoFacturasPorEnviarORACLE", "Caja", Caja, "FechaInicio", Dia, "FechaFin", Dia).Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("NumFactura"))).OrderBy(Function(n) n).ToArray()
+        Assert.Equal({Caja & "-1", Caja & "-2"}, PorEnviar(Hoy))
+        Assert.Empty(PorEnviar(Hoy.AddDays(-1)))
     End Sub
 
     <Fact>

@@ -9,7 +9,7 @@ SELECT ISNULL(MAX(DocEntryIntegracion), '0') AS DocEntryIntegracion FROM NORVALO
 GO
 CREATE PROCEDURE sp_NORVALOR_FACTURAS_PORENVIAR_ORACLE @Caja NVARCHAR(50) = NULL, @FechaInicio DATE = NULL, @FechaFin DATE = NULL AS
 SELECT * FROM NORVALOR_FACTURAHDR
-WHERE ISNULL(EnviadoASAP, 0) = 0 AND (@Caja IS NULL OR CodCaja = @Caja)
+WHERE ISNULL(EnviadoASAP, 0) = 0 AND (ISNULL(@Caja, '') = '' OR CodCaja = @Caja)
     AND (@FechaInicio IS NULL OR FechaFactura >= @FechaInicio) AND (@FechaFin IS NULL OR FechaFactura < DATEADD(day, 1, @FechaFin))
 ORDER BY FechaFactura
 GO
