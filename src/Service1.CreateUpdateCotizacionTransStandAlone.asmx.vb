@@ -38,6 +38,7 @@ Partial Public Class Service1
             strOper = "COTIZACIONHDR"
             oCmdHdr.Connection = oCnn
             oCmdHdr.Connection.Open()
+            oCmdHdr.Transaction = oCnn.BeginTransaction()
 
             oCmdHdr.Parameters.Add("@NumFactura", SqlDbType.NVarChar)
             oCmdHdr.Parameters.Add("@NumTicketFiscal", SqlDbType.NVarChar)
@@ -299,6 +300,7 @@ Partial Public Class Service1
                 oCmdHdr.ExecuteNonQuery()
             Next
             oCmdHdr.Parameters.Clear()
+            oCmdHdr.Transaction.Commit()
 
             Return "SUCCESSFULL"
 

@@ -61,6 +61,14 @@ Public Class CotizacionTests
         Datos.Tables(1).Columns.Remove("Precio")
         Assert.Throws(Of Exception)(Function() Servicio.Llamar("CreateUpdateCotizacion", "Factura", Datos, "TasaUsd", 1D))
         Assert.Equal(0, Servicio.Tablas("GetTablasCotizacionByCodigoEsperaNew", "NDocumento", "CT-00000009", "CodCaja", "C9", "CodApertura", "0").Tables("HDR").Rows.Count)
+
+        ' The same at the central office: no header without its lines.
+        Dim Central As DataSet = Servicio.Tablas("GetTablasCotizacionesByCodigoStandAlone", "NDocumento", "-", "CodCaja", "-", "CodApertura", "-")
+        Servicio.Fila(Central.Tables(0), "NumFactura", "CT-00000009", "CodCaja", "C9", "CodApertura", "0")
+        Servicio.Fila(Central.Tables(1), "NumFactura", "CT-00000009", "CodCaja", "C9", "CodApertura", "0", "NumLineas", 1, "CodArticulo", "A001")
+        Central.Tables(1).Columns.Remove("NumFactFiscal")
+        Assert.Throws(Of Exception)(Function() Servicio.Llamar("CreateUpdateCotizacionTransStandAlone", "Cotizacion", Central))
+        Assert.Equal("false", Servicio.Valor("GetCotizacionesExisteStandAlone", "Factura", "CT-00000009", "Caja", "C9", "CodApertura", "0"))
     End Sub
 
 End Class
