@@ -30,6 +30,7 @@ Partial Public Class Service1
             sqlConn.ConnectionString = NORVALOR_BACKOFICE_ConnectionString
             sqlComm.Connection = sqlConn
             sqlComm.Connection.Open()
+            sqlComm.Transaction = sqlConn.BeginTransaction()
 
             sqlComm.CommandText = "NORVALOR_POS_InsertOrUpdateParametrizaciones"
             sqlComm.CommandType = CommandType.StoredProcedure
@@ -157,6 +158,7 @@ Partial Public Class Service1
             Next i
 
             sqlComm.Parameters.Clear()
+            sqlComm.Transaction.Commit()
             sqlComm.Connection.Close()
 
             MSG = "SUCCESSFULL"

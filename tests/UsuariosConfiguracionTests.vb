@@ -121,10 +121,16 @@ Public Class UsuariosConfiguracionTests
     Public Sub UnaTasaNuevaQuedaAuditadaYLlegaALaTiendaHastaMarcarseEnviada()
         Dim Parametros As DataSet = Servicio.Tablas("GetParametrizacionSelectAll")
         Servicio.Fila(Parametros.Tables("Principal"), "Numero", "U26")
+        If Parametros.Tables("Almacen").Rows.Count = 0 Then Servicio.Fila(Parametros.Tables("Almacen"), "CodigoAlmacen", "W15")
         Parametros.Tables("Principal").Rows(0)("MontoMaxBeneficioPagoE") = CDec(Parametros.Tables("Principal").Rows(0)("TasaDolar")) + 26D
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateParametrizaciones", "Usuario", "U26", "DatosParametrizacion", Parametros).Value)
         Dim Leidos As DataRow = Servicio.Tablas("GetParametrizacionSelectAll").Tables("Principal").Rows(0)
         Assert.Equal(CDec(Leidos("TasaDolar")) + 26D, CDec(Leidos("MontoMaxBeneficioPagoE")))
+        ' A save that fails on a warehouse keeps the warehouses saved before.
+        Dim Almacenes As Integer = Parametros.Tables("Almacen").Rows.Count
+        Parametros.Tables("Almacen").Columns.Remove("NombreAlmacen")
+        Assert.NotEqual("SUCCESSFULL", Servicio.Llamar("CreateUpdateParametrizaciones", "Usuario", "U26", "DatosParametrizacion", Parametros).Value)
+        Assert.Equal(Almacenes, Servicio.Tablas("GetParametrizacionSelectAll").Tables("Almacen").Rows.Count)
 
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdate_Auditori_TasaCambio", "datos",
             Tabla("TipoTasaCambio Fecha Tasa TasaAnterior ID_Usuario Usuario Hora", {"U26USD", Date.Today, 40.5D, 39D, "U26", "Ana", New TimeSpan(10, 30, 0)})).Value)
