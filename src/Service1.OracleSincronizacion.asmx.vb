@@ -69,7 +69,7 @@ Partial Public Class Service1
                     BackOfficeCmd.Parameters.Add("@NomArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("DESCRIPCION")
                     BackOfficeCmd.Parameters.Add("@GrpArticulo", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("GRUPO")
                     BackOfficeCmd.Parameters.Add("@ListaPrecio", SqlDbType.NVarChar).Value = "01"
-                    If Datos.Tables(0).Rows(indice)("UPC") = "0" Or Datos.Tables(0).Rows(indice)("UPC") = "" Then
+                    If Datos.Tables(0).Rows(indice)("UPC").ToString = "0" Or Datos.Tables(0).Rows(indice)("UPC").ToString = "" Then
                         BackOfficeCmd.Parameters.Add("@CodBarra", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("NO_ARTI")
                     Else
                         BackOfficeCmd.Parameters.Add("@CodBarra", SqlDbType.NVarChar).Value = Datos.Tables(0).Rows(indice)("UPC")
@@ -77,7 +77,7 @@ Partial Public Class Service1
 
                     BackOfficeCmd.Parameters.Add("@CodigoAlmacenDefault", SqlDbType.NVarChar).Value = GetParametrizacionSelectAll.Tables(1).Rows(0)("CodigoAlmacen")
 
-                    If Datos.Tables(0).Rows(indice)("UPC") = "0" Or Datos.Tables(0).Rows(indice)("UPC") = "" Then
+                    If Datos.Tables(0).Rows(indice)("UPC").ToString = "0" Or Datos.Tables(0).Rows(indice)("UPC").ToString = "" Then
                         BackOfficeCmd.Parameters.Add("@Existencia", SqlDbType.Decimal).Value = 1
                     Else
                         BackOfficeCmd.Parameters.Add("@Existencia", SqlDbType.Decimal).Value = 0
