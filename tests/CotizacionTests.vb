@@ -62,7 +62,7 @@ Public Class CotizacionTests
         Assert.Throws(Of Exception)(Function() Servicio.Llamar("CreateUpdateCotizacion", "Factura", Datos, "TasaUsd", 1D))
         Assert.Equal(0, Servicio.Tablas("GetTablasCotizacionByCodigoEsperaNew", "NDocumento", "CT-00000009", "CodCaja", "C9", "CodApertura", "0").Tables("HDR").Rows.Count)
 
-        ' The same at the central office: no header without its lines.
+        ' The same at the central office: a new quotation whose line fails leaves no header.
         Dim Central As DataSet = Servicio.Tablas("GetTablasCotizacionesByCodigoStandAlone", "NDocumento", "-", "CodCaja", "-", "CodApertura", "-")
         Servicio.Fila(Central.Tables(0), "NumFactura", "CT-00000009", "CodCaja", "C9", "CodApertura", "0")
         Servicio.Fila(Central.Tables(1), "NumFactura", "CT-00000009", "CodCaja", "C9", "CodApertura", "0", "NumLineas", 1, "CodArticulo", "A001")
