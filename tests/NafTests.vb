@@ -107,14 +107,9 @@ Public Class NafTests
 
     <Fact>
     Public Sub UnArticuloDeNafSinCodigoDeBarrasPasaAlPosConSuCodigo()
-        Dim Ajustes As DataSet = Servicio.Ajustes()
-        If Ajustes.Tables("Almacen").Rows.Count = 0 Then
-            Servicio.Fila(Ajustes.Tables("Almacen"), "CodigoAlmacen", "W15")
-            Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateParametrizaciones", "Usuario", "T", "DatosParametrizacion", Ajustes))
-        End If
-        Dim Articulo As String = Nuevo("N6U")
+        Dim Bodega As String = Servicio.Almacen(), Articulo As String = Nuevo("N6U")
         Servicio.EnCatalogo("NAF", "INSERT INTO ARINDA (NO_CIA, NO_ARTI, DESCRIPCION, GRUPO, CLASE, CATEGORIA, APLICA_IMPUESTO) VALUES ('01', @p0, 'Sin barras', 'G1', 'C1', 'K1', 'E');
-            INSERT INTO ARINMA (NO_CIA, BODEGA, NO_ARTI) VALUES ('01', @p1, @p0); INSERT INTO ARINTP (NO_CIA, TIPO, CODIGO, PRECIO) VALUES ('01', 'MI', @p0, 10)", Articulo, Ajustes.Tables("Almacen").Rows(0)("CodigoAlmacen"))
+            INSERT INTO ARINMA (NO_CIA, BODEGA, NO_ARTI) VALUES ('01', @p1, @p0); INSERT INTO ARINTP (NO_CIA, TIPO, CODIGO, PRECIO) VALUES ('01', 'MI', @p0, 10)", Articulo, Bodega)
         Dim Articulos As DataTable = Tabla(Servicio.Llamar("GetArticulosOracle").Value)
         For Each Otro As DataRow In Articulos.Select("NO_ARTI <> '" & Articulo & "'")
             Otro.Delete()

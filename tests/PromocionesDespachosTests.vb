@@ -26,17 +26,6 @@ Public Class PromocionesDespachosTests
         T.Rows.Add(F)
     End Sub
 
-    ''' <summary>The company settings with a warehouse, made once through the settings' own method.</summary>
-    Private Shared Function Almacen() As String
-        Dim Ajustes As DataSet = Servicio.Tablas("GetParametrizacionSelectAll")
-        If Ajustes.Tables(1).Rows.Count = 0 Then
-            If Ajustes.Tables(0).Rows.Count = 0 Then Servicio.Fila(Ajustes.Tables(0))
-            Servicio.Fila(Ajustes.Tables(1))("CodigoAlmacen") = "W15"
-            Assert.Equal("SUCCESSFULL", Servicio.Valor("CreateUpdateParametrizaciones", "Usuario", "T", "DatosParametrizacion", Ajustes))
-        End If
-        Return CStr(Ajustes.Tables(1).Rows(0)("CodigoAlmacen"))
-    End Function
-
     ''' <summary>A credit invoice of one line of the article from the warehouse, saved through the till's own method.</summary>
     Private Shared Function Factura(Numero As String, Articulo As String, Bodega As String) As String
         Dim Datos As DataSet = Servicio.Tablas("GetTablasFacturasByCodigoDespacho", "NDocumento", "", "CodCaja", "")
@@ -104,7 +93,7 @@ Public Class PromocionesDespachosTests
 
     <Fact>
     Public Sub UnComboEsUnArticuloConExistenciaYPreciosEnBolivaresDeLaTasa()
-        Dim Bodega As String = Almacen()
+        Dim Bodega As String = Servicio.Almacen()
         Dim Combo As String = Servicio.Valor("GetNextComboNumber")
         Dim Datos As New DataSet
         Tabla(Datos, "CodCombo", Combo, "NombreCombo", "Combo " & K, "PrecioComboDolares", 5D, "PrecioComboBolivares", 0D, "Inactivo", False, "PorExistencia", False)
@@ -183,7 +172,7 @@ Public Class PromocionesDespachosTests
 
     <Fact>
     Public Sub UnArticuloCambiadoEnLaCentralSeEnviaALaSucursal()
-        Dim Bodega As String = Almacen(), Art As String = "R" & K
+        Dim Bodega As String = Servicio.Almacen(), Art As String = "R" & K
         Dim Datos As DataSet = Servicio.Tablas("GetArticulosPPALSucursalIntegrador", "CodArticulo", "")
         Dim F As DataRow = Servicio.Fila(Datos.Tables(0))
         F("CodArticulo") = Art : F("NomArticulo") = "Remoto" : F("CodBarra") = "0" : F("Serial") = "NO" : F("Precio") = 2.5D : F("PrecioUSD") = 2.5D

@@ -106,6 +106,17 @@ Public Class Servicio
         Return Tablas("GetParametrizacionSelectAll")
     End Function
 
+    ''' <summary>The company settings with a warehouse, made once through the settings' own method.</summary>
+    Public Shared Function Almacen() As String
+        Dim Ajustes As DataSet = Tablas("GetParametrizacionSelectAll")
+        If Ajustes.Tables(1).Rows.Count = 0 Then
+            If Ajustes.Tables(0).Rows.Count = 0 Then Fila(Ajustes.Tables(0))
+            Fila(Ajustes.Tables(1))("CodigoAlmacen") = "W15"
+            Assert.Equal("SUCCESSFULL", Valor("CreateUpdateParametrizaciones", "Usuario", "T", "DatosParametrizacion", Ajustes))
+        End If
+        Return CStr(Ajustes.Tables(1).Rows(0)("CodigoAlmacen"))
+    End Function
+
     ''' <summary>
     ''' Runs one batch (values as @p0, @p1...) on a catalog of the SQL Server stand-in, as the outside
     ''' system that writes it would; returns the first value.

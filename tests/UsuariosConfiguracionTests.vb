@@ -119,9 +119,9 @@ Public Class UsuariosConfiguracionTests
 
     <Fact>
     Public Sub UnaTasaNuevaQuedaAuditadaYLlegaALaTiendaHastaMarcarseEnviada()
+        Servicio.Almacen()
         Dim Parametros As DataSet = Servicio.Tablas("GetParametrizacionSelectAll")
         Servicio.Fila(Parametros.Tables("Principal"), "Numero", "U26")
-        If Parametros.Tables("Almacen").Rows.Count = 0 Then Servicio.Fila(Parametros.Tables("Almacen"), "CodigoAlmacen", "W15")
         Parametros.Tables("Principal").Rows(0)("MontoMaxBeneficioPagoE") = CDec(Parametros.Tables("Principal").Rows(0)("TasaDolar")) + 26D
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("CreateUpdateParametrizaciones", "Usuario", "U26", "DatosParametrizacion", Parametros).Value)
         Dim Leidos As DataRow = Servicio.Tablas("GetParametrizacionSelectAll").Tables("Principal").Rows(0)
