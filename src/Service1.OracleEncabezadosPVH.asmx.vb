@@ -525,6 +525,7 @@ Partial Public Class Service1
 
             sqlcomand.CommandText = "NORVALOR_UPDATE_DocEntryIntegracion"
             sqlcomand.Parameters.Add("@DocEntryIntegracion", SqlDbType.NVarChar).Value = stat2
+            sqlcomand.Parameters.Add("@DocEntryIntegracionAnterior", SqlDbType.NVarChar).Value = stat
             sqlcomand.CommandType = CommandType.StoredProcedure
 
             If sqlcomand.ExecuteNonQuery > 0 Then

@@ -62,6 +62,8 @@ Public Class NafTests
         Assert.Equal(2, Facturas.Tables("TABLA").Rows.Count)
         Assert.Equal(100D, CDec(Facturas.Tables("TABLA2").Rows(0)("TOTAL"))) ' the return subtracts
         Assert.Equal(100.5D, CDec(Facturas.Tables("TABLA2").Rows(0)("TOTAL_BRUTO"))) ' only invoices
+        Dim Diario As DataRow = Servicio.Tablas("GetDatosFacturasDiarioOracle", "CodSucursal", Centro).Tables("TABLA2").Rows(0)
+        Assert.Equal(116.5D, CDec(Diario("TOTAL"))) ' the day's invoices, not its return
         Dim Lineas As DataTable = Servicio.Tablas("GetDatosFacturaEspecificaOracle", "NFactura", Centro & "F1").Tables(0)
         Assert.Equal(50.25D, CDec(Lineas.Rows(0)("PRECIO")))
 
@@ -69,6 +71,16 @@ Public Class NafTests
         Assert.Equal("SUCCESSFULL", Servicio.Llamar("BorrarDocumentoPVHEncabezado", "NO_TRANSA_MOV", Centro & "F1").Value)
         Assert.Equal("false", Servicio.Llamar("DocumentoPVHEncabezadoExiste", "NO_TRANSA_MOV", Centro & "F1").Value)
         Assert.Equal(0, Servicio.Tablas("GetDatosFacturaEspecificaOracle", "NFactura", Centro & "F1").Tables(0).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ElConsecutivoDeLaIntegracionNoRepiteNumerosEntreLlamadasALaVez()
+        Dim Antes As Long = CLng(Servicio.Tablas("GetDocEntryIntegracion").Tables(0).Rows(0)(0))
+        Dim Respuestas As New Concurrent.ConcurrentBag(Of String)
+        Threading.Tasks.Parallel.For(0, 10, Sub(i) Respuestas.Add(Servicio.Llamar("UpdateDocEntryIntegracion").Value))
+        Dim Avances As Integer = Respuestas.Where(Function(r) r = "SUCCESSFULL").Count
+        Assert.InRange(Avances, 1, 10)
+        Assert.Equal(Antes + Avances, CLng(Servicio.Tablas("GetDocEntryIntegracion").Tables(0).Rows(0)(0))) ' one number per success
     End Sub
 
     <Fact>

@@ -1,6 +1,6 @@
 -- Procedures that the web methods of src/Service1.OracleEncabezadosPVH.asmx.vb call (the NAF integration consecutive, invoices to send).
-CREATE PROCEDURE NORVALOR_UPDATE_DocEntryIntegracion @DocEntryIntegracion NVARCHAR(50) AS
-UPDATE NORVALOR_DOCENTRYINTEGRACION SET DocEntryIntegracion = @DocEntryIntegracion;
+CREATE PROCEDURE NORVALOR_UPDATE_DocEntryIntegracion @DocEntryIntegracion NVARCHAR(50), @DocEntryIntegracionAnterior NVARCHAR(50) AS
+UPDATE NORVALOR_DOCENTRYINTEGRACION SET DocEntryIntegracion = @DocEntryIntegracion WHERE DocEntryIntegracion = @DocEntryIntegracionAnterior;
 INSERT INTO NORVALOR_DOCENTRYINTEGRACION (DocEntryIntegracion)
 SELECT @DocEntryIntegracion WHERE NOT EXISTS (SELECT 1 FROM NORVALOR_DOCENTRYINTEGRACION)
 GO
